@@ -1,0 +1,9 @@
+Namespace UaiRango
+Public Class Estabelecimento
+    ''' <summary>
+    ''' Kept as text, like id_estabelecimento on every order.
+    ''' </summary>
+    Public Property id_estabelecimento As String
+    Public Property nome As String
+End Class
+End Namespace
