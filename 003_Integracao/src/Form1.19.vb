@@ -79,7 +79,7 @@ Partial Public Class Form1
                                             Dim NumeroPedido As Long = 0
                                             Dim Res As Long = 0
 
-                                            Res = XEntrega.InsereEntrega(XEntrega, NumeroPedido, TMoventra)
+                                            Res = XEntrega.InsereEntrega(XEntrega, NumeroPedido, TMoventra, True, False, False, True, False)
 
                                             ' Success is judged by NumeroPedido being positive,
                                             ' not by Res. Res is the delivery id stamped on each
@@ -136,7 +136,7 @@ Partial Public Class Form1
                         Dim NumeroPedido As Long = 0
                         Dim Res As Long = 0
 
-                        Res = XEntrega.InsereEntrega(XEntrega, NumeroPedido, TMoventra)
+                        Res = XEntrega.InsereEntrega(XEntrega, NumeroPedido, TMoventra, True, False, False, True, False)
 
                         If NumeroPedido > 0 Then
                             XEntrega.IDENTREGA = Res
@@ -356,7 +356,7 @@ Partial Public Class Form1
 
                                         ' Unlike the manual path, this call passes False as the
                                         ' fourth argument.
-                                        Res = XEntrega.InsereEntrega(XEntrega, NumeroPedido, TMoventra, False)
+                                        Res = XEntrega.InsereEntrega(XEntrega, NumeroPedido, TMoventra, False, False, False, True, False)
 
                                         If NumeroPedido > 0 Then
                                             Dim ifood As New IFood
@@ -459,7 +459,7 @@ Partial Public Class Form1
                                         If CancelarEntrega(DataGridView1.CurrentRow.Index, IIf(Mid(XEntrega.FORMA, 1, 2) = "06" And XEntrega.FIADO <> "FIADO", "Cliente " & XEntrega.NOMCLIENTE & " Não Está Autorizado No Convenio. Favor Entrar em Contato com o(a) Cliente " & XEntrega.FONE, "Pedido Recusado"), "Neemo", True, True, "") Then
                                             Dim x As New Entrega
                                             Dim IdCancelado As Long
-                                            x.CancelaEntrega("", mCstr(pedido.order_number), 0, IdCancelado)
+                                            x.CancelaEntrega("", mCstr(pedido.order_number), 0, IdCancelado, False, False, True, False, False, False, False, False, False, False, False, False)
 
                                         End If
 

@@ -288,7 +288,7 @@ Partial Public Class Form1
                                     Dim ArrEvents As List(Of Rappi.events) = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of Rappi.events))(ResponseEvents.Content)
 
                                     If ArrEvents IsNot Nothing Then
-                                        For Each Events In ArrEvents
+                                        For Each Events As Rappi.events In ArrEvents
 
                                             If rowItem.Cells(2).Value <> "Cancelada" And (Events.[event].ToUpper = "CANCEL_BY_USER" Or Events.[event].ToUpper = "CANCELED_WITH_CHARGE" Or Events.[event].ToUpper = "CANCEL_WITHOUT_CHARGES" Or Events.[event].ToUpper = "CANCEL_BY_SUPPORT" Or Events.[event].ToUpper = "CANCEL_BY_SUPPORT_WITH_CHARGE" Or Events.[event].ToUpper = "CANCEL_BY_APPLICATION_USER" Or
                                                  Events.[event].ToUpper = "CANCELED_FROM_CMS" Or Events.[event].ToUpper = "CANCELED_BY_FRAUD_AUTOMATION" Or Events.[event].ToUpper = "CANCELED_STORE_CLOSED" Or Events.[event].ToUpper = "CANCEL_BY_SK_WITH_CHARGE") Then

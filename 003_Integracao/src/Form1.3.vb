@@ -51,7 +51,7 @@ Partial Public Class Form1
                 ' This starts False, so the store is blocked only if the registration call reports
                 ' a duplicate through this variable.
                 Dim vDuplicidade As Boolean = False
-                InsereAtualizaLojaLandaTec(VCodLoja, listaControleMacAddress, vDuplicidade)
+                InsereAtualizaLojaSmallOffice(VCodLoja, listaControleMacAddress, vDuplicidade)
                 If vDuplicidade = True Then
                     ' All applications are blocked before the message box, so the block is in
                     ' place even if the operator leaves the box open.

@@ -124,7 +124,7 @@ Partial Public Class Form1
                             ' InsereEntrega returns the delivery id and fills X through its
                             ' argument. Success is judged on X, not on the returned id. This path
                             ' passes True as the fourth argument where polling passes False.
-                            Y = XEntrega.InsereEntrega(XEntrega, X, TPMoventra, True, False)
+                            Y = XEntrega.InsereEntrega(XEntrega, X, TPMoventra, True, False, False, False, False, MeuCardapio:=True)
                             If X > 0 Then
                                 XEntrega.IDENTREGA = Y
                                 ' The new delivery id is copied onto the items only after the
@@ -395,7 +395,7 @@ Partial Public Class Form1
 
                                                                             ' Delivery path, used when there is no table or no
                                                                             ' card for it.
-                                                                            INumeroPedido = XEntrega.InsereEntrega(XEntrega, INumero, TPMoventra, False, False)
+                                                                            INumeroPedido = XEntrega.InsereEntrega(XEntrega, INumero, TPMoventra, False, False, False, False, False, MeuCardapio:=True)
                                                                             If INumero > 0 Then
                                                                                 XEntrega.IDENTREGA = INumeroPedido
                                                                                 For Each d As MovEntra In TPMoventra
@@ -527,7 +527,7 @@ Partial Public Class Form1
                                                                                     ' cancel succeeds. If it fails, nothing is logged,
                                                                                     ' and the order is looked at again only if a later
                                                                                     ' poll lists it again.
-                                                                                    If XEntrega.CancelaEntrega("", "", XEntrega.NUMERO) = True Then
+                                                                                    If XEntrega.CancelaEntrega("", "", XEntrega.NUMERO, 0, False, False, False, False, False, False, False, False, False, False, False, False, MeuCardapio:=True) = True Then
                                                                                         TMnerr.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
                                                                                         TMnerr.Motivo = "Cancelado Pela Plataforma"
                                                                                         TMnerr.Situacao = "C"

@@ -360,7 +360,7 @@ Public Class ItemPadrao
                                     For Each regContadot In RelacaoContadorComQtdeMenor
                                         Dim ItemMaior = New CobrarPrecoDaMaior
                                         ItemMaior.Contador = regContadot
-                                        ItemMaior.il = True
+                                        ItemMaior.CobrarPrecoDaMaior = True
                                         ItemMaior.PrecoMaior = ValorMaior
                                         RelacaoMaiores.Add(ItemMaior)
                                     Next

@@ -717,4 +717,33 @@ Partial Module Module1
 
     End Function
 
+    ''' <summary>
+    ''' Registers a platform payment that has no ticket yet: a new Ticket row named Descricao, under
+    ''' tender 05 (03 for a platform benefit), with the next Codigo of that tender and Descricao in
+    ''' the platform's CodFinalizadora column, so the next lookup of the same code finds it.
+    ''' CodTicket gets the new Codigo with three digits. Returns True when the row was written.
+    ''' </summary>
+    Public Function InsereTicket(ByVal Descricao As String, ByVal Tipo As String, ByRef CodTicket As String, Optional ByVal Beneficio As Boolean = False) As Boolean
+        Dim cm As New SqlClient.SqlCommand
+        Try
+            cm.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cm.Connection.Open()
+            cm.Parameters.Add("@CodFinalizadora", SqlDbType.Char).Value = IIf(Beneficio, "03", "05")
+            cm.Parameters.Add("@Nome", SqlDbType.VarChar).Value = Descricao
+            cm.CommandText = "Select IsNull(Max(Codigo),0) + 1 From Ticket Where CodFinalizadora=@CodFinalizadora"
+            Dim Codigo As Integer = mCint(cm.ExecuteScalar)
+            cm.Parameters.Add("@Codigo", SqlDbType.Int).Value = Codigo
+            cm.CommandText = "Insert Into Ticket (Codigo, Nome, CodFinalizadora, CodFinalizadora" & Tipo & ") Values (@Codigo, @Nome, @CodFinalizadora, @Nome)"
+            If cm.ExecuteNonQuery > 0 Then
+                CodTicket = ColocaZero(CStr(Codigo), 3)
+                Return True
+            End If
+        Catch ex As Exception
+            ' A failed registration returns False, and the caller falls back to tender 01.
+        Finally
+            cm.Connection.Close()
+        End Try
+        Return False
+    End Function
+
 End Module

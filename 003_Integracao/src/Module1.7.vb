@@ -86,7 +86,7 @@ Partial Module Module1
                                         VEndereco.Numero = Item.long_name
                                         Exit For
                                     Case "route"
-                                        VEndereco.im = Item.long_name
+                                        VEndereco.Rua = Item.long_name
                                         Exit For
                                     Case "sublocality_level_1", "sublocality"
                                         VEndereco.Bairro = Item.long_name

@@ -88,6 +88,14 @@ Public Class order_mandatory_items
     Public Property IdVinculo As Integer
     Public Property IndiceAgru As String
 End Class
+Public Class user
+    Public Property name As String
+    Public Property surname As String
+    Public Property email As String
+    Public Property phone_number As String
+    Public Property mobile_phone As String
+    Public address As address
+End Class
 Public Class address
     Public Property street_name As String
     Public Property number As String
@@ -147,5 +155,12 @@ End Class
 Public Class stores
     Public data As DataStore()
 
+End Class
+Public Class DataStore
+    Public Property id As String
+    Public Property name As String
+    Public Property status As String
+    Public Property city_name As String
+    Public Property uf As String
 End Class
 End Namespace

@@ -580,4 +580,180 @@ Namespace Americanas
         End Property
 
     End Class
+
+    Public Class customer
+        Private _name As String
+        Private _email As String
+        Private _cpf As String
+        Private _phone As String
+
+        Public Property name() As String
+            Get
+                Return _name
+            End Get
+            Set(ByVal value As String)
+                _name = value
+            End Set
+        End Property
+
+        Public Property email() As String
+            Get
+                Return _email
+            End Get
+            Set(ByVal value As String)
+                _email = value
+            End Set
+        End Property
+
+        Public Property cpf() As String
+            Get
+                Return _cpf
+            End Get
+            Set(ByVal value As String)
+                _cpf = value
+            End Set
+        End Property
+
+        Public Property phone() As String
+            Get
+                Return _phone
+            End Get
+            Set(ByVal value As String)
+                _phone = value
+            End Set
+        End Property
+
+    End Class
+
+    Public Class customer_address
+        Private _street As String
+        Private _number As String
+        Private _complement As String
+        Private _neighborhood As String
+        Private _city As String
+        Private _state As String
+        Private _zip_code As String
+
+        Public Property street() As String
+            Get
+                Return _street
+            End Get
+            Set(ByVal value As String)
+                _street = value
+            End Set
+        End Property
+
+        Public Property number() As String
+            Get
+                Return _number
+            End Get
+            Set(ByVal value As String)
+                _number = value
+            End Set
+        End Property
+
+        Public Property complement() As String
+            Get
+                Return _complement
+            End Get
+            Set(ByVal value As String)
+                _complement = value
+            End Set
+        End Property
+
+        Public Property neighborhood() As String
+            Get
+                Return _neighborhood
+            End Get
+            Set(ByVal value As String)
+                _neighborhood = value
+            End Set
+        End Property
+
+        Public Property city() As String
+            Get
+                Return _city
+            End Get
+            Set(ByVal value As String)
+                _city = value
+            End Set
+        End Property
+
+        Public Property state() As String
+            Get
+                Return _state
+            End Get
+            Set(ByVal value As String)
+                _state = value
+            End Set
+        End Property
+
+        Public Property zip_code() As String
+            Get
+                Return _zip_code
+            End Get
+            Set(ByVal value As String)
+                _zip_code = value
+            End Set
+        End Property
+
+    End Class
+
+    Public Class token
+        Private _access_token As String
+
+        Public Property access_token() As String
+            Get
+                Return _access_token
+            End Get
+            Set(ByVal value As String)
+                _access_token = value
+            End Set
+        End Property
+
+    End Class
+
+    Public Class tokenEnvio
+        Private _grant_type As String
+        Private _client_id As String
+        Private _client_secret As String
+        Private _scope As String
+
+        Public Property grant_type() As String
+            Get
+                Return _grant_type
+            End Get
+            Set(ByVal value As String)
+                _grant_type = value
+            End Set
+        End Property
+
+        Public Property client_id() As String
+            Get
+                Return _client_id
+            End Get
+            Set(ByVal value As String)
+                _client_id = value
+            End Set
+        End Property
+
+        Public Property client_secret() As String
+            Get
+                Return _client_secret
+            End Get
+            Set(ByVal value As String)
+                _client_secret = value
+            End Set
+        End Property
+
+        Public Property scope() As String
+            Get
+                Return _scope
+            End Get
+            Set(ByVal value As String)
+                _scope = value
+            End Set
+        End Property
+
+    End Class
 End Namespace

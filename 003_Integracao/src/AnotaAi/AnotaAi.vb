@@ -15,6 +15,10 @@ Public Class deliveryAddress
     Public Property reference As String
     Public Property complement As String
 End Class
+Public Class coordinates
+    Public Property latitude As String
+    Public Property longitude As String
+End Class
 
 
 ''' <summary>
@@ -44,6 +48,14 @@ Public Class infoPedido
     Public Property deliveryFee As String
     Public deliveryAddress As deliveryAddress
     Public discounts As discounts()
+End Class
+
+Public Class merchant
+End Class
+Public Class customer
+    Public Property id As String
+    Public Property name As String
+    Public Property phone As String
 End Class
 
 Public Class pdv

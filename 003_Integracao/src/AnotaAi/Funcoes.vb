@@ -188,7 +188,7 @@ Public Class Funcoes
       ' Incremented before each Chr, so the first group letter is Chr(65), "A". Every unit of
       ' every item opens a new letter.
       Dim IndiceAgru As Integer = 64
-      Dim TItemPadrao As New List(Of Integracao.AnotaAi.ItemPadrao)
+      Dim TItemPadrao As New List(Of Integracao.ItemPadrao)
 
       If XPedido.info.items IsNot Nothing Then
         For Each itemPedido In XPedido.info.items
@@ -200,8 +200,8 @@ Public Class Funcoes
           ' Each unit becomes its own line of quantity 1. CInt rounds a fractional quantity, and a
           ' quantity of 0 produces no lines.
           For bItens = 1 To CInt(mCdec(itemPedido.quantity))
-            Dim TSub As List(Of Integracao.AnotaAi.SubItemPadrao) = New List(Of Integracao.AnotaAi.SubItemPadrao)
-            Dim itemPadrao As New Integracao.AnotaAi.ItemPadrao
+            Dim TSub As List(Of Integracao.SubItemPadrao) = New List(Of Integracao.SubItemPadrao)
+            Dim itemPadrao As New Integracao.ItemPadrao
             IndiceAgru = IndiceAgru + 1
             itemPadrao.IndiceAgru = Chr(IndiceAgru)
 
@@ -275,7 +275,7 @@ Public Class Funcoes
               For Each subItemPedido In itemPedido.subItems
                 If (((TemNumeroESomenteNumero(mCstr(subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0)) Or ((TemNumeroESomenteLetraO(mCstr(subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0)) Or ((TemNumeroESomenteLetraP(mCstr(subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0))) Then
                   For bNItens = 1 To CInt(mCdec(subItemPedido.quantity))
-                    Dim subItemPadrao As New Integracao.AnotaAi.SubItemPadrao
+                    Dim subItemPadrao As New Integracao.SubItemPadrao
 
                     If (((TemNumeroESomenteNumero(mCstr(subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0)) Or ((TemNumeroESomenteLetraO(mCstr(subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0)) Or ((TemNumeroESomenteLetraP(mCstr(subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0))) Then
                       subItemPadrao.CodigoPDV = RetornaSomenteNumero(mCstr(subItemPedido.externalId))
@@ -312,7 +312,7 @@ Public Class Funcoes
                     TSub.Add(subItemPadrao)
                   Next
                 Else
-                  Dim subItemPadrao As New Integracao.AnotaAi.SubItemPadrao
+                  Dim subItemPadrao As New Integracao.SubItemPadrao
 
                   If (((TemNumeroESomenteNumero(mCstr(subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0)) Or ((TemNumeroESomenteLetraO(mCstr(subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0)) Or ((TemNumeroESomenteLetraP(mCstr(subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0))) Then
                     subItemPadrao.CodigoPDV = RetornaSomenteNumero(mCstr(subItemPedido.externalId))

@@ -481,4 +481,95 @@ Public Class Funcoes
     End Function
 
 End Class
+
+Public Class IndiceValorFracionado
+    Public Property Indice As String
+    Public Property Valor As Double
+End Class
+
+Public Class Pedido
+    Public Property id As String
+    Public Property reference As String
+    Public Property shortReference As String
+    Public Property sequenceDay As String
+    Public Property isTotem As Boolean
+    Public Property type As String
+    Public Property createdAt As String
+    Public Property preparationTimeInSeconds As String
+    Public customer As customer
+    Public deliveryAddress As deliveryAddress
+    Public indoor As indoor
+    Public items As List(Of items)
+    Public payments As List(Of payments)
+    Public Property deliveryFee As String
+    Public Property discount As String
+    Public Property subTotal As String
+    Public Property totalPrice As String
+End Class
+
+Public Class customer
+    Public Property id As String
+    Public Property name As String
+    Public Property email As String
+    Public Property phone As String
+    Public Property taxPayerIdentificationNumber As String
+End Class
+
+Public Class deliveryAddress
+    Public Property streetName As String
+    Public Property streetNumber As String
+    Public Property complement As String
+    Public Property neighboardhood As String
+    Public Property city As String
+    Public Property state As String
+    Public Property postalCode As String
+    Public Property reference As String
+End Class
+
+Public Class indoor
+    Public Property table As String
+    Public Property commander As String
+End Class
+
+Public Class items
+    Public Property externalCode As String
+    Public Property name As String
+    Public Property observations As String
+    Public Property quantity As String
+    Public Property price As String
+    Public Property subItemsPrice As String
+    Public Property totalPrice As String
+    Public subItems As List(Of subItems)
+End Class
+
+Public Class subItems
+    Public Property externalCode As String
+    Public Property name As String
+    Public Property type As String
+    Public Property quantity As String
+    Public Property price As String
+    Public Property totalPrice As String
+    Public Property Quantidade As Double
+    Public Property TemItensComPrecoDaMaior As Boolean
+    Public Property IndiceValorFracionado As String
+    Public Property Obs As String
+End Class
+
+Public Class payments
+    Public Property code As String
+    Public Property name As String
+    Public Property value As String
+    Public Property prepaid As Boolean
+End Class
+
+Public Class TokenEnvio
+    Public Property grant_type As String
+    Public Property username As String
+    Public Property password As String
+End Class
+
+Public Class TokenRetorno
+    Public Property success As Boolean
+    Public Property token As String
+End Class
 End Namespace

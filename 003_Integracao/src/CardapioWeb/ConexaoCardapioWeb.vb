@@ -306,6 +306,16 @@ Public Class DetalhePedido
     Public Property cancellation_reason As String
 End Class
 
+Public Class delivery_address
+    Public Property street As String
+    Public Property number As String
+    Public Property complement As String
+    Public Property neighborhood As String
+    Public Property city As String
+    Public Property state As String
+    Public Property postal_code As String
+End Class
+
 Public Class discounts
     Public Property kind As String
     Public Property category As String

@@ -53,6 +53,10 @@ Namespace DeliveryDiretoNovo
         Public Property sequence As Integer
     End Class
 
+    Public Class options
+        Inherits item
+    End Class
+
     Public Class loyaltyprogramReward
         Public Property id As String
         Public Property loyaltyprogramId As String

@@ -9,7 +9,7 @@ Public Class Orders
     ''' Newtonsoft.Json maps public fields like properties; if the docs key is missing, this stays
     ''' Nothing.
     ''' </summary>
-    Public docs As Order()
+    Public docs As List(Of Order)
 End Class
 
 Public Class Order
@@ -39,6 +39,15 @@ Public Class Order
     Public Property cancellation_description_consumer As String
 End Class
 
+Public Class CompanySummary
+End Class
+
+Public Class Consumer
+    Public Property id As String
+    Public Property name As String
+    Public Property phone As String
+End Class
+
 Public Class fees
     Public Property service_fee As Double
 End Class
@@ -58,6 +67,23 @@ Public Class Company
     Public Property pickup_time As String
     Public address As Address
     Public categories As Category
+End Class
+
+Public Class Address
+    Public Property street As String
+    Public Property number As String
+    Public Property complement As String
+    Public Property reference As String
+    Public Property district As String
+    Public Property city As String
+    Public Property state As String
+    Public Property state_acronym As String
+    Public Property postal_code As String
+    Public Property lat As Double
+    Public Property lng As Double
+End Class
+
+Public Class Category
 End Class
 
 Public Class Coupon
@@ -92,8 +118,16 @@ Public Class PaymentForm
     Public card As Card
 End Class
 
+Public Class Card
+    Public Property name As String
+End Class
+
 Public Class SizeOption
     Public Property label As String
     Public size As Size
+End Class
+
+Public Class Size
+    Public Property price As Double
 End Class
 End Namespace

@@ -24,4 +24,8 @@ Public Class PedidoLogistica
     Public Property payment_method As String
 
 End Class
+
+Public Class customer
+    Inherits Consumer
+End Class
 End Namespace

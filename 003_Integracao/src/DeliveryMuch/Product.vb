@@ -27,4 +27,23 @@ Public Class Product
     Public groups As Group()
 End Class
 
+Public Class Group
+    Public subgroups As Subgroup()
+End Class
+
+Public Class Subgroup
+    Public Property name As String
+    Public items As Item()
+End Class
+
+Public Class Item
+    Public Property id_erp As String
+    Public Property name As String
+    Public Property description As String
+    Public Property quantity As Double
+    Public Property price As Double
+    Public Property IdVinculo As Integer
+    Public Property vinculo As String
+End Class
+
 End Namespace

@@ -10,4 +10,9 @@ Public Class token
     Public Property token_type As String
     Public Property DataExpiracao As DateTime
 End Class
+
+Public Class Jsontoken
+    Inherits DeliveryDiretoNovo.TokenCredencial
+    Public Property scope As String
+End Class
 End Namespace

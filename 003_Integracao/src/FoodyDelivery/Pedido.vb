@@ -23,6 +23,31 @@ Public Class Pedido
 
 End Class
 
+Public Class deliveryPoint
+    Public Property address As String
+    Public Property street As String
+    Public Property houseNumber As String
+    Public Property complement As String
+    Public Property city As String
+    Public Property region As String
+    Public Property country As String
+    Public coordinates As coordinates
+End Class
+
+Public Class coordinates
+    Public Property lat As String
+    Public Property lng As String
+End Class
+
+Public Class customer
+    Public Property customerName As String
+    Public Property customerEmail As String
+    Public Property customerPhone As String
+End Class
+
+Public Class collectionPoint
+End Class
+
 ''' <summary>
 ''' Every value starts as "", so an unfilled courier gives empty strings, not Nothing.
 ''' </summary>
@@ -66,5 +91,9 @@ Public Class NotificacaoExpedicaoAppLogisticaFoodyDelivery
     Public Property updateDate As String
     Public Property status As String
 
+End Class
+
+Public Class Erro
+    Public Property errorCode As String
 End Class
 End Namespace

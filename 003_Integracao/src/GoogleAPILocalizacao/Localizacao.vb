@@ -12,4 +12,18 @@ Public Class result
     ''' </summary>
     Public address_components() As address_components
 End Class
+Public Class address_components
+    Public Property long_name As String
+    Public Property short_name As String
+    Public types() As String
+End Class
+Public Class Endereco
+    Public Property Rua As String
+    Public Property Numero As String
+    Public Property Bairro As String
+    Public Property Cidade As String
+    Public Property UF As String
+    Public Property CEP As String
+    Public Property Pais As String
+End Class
 End Namespace

@@ -41,6 +41,15 @@ Namespace IFoodMerchantAPI
         Public validations As List(Of validations)
         Public message As message
     End Class
+    Public Class reopenable
+    End Class
+    Public Class validations
+    End Class
+    Public Class message
+        Public Property title As String
+        Public Property subtitle As String
+        Public Property description As String
+    End Class
     Public Class Events
         Public Property createdAt As String
         Public Property fullCode As String
@@ -107,6 +116,10 @@ Namespace IFoodMerchantAPI
         Public Property target As String
 
     End Class
+    Public Class sponsorshipValues
+        Public Property name As String
+        Public Property value As String
+    End Class
 
     Public Class wallet
         Public Property name As String
@@ -148,5 +161,11 @@ Namespace IFoodMerchantAPI
         Public Property orderAmount As Double
         Public Property subTotal As Double
         Public Property additionalFees As Double
+    End Class
+    Public Class Interrupcao
+        Public Property id As String
+        Public Property description As String
+        Public Property start As String
+        Public Property [end] As String
     End Class
 End Namespace

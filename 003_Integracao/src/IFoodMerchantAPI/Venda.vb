@@ -670,6 +670,31 @@ Namespace IFoodMerchantAPI
 
     End Class
 
+    Public Class Merchant
+
+        Private _id As String
+        Private _name As String
+
+        Public Property id As String
+            Get
+                Return Me._id
+            End Get
+            Set(value As String)
+                Me._id = value
+            End Set
+        End Property
+
+        Public Property name As String
+            Get
+                Return Me._name
+            End Get
+            Set(value As String)
+                Me._name = value
+            End Set
+        End Property
+
+    End Class
+
     ''' <summary>
     ''' Pickup details of an order; the date is kept as text, like the other timestamps.
     ''' </summary>

@@ -143,5 +143,31 @@ Namespace MeuCardapio
 
     End Class
 
+    Public Class cliente
+        Public Property id As String
+        Public Property nome As String
+        Public Property cpf As String
+        Public Property telefone As String
+    End Class
+
+    Public Class operador
+    End Class
+
+    Public Class cidade
+        Public Property nome As String
+    End Class
+
+    Public Class estado
+        Public Property sigla As String
+    End Class
+
+    Public Class mesa
+        Public Property nome As String
+    End Class
+
+    Public Class Token
+        Public Property access_token As String
+    End Class
+
 
 End Namespace

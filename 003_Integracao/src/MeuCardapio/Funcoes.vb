@@ -145,7 +145,7 @@ Public Class Funcoes
             XEntrega.FIADO = "N"
             XEntrega.formacliente = ""
             XEntrega.FUNCIONAP = ""
-            XEntrega.FUNCIONARI = Operador
+            XEntrega.FUNCIONARI = Module1.Operador
             ' Keeps the first five characters of the time of day, "hh:mm". For example, 14:05:33
             ' gives 14:05.
             XEntrega.HORA = Mid(Now.TimeOfDay.ToString, 1, 5)

@@ -60,6 +60,25 @@ Public Class Order
     Public OrderAdditionals As OrderAdditionals()
     Public PromotionGroupOrders As PromotionGroupOrders()
 End Class
+Public Class Orders
+    Inherits Order
+End Class
+Public Class Pedido
+    Property code As String = ""
+    Public Order As Order
+End Class
+Public Class pedidos
+    Property code As String = ""
+    Public Orders As List(Of Order)
+End Class
+Public Class PromotionGroupOrders
+    Property name As String = ""
+    Property notes As String = ""
+    Property quantity As String = ""
+    Property ref As String = ""
+    Property value As String = ""
+    Public Products As Products()
+End Class
 End Namespace
 Namespace NeemoPedido
 ''' <summary>

@@ -67,6 +67,10 @@ Namespace PedZap
         Public Property entregador As List(Of String)
     End Class
 
+    Public Class Pedido
+        Inherits PedidoCompleto
+    End Class
+
     ''' <summary>
     ''' The property names become the keys of the status-update JSON body.
     ''' </summary>

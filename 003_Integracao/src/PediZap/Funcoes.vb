@@ -172,7 +172,7 @@ Namespace PediZap
                     CLI.OBSCLI = mCstr(XPedido.end_entrega_descricao)
                     CLI.RG = ""
                     CLI.SITUACAO = "A"
-                    Dim CLI_Codigo = CLI.InsereCliente(CLI, 0, 0, 0, "", "", "", "", "", "", "", XEntrega.IdClienteIntegracao)
+                    Dim CLI_Codigo = CLI.InsereCliente(CLI, 0, 0, 0, "", "", "", "", "", "", "", XEntrega.IdClienteIntegracao, "", "", "", "", "", "", "", "", "", "", "", "")
                     If CLI_Codigo > 0 Then
                         XEntrega.CLIENTE = CLI_Codigo
                     End If

@@ -53,4 +53,13 @@ Public Class items
     Public TipodeMassa() As TipodeMassa
     Public Sabor() As Sabor
 End Class
+
+Public Class Borda
+End Class
+
+Public Class TipodeMassa
+End Class
+
+Public Class Sabor
+End Class
 End Namespace

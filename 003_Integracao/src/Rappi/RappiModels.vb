@@ -124,6 +124,12 @@ Public Class billing_information
     Property name As String
     Property phone As String
 End Class
+Public Class customer
+    Property document_number As String
+    Property first_name As String
+    Property last_name As String
+    Property phone_number As String
+End Class
 
 #End Region
 #Region "LOJA"

@@ -62,6 +62,12 @@ Public Class endereco
     Public Property ponto_referencia As String
 End Class
 
+Public Class usuario
+    Public Property id As String
+    Public Property nome As String
+    Public Property tel1 As String
+End Class
+
 Public Class produtos
     Public Property id_categoria As String
     Public Property categoria As String

@@ -28,4 +28,8 @@ Public Class cupom
     Public Property desconto_maximo As String
     Public Property desconto_valor As String
 End Class
+
+Public Class Status
+    Public Property status As String
+End Class
 End Namespace

@@ -5,4 +5,9 @@ Public Class TokenLogin
     ''' </summary>
     Public Property token As String
 End Class
+
+Public Class Login
+    Inherits TokenLogin
+    Public Property success As Boolean
+End Class
 End Namespace

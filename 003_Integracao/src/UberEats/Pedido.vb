@@ -14,6 +14,11 @@ Namespace UberEats
 
     End Class
 
+    Public Class customer
+        Public Property email As String
+        Public Property name As String
+        Public Property phone As String
+    End Class
 
     Public Class deliveryAddress
         Public Property city As String

@@ -10,12 +10,15 @@ Namespace UberEats
     ''' changes what it binds to.
     ''' </summary>
     Public Class Orders
-        Public bw() As Ordernacao
+        Public orders() As Ordernacao
     End Class
     Public Class Ordernacao
         Public Property id As String
         Public Property current_state As String
         Public Property placed_at As String
+    End Class
+    Public Class Token
+        Public Property access_token As String
     End Class
 
     ''' <summary>
@@ -43,6 +46,10 @@ Namespace UberEats
         Public packaging As Packaging
         Public Property obsClient As String
     End Class
+    Public Class Store
+        Public Property id As String
+        Public Property name As String
+    End Class
 
     Public Class Eater
         Public Property first_name As String
@@ -65,6 +72,11 @@ Namespace UberEats
         Public Property google_place_id As String
     End Class
 
+    Public Class base_price
+        Public Property amount As Double
+        Public Property currency_code As String
+        Public Property formatted_amount As String
+    End Class
     Public Class price
         Public unit_price As base_price
         Public total_price As base_price

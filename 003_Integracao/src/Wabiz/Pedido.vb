@@ -23,6 +23,11 @@ Public Class Pedido
 
 End Class
 
+Public Class RetornoToken
+    Public Property access_token As String
+
+End Class
+
 Public Class priceRules
     Public Property partitionPriceMode As String
     Public Property extrasPriceMode As String
@@ -41,9 +46,35 @@ Public Class service
 
 End Class
 
+Public Class delivery
+    Public Property address As String
+    Public Property city As String
+    Public Property compl As String
+    Public Property number As String
+    Public payment As payment
+    Public Property postalCode As String
+    Public Property referencePoint As String
+    Public Property region As String
+    Public Property state As String
+    Public Property tax As String
+
+End Class
+
+Public Class payment
+    Public Property externalCode As String
+    Public Property type As String
+    Public Property value As String
+
+End Class
+
 Public Class internalDelivery
     Public Property info As String
     Public payment As payment
+
+End Class
+
+Public Class items
+    Public products As products()
 
 End Class
 

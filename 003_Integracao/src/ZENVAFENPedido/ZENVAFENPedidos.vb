@@ -71,6 +71,24 @@ Public Class adicionais
     Public Property permiteFracionar As Boolean
 End Class
 
+Public Class clienteZENVAFEN
+    Public Property codigo As String = ""
+    Public Property nome As String = ""
+    Public Property email As String = ""
+    Public Property telefone As String = ""
+End Class
+
+Public Class enderecoZENVAFEN
+    Public Property rua As String = ""
+    Public Property numero As String = ""
+    Public Property complemento As String = ""
+    Public Property bairro As String = ""
+    Public Property cidade As String = ""
+    Public Property estado As String = ""
+    Public Property cep As String = ""
+    Public Property referencia As String = ""
+End Class
+
 Public Class brinde
     Public Property codPdvBrinde As String
     Public Property descricao As String
