@@ -1,5 +1,7 @@
 Imports System.Data.SqlClient
 Public Class FrmConfigELREBEX
+    ' The Config column this form loads and saves; FrmConfigCardapioWeb uses the same form for its token.
+    Protected Coluna As String = "ELREBEXChave"
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Me.Close()
@@ -8,8 +10,8 @@ Public Class FrmConfigELREBEX
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Dim vSqlCmd As New SqlCommand
         Try
-            vSqlCmd.CommandText = "Update Config Set ELREBEXChave =@ELREBEXChave"
-            vSqlCmd.Parameters.AddWithValue("@ELREBEXChave", TxToken.Text)
+            vSqlCmd.CommandText = "Update Config Set " & Coluna & " =@Valor"
+            vSqlCmd.Parameters.AddWithValue("@Valor", TxToken.Text)
             vSqlCmd.Connection = New SqlConnection(cnmySQL)
             vSqlCmd.Connection.Open()
             If vSqlCmd.ExecuteNonQuery Then
@@ -33,7 +35,7 @@ Public Class FrmConfigELREBEX
             Using Reader As SqlDataReader = vSqlCmd.ExecuteReader
                 If Reader.HasRows = True Then
                     Reader.Read()
-                    TxToken.Text = mCstr(Reader("ELREBEXChave"))
+                    TxToken.Text = mCstr(Reader(Coluna))
                 End If
                 Reader.Close()
             End Using
