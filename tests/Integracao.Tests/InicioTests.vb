@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Threading
 
 ' The start (JOBS.md A1 and G): the program finds its SQL Server in TALTATIX.UDL beside its executable.
+<Collection("Programa")>
 Public Class InicioTests
 
     Private ReadOnly Pasta As String = Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath)

@@ -1,0 +1,90 @@
+Imports System.Data.SqlClient
+Imports System.Reflection
+Imports System.Threading
+
+' Joins the tests to the program as its start does: PegaServidorUdl reads TALTATIX.UDL beside the
+' executable (the SQL Server stand-in that stubs/start.sh starts), and the program's dialogs are
+' answered as an operator would: message boxes are read and closed, FrmSenha gets Senha typed,
+' FrmExibePedido is accepted or rejected.
+Public Class Programa
+
+    Public Shared ReadOnly Mensagens As New List(Of String)
+    Public Shared Senha As String = ""
+    Public Shared AceitarPedido As Boolean = True
+    Private Shared Vigia As Timer
+
+    Shared Sub New()
+        PegaServidorUdl()
+        Vigia = New Timer(AddressOf Responde, Nothing, 200, 200)
+    End Sub
+
+    ' Called at the start of a test class, so the static constructor has run.
+    Public Shared Sub Inicia()
+        SyncLock Mensagens
+            Mensagens.Clear()
+        End SyncLock
+    End Sub
+
+    Private Shared Sub Responde(Estado As Object)
+        Try
+            For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                If Not F.IsHandleCreated Or Not F.Visible Then Continue For
+                If F.GetType.Name = "MessageBoxForm" Then
+                    Dim Texto = CStr(F.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F))
+                    F.BeginInvoke(Sub()
+                                      SyncLock Mensagens
+                                          If Not Mensagens.Contains(Texto) Then Mensagens.Add(Texto)
+                                      End SyncLock
+                                      F.DialogResult = DialogResult.OK
+                                  End Sub)
+                ElseIf TypeOf F Is FrmSenha Then
+                    Dim S = DirectCast(F, FrmSenha)
+                    S.BeginInvoke(Sub()
+                                      S.TxSenha.Text = Senha
+                                      S.Button1.PerformClick()
+                                  End Sub)
+                ElseIf TypeOf F Is FrmExibePedido Then
+                    F.BeginInvoke(Sub() F.DialogResult = If(AceitarPedido, DialogResult.OK, DialogResult.Cancel))
+                End If
+            Next
+        Catch
+        End Try
+    End Sub
+
+    Public Shared Function Viu(Texto As String) As Boolean
+        SyncLock Mensagens
+            Return Mensagens.Any(Function(M) M.Contains(Texto))
+        End SyncLock
+    End Function
+
+    ' Runs a statement on taltatix2005 (or the given connection string) with @p0, @p1... as values.
+    Public Shared Function Executa(Sql As String, ParamArray Valores() As Object) As Integer
+        Using Cn As New SqlConnection(cnmySQL), Cmd As New SqlCommand(Sql, Cn)
+            For I = 0 To Valores.Length - 1
+                Cmd.Parameters.AddWithValue("@p" & I, If(Valores(I), DBNull.Value))
+            Next
+            Cn.Open()
+            Return Cmd.ExecuteNonQuery
+        End Using
+    End Function
+
+    Public Shared Function Valor(Sql As String, ParamArray Valores() As Object) As Object
+        Using Cn As New SqlConnection(cnmySQL), Cmd As New SqlCommand(Sql, Cn)
+            For I = 0 To Valores.Length - 1
+                Cmd.Parameters.AddWithValue("@p" & I, If(Valores(I), DBNull.Value))
+            Next
+            Cn.Open()
+            Return Cmd.ExecuteScalar
+        End Using
+    End Function
+
+    ' Lets the program's forms handle their pending messages for a while.
+    Public Shared Sub Espera(Milissegundos As Integer)
+        Dim Fim = Now.AddMilliseconds(Milissegundos)
+        While Now < Fim
+            Application.DoEvents()
+            Thread.Sleep(20)
+        End While
+    End Sub
+
+End Class
