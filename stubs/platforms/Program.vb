@@ -2,7 +2,7 @@
 ' ../shared/ref/JOBS.md section H). One Kestrel server on 127.0.0.1 listens on 443 (TLS, with the
 ' server certificate that stubs/setup.sh makes for every platform host) and on 80 and 8889 (http),
 ' and hands each request to the platform whose host the Host header names: one file a platform
-' (IFood.vb, Wabiz.vb). A host with no file here gets 404. State is kept in memory.
+' (IFood.vb, Wabiz.vb, ...). A host with no file here gets 404. State is kept in memory.
 '
 ' Every platform host also answers these stand-in paths (the platform files add their own):
 '   GET    /_stub/calls[?since=N][&path=TEXT]  the calls the program made on this platform, oldest
@@ -36,7 +36,8 @@ Module Program
         Dim httpsPort = CInt(Setting(args, "--https-port", "PLATSTUB_HTTPS_PORT", "443"))
         Dim httpPorts = Setting(args, "--http-ports", "PLATSTUB_HTTP_PORTS", "80,8889").Split(","c, StringSplitOptions.RemoveEmptyEntries)
         Verbose = args.Contains("--verbose") OrElse Environment.GetEnvironmentVariable("PLATSTUB_VERBOSE") = "1"
-        For Each p As Platform In New Platform() {New IFood(), New Wabiz()}
+        ' Every class of this program that inherits Platform (one file a platform) serves its hosts.
+        For Each p As Platform In From t In GetType(Platform).Assembly.GetTypes Where t.IsSubclassOf(GetType(Platform)) Select CType(Activator.CreateInstance(t), Platform)
             For Each h In p.Hosts
                 ByHost(h) = p
             Next
