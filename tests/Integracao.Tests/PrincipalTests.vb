@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-' The main window (JOBS.md A2, A3, C1, A5, B26, B29), opened with the globals FrmLogin leaves.
+' The main window (JOBS.md A2, A3, C1, C11, A5, B26, B29), opened with the globals FrmLogin leaves.
 <Collection("Programa")>
 Public Class PrincipalTests
 
@@ -25,7 +25,7 @@ Public Class PrincipalTests
         Dim Id = CLng(Programa.Valor("Insert Into Entrega (Numero, NomCliente, DataC, Total, Forma, FormaCartao, Aplicacao, Baixa, Expedido, Delivery) Values (@p0, @p1, GetDate(), 31.9, '05   31,90', '001', 'I', 'N', 'N', 'W'); Select Scope_Identity()",
                                      Numero, Cliente))
         Programa.Executa("Insert Into Moventra (id_entrega, Numero, Produto, NomeProd, Quant, Valor) Values (@p0, @p1, 1, 'X-BURGUER', 1, 25.9)", Id, Numero)
-        Programa.Executa("Insert Into IFood (DataLeitura, DataEfetivacao, Situacao, NumEntrega, IdEntrega, App, IdDelivery, TipoLcto) Values (GetDate(), GetDate(), 'T', @p0, @p1, 'W', @p2, 'E')", Numero, Id, IdDelivery)
+        Programa.Executa("Insert Into IFood (DataLeitura, DataEfetivacao, Situacao, NumEntrega, IdEntrega, App, IdDelivery, TipoLcto, JSon) Values (GetDate(), GetDate(), 'T', @p0, @p1, 'W', @p2, 'E', @p3)", Numero, Id, IdDelivery, "{""orderNumber"":""" & IdDelivery & """}")
         Return Numero
     End Function
 
@@ -69,6 +69,10 @@ Public Class PrincipalTests
         F.ExibeEntrega(0)
         Assert.Equal("X-BURGUER", F.DataGridProd.Rows(0).Cells(1).Value)
         Assert.Equal("CREDITO", F.DataGridPgto.Rows(0).Cells(1).Value)
+        ' C11: the ticked row's raw JSON is shown.
+        F.DataGridView1.Rows(0).Cells(0).Value = True
+        F.Button21.PerformClick()
+        Assert.True(Programa.Viu("{""orderNumber"":""" & Id & """}"))
         F.Dispose()
     End Sub
 

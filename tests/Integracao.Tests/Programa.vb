@@ -4,8 +4,8 @@ Imports System.Threading
 
 ' Joins the tests to the program as its start does: PegaServidorUdl reads TALTATIX.UDL beside the
 ' executable (the SQL Server stand-in that stubs/start.sh starts), and the program's dialogs are
-' answered as an operator would: message boxes are read and closed, FrmSenha gets Senha typed,
-' FrmExibePedido is accepted or rejected.
+' answered as an operator would: message boxes and FrmVisualizaJson are read and closed, FrmSenha
+' gets Senha typed, FrmExibePedido is accepted or rejected.
 Public Class Programa
 
     Public Shared ReadOnly Mensagens As New List(Of String)
@@ -42,6 +42,13 @@ Public Class Programa
                     S.BeginInvoke(Sub()
                                       S.TxSenha.Text = Senha
                                       S.Button1.PerformClick()
+                                  End Sub)
+                ElseIf TypeOf F Is FrmVisualizaJson Then
+                    F.BeginInvoke(Sub()
+                                      SyncLock Mensagens
+                                          Mensagens.Add(DirectCast(F, FrmVisualizaJson).TextBox1.Text)
+                                      End SyncLock
+                                      F.Close()
                                   End Sub)
                 ElseIf TypeOf F Is FrmExibePedido Then
                     F.BeginInvoke(Sub() F.DialogResult = If(AceitarPedido, DialogResult.OK, DialogResult.Cancel))
