@@ -949,7 +949,7 @@ Partial Public Class Form1
         '
         'TxTempoRetirada
         '
-        Me.TxTempoRetirada.Enabled = False
+        Me.TxTempoRetirada.Enabled = True
         Me.TxTempoRetirada.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.0!, System.Drawing.FontStyle.Bold)
         Me.TxTempoRetirada.Location = New System.Drawing.Point(320, 93)
         Me.TxTempoRetirada.Name = "TxTempoRetirada"
@@ -1073,7 +1073,7 @@ Partial Public Class Form1
         '
         'TxTempoEntrega
         '
-        Me.TxTempoEntrega.Enabled = False
+        Me.TxTempoEntrega.Enabled = True
         Me.TxTempoEntrega.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.0!, System.Drawing.FontStyle.Bold)
         Me.TxTempoEntrega.Location = New System.Drawing.Point(97, 93)
         Me.TxTempoEntrega.Name = "TxTempoEntrega"
