@@ -10,6 +10,8 @@ Public Class Programa
 
     Public Shared ReadOnly Mensagens As New List(Of String)
     Public Shared Senha As String = ""
+    ' Answers for the next FrmSenha dialogs, in order, before Senha.
+    Public Shared ReadOnly Senhas As New Queue(Of String)
     Public Shared AceitarPedido As Boolean = True
     Private Shared Vigia As Timer
 
@@ -22,6 +24,7 @@ Public Class Programa
     Public Shared Sub Inicia()
         SyncLock Mensagens
             Mensagens.Clear()
+            Senhas.Clear()
         End SyncLock
     End Sub
 
@@ -40,7 +43,9 @@ Public Class Programa
                 ElseIf TypeOf F Is FrmSenha Then
                     Dim S = DirectCast(F, FrmSenha)
                     S.BeginInvoke(Sub()
-                                      S.TxSenha.Text = Senha
+                                      If S.Tag IsNot Nothing Then Return
+                                      S.Tag = True
+                                      S.TxSenha.Text = If(Senhas.Count > 0, Senhas.Dequeue, Senha)
                                       S.Button1.PerformClick()
                                   End Sub)
                 ElseIf TypeOf F Is FrmExibePedido Then
