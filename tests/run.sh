@@ -6,7 +6,8 @@ dotnet build Integracao.slnx -nologo -v q || exit 1
 bash stubs/start.sh || exit 1
 out=tests/Integracao.Tests/bin/Debug/net48
 log=$(mktemp)
-PATH="$PWD/stubs/windows:$PATH" LANG=pt_BR.UTF-8 MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$out/xunit.console.exe" "$out/Integracao.Tests.dll" -noappdomain -noshadow 2>&1 | tee "$log"
+# The tests run in the program's folder, as the start runs the program (it reads TALTATIX.UDL there).
+(cd "$out" && PATH="$OLDPWD/stubs/windows:$PATH" LANG=pt_BR.UTF-8 MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono xunit.console.exe Integracao.Tests.dll -noappdomain -noshadow) 2>&1 | tee "$log"
 read -r total errors failed skipped < <(grep -oE 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' "$log" | tail -1 | tr -dc '0-9 ' | awk '{print $1, $2, $3, $4}')
 total=${total:-0}; errors=${errors:-1}; failed=${failed:-0}; skipped=${skipped:-0}
 echo "$((total - failed - skipped)) passed, $((failed + errors)) failed"

@@ -90,7 +90,7 @@ Partial Public Class Form1
 
                     End While
 
-                    DataGridView2.CurrentCell = DataGridView2.Rows(DataGridView1.Rows.Count - 1).Cells(0)
+                    DataGridView2.CurrentCell = DataGridView2.Rows(DataGridView2.Rows.Count - 1).Cells(0)
                     Refresh()
                 End If
             End Using

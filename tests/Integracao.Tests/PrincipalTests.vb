@@ -93,10 +93,12 @@ Public Class PrincipalTests
         Dim Numero = CLng(Programa.Valor("Select IsNull(Max(Numero),0) + 1 From Entrega"))
         Programa.Executa("Insert Into Entrega (Numero, NomCliente, DataC, Aplicacao, Baixa, Expedido) Values (@p0, 'BALCAO', GetDate(), 'T', 'N', 'S')", Numero)
         Dim F = Abre()
+        F.Button5.PerformClick()
         Tick(F)
         Dim Linha = F.DataGridView2.Rows.Cast(Of DataGridViewRow).Single(Function(R) CStr(R.Cells(8).Value) = Numero.ToString)
         Assert.Equal("TaltatixTouch", Linha.Cells(1).Value)
         Assert.Equal("Expedida", Linha.Cells(2).Value)
+        Assert.False(Programa.Viu("Erro ao Carregar"))
         F.Dispose()
     End Sub
 
