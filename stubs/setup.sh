@@ -42,6 +42,8 @@ hosts=(
   api-integration.goomer.ninja
   integracao.cardapioweb.com
   integracao.sandbox.cardapioweb.com
+  meucardapio.stand-in
+  jimirobo.stand-in
 )
 
 here=$(cd "$(dirname "$0")" && pwd)
