@@ -354,7 +354,7 @@ Partial Public Class Form1
                                                         '--------------------------------------------------------------------------------
 
                                                         Dim XCartao As New Cartao
-                                                        If RetornaSomenteNumero(mCstr(Goomer_Order.table)) Then
+                                                        If RetornaSomenteNumero(mCstr(Goomer_Order.table)).Length > 0 Then
                                                             XCartao = XCartao.RetornaCartao(Goomer_Order.table)
                                                         ElseIf RetornaSomenteNumero(mCstr(Goomer_Order.tab)) Then
                                                             XCartao = XCartao.RetornaCartao(Goomer_Order.tab)
@@ -626,6 +626,8 @@ Partial Public Class Form1
                                                                 NovoIFood.AppDelivery = "V"
                                                                 NovoIFood.IdDelivery = mCstr(Goomer_Order.id)
                                                                 NovoIFood.IdEntrega = XEntrega.IDENTREGA
+                                                                NovoIFood.Situacao = "C"
+                                                                NovoIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
                                                                 NovoIFood.CancelarIFood(NovoIFood)
                                                             End If
                                                         End If

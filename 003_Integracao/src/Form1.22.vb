@@ -315,7 +315,7 @@ Partial Public Class Form1
                                             VlIFood.PastaLeitura = ""
                                             VlIFood.Situacao = "R"
                                             VlIFood.IdEntrega = IdEntrega
-                                            VlIFood.AppDelivery = "S"
+                                            VlIFood.AppDelivery = "1"
                                             VlIFood.IdDelivery = oCarPagDetalhePedido.id
                                             VlIFood.Code = oCarPagDetalhePedido.id
                                             VlIFood.InsereIFood(VlIFood)

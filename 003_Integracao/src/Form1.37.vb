@@ -841,9 +841,7 @@ Partial Public Class Form1
                     requestCostumer.AddHeader("Accept", "application/json")
                     requestCostumer.AddHeader("X-API-KEY", VTokenCardapioWeb)
                     Dim Script As New Integracao.CardapioWeb.MotivoCancelamento
-                    ' Every cancellation sends the fixed reason "Alta Demanda". Script.data must
-                    ' exist after construction, or this assignment throws and the method returns
-                    ' False.
+                    ' Every cancellation sends the fixed reason "Alta Demanda".
                     Script.data.cancellation_reason = "Alta Demanda"
                     requestCostumer.AddParameter("application/json", JsonConvert.SerializeObject(Script), ParameterType.RequestBody)
                     Dim ResultadoCostumer As IRestResponse = clientCostumer.Execute(requestCostumer)

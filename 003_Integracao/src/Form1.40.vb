@@ -1049,8 +1049,7 @@ Partial Public Class Form1
                         Else
                             Id.Situacao = "E"
                         End If
-                        ' Uses AppDelivery "J", the same as the "Meu Cardapio" branch.
-                        Id.AppDelivery = "J"
+                        Id.AppDelivery = "V"
                         Id.IdEntrega = mCint(NIdEntrega, 0)
                         Id.IdDelivery = DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim
                         Id.Expedida = "S"
@@ -1060,7 +1059,7 @@ Partial Public Class Form1
                         XRetornoToken.authToken = ""
                     End If
                 End If
-            ElseIf NomeDelivery = "CardapioWeb" And TokenAmericanas.Trim.Length > 0 Then
+            ElseIf NomeDelivery = "CardapioWeb" And VTokenCardapioWeb.Trim.Length > 0 Then
 
 
                 Dim Cliente As RestClient

@@ -444,7 +444,7 @@ Partial Public Class Form1
                         Dim IdEntrega As Integer = mCint(DataGridView1.Rows(Indice).Cells(3).Value, 0)
                         Dim XIFood As New IFood
                         XIFood.Situacao = "F"
-                        XIFood.AppDelivery = "J"
+                        XIFood.AppDelivery = "V"
                         XIFood.IdEntrega = mCint(IdEntrega, 0)
                         XIFood.IdDelivery = DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim
                         XIFood.AtualizarIFood(XIFood)

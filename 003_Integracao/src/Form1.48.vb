@@ -206,6 +206,7 @@ Partial Public Class Form1
                             End If
                             MRBill.subtotal = VSubTotal
                             MRBill.total = VSubTotal + VServico
+                            MRBill.products = MRProductList
                             If AutorizaTokenGoomer() Then
                                 Dim VUrl As RestClient
                                 ' Only the exact text "Produçao" selects the goomer.app host. Any

@@ -40,7 +40,7 @@ Partial Public Class Form1
                         End If
                         ' The tab path needs both a table number and a card code. Without a card
                         ' the order is imported as a delivery instead.
-                        If mCint(XEntrega.Mesa) > 0 And XCartao.CARTAO.Trim.Length > 0 Then
+                        If mCint(XEntrega.Mesa) > 0 And mCstr(XCartao.CARTAO).Trim.Length > 0 Then
                             Dim Vprod = ""
                             For Each row As MovEntra In TPMoventra
                                 Dim Xterm As New Termin1

@@ -789,7 +789,7 @@ Public Class Termin1
                     End If
                 Else
                     If Mesa.Trim.Length > 0 Then
-                        cmd.CommandText = "Set DateFormat DMY Select A.* From Termin1 A Inner Join Cartao B On (A.Cartao=B.Cartao+Right(Space(4) + LTrim(RTrim(Convert(VarChar(4),B.Sequencia))),4) Where B.Cartao=@Cartao And IsNull(Cancela,'')<>'C' And Quant>0 And INDICEAGRU NOT IN ('CONT','ESTO','REPI','TROC','AVIS','BAIX','ENTR') And Mesa=@Mesa"
+                        cmd.CommandText = "Set DateFormat DMY Select A.* From Termin1 A Inner Join Cartao B On (A.Cartao=B.Cartao+Right(Space(4) + LTrim(RTrim(Convert(VarChar(4),B.Sequencia))),4)) Where B.Cartao=@Cartao And IsNull(Cancela,'')<>'C' And Quant>0 And INDICEAGRU NOT IN ('CONT','ESTO','REPI','TROC','AVIS','BAIX','ENTR') And Mesa=@Mesa"
                     ElseIf LctosNaoIntegradosOiMenu Then
                         ' Unlike RetornaListaTermin1ParaLancarNoOiMenu, this mode does not check
                         ' TransferidoCancelamentoAPIOiMenu.

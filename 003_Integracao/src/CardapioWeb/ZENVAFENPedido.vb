@@ -53,7 +53,7 @@ End Class
 ''' Expects JSON shaped as an object whose data member holds cancellation_reason.
 ''' </summary>
 Public Class MotivoCancelamento
-    Public data As data
+    Public data As New data
 End Class
 
 Public Class data
