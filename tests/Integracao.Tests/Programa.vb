@@ -5,12 +5,15 @@ Imports System.Threading
 ' Joins the tests to the program as its start does: PegaServidorUdl reads TALTATIX.UDL beside the
 ' executable (the SQL Server stand-in that stubs/start.sh starts), and the program's dialogs are
 ' answered as an operator would: message boxes and FrmVisualizaJson are read and closed, FrmSenha
-' gets Senha typed, FrmExibePedido is accepted or rejected.
+' gets Senha typed, FrmExibePedido is accepted or rejected, an open-file dialog gets Arquivo, an
+' InputBox gets Resposta.
 Public Class Programa
 
     Public Shared ReadOnly Mensagens As New List(Of String)
     Public Shared Senha As String = ""
     Public Shared AceitarPedido As Boolean = True
+    Public Shared Arquivo As String = ""
+    Public Shared Resposta As String = ""
     Private Shared Vigia As Timer
 
     Shared Sub New()
@@ -52,6 +55,16 @@ Public Class Programa
                                   End Sub)
                 ElseIf TypeOf F Is FrmExibePedido Then
                     F.BeginInvoke(Sub() F.DialogResult = If(AceitarPedido, DialogResult.OK, DialogResult.Cancel))
+                ElseIf F.GetType.Name = "DialogForm" AndAlso F.AcceptButton IsNot Nothing Then
+                    F.BeginInvoke(Sub()
+                                      F.Controls.OfType(Of ComboBox).First(Function(C) C.DropDownStyle = ComboBoxStyle.DropDown).Text = Arquivo
+                                      CType(F.AcceptButton, Button).PerformClick()
+                                  End Sub)
+                ElseIf F.GetType Is GetType(Form) AndAlso F.AcceptButton IsNot Nothing Then
+                    F.BeginInvoke(Sub()
+                                      F.Controls.OfType(Of TextBox).First.Text = Resposta
+                                      F.DialogResult = DialogResult.OK
+                                  End Sub)
                 End If
             Next
         Catch
