@@ -208,7 +208,7 @@ Public Class IFood
         Try
             ' Set DateFormat DMY makes date text in this batch read as day/month/year; the dates
             ' here travel as typed DateTime parameters.
-            mCmd.CommandText = "Set DateFormat DMY Insert Into IFood(DataLeitura,Arquivo,Situacao,DataEfetivacao,Motivo,PastaLeitura,NumEntrega,IdEntrega,App,IdDelivery,IdPedidoIFood,code,TipoLcto,JSon,Integrada) Values (@DataLeitura,@Arquivo,@Situacao,@DataEfetivacao,@Motivo,@PastaLeitura,@NumEntrega,@IdEntrega,@AppDelivery,@IdDelivery,@IdPedidoIFood,@Code,@TipoLcto,@JSon,'S')"
+            mCmd.CommandText = "Set DateFormat DMY Insert Into IFood(DataLeitura,Arquivo,Situacao,DataEfetivacao,Motivo,PastaLeitura,NumEntrega,IdEntrega,App,IdDelivery,IdPedidoIFood,code,NomeToken,TipoLcto,JSon,Integrada) Values (@DataLeitura,@Arquivo,@Situacao,@DataEfetivacao,@Motivo,@PastaLeitura,@NumEntrega,@IdEntrega,@AppDelivery,@IdDelivery,@IdPedidoIFood,@Code,@NomeToken,@TipoLcto,@JSon,'S')"
             mCmd.Connection = New SqlClient.SqlConnection(cnmySQL)
             mCmd.Connection.Open()
 

@@ -130,15 +130,12 @@ Public Class GoomerTests
         Principal.Dispose()
     End Sub
 
-    ' C10: "Enviar Pré-Conta" sends the table's bill with its items and service. The items' IndiceAgru
-    ' is made '' as a store's database has it (the stand-in's schema leaves the column NULL, which
-    ' the bill's query skips).
+    ' C10: "Enviar Pré-Conta" sends the table's bill with its items and service.
     <Fact>
     Public Sub PreBill_SendsTheTablesItems()
         Dim T = Plataformas.Novo
         Dim Principal = Prepara("S", Pedido(T, "table"))
         Principal.ProcuraPedidosPendentesGoomer("")
-        Programa.Executa("Update Termin1 Set IndiceAgru='' Where Mesa=@p0 And IndiceAgru Is Null", Mesa)
         Principal.ComboBox4.Text = "Goomer"
         Programa.Senha = Mesa.ToString
         Principal.Button18.PerformClick()
