@@ -392,7 +392,7 @@ Partial Public Class Form1
                                                             ifood.NumEntrega = 0
                                                             ifood.PastaLeitura = ""
                                                             ifood.Situacao = "C"
-                                                            ifood.IdEntrega = mCint(PedidoNumero, 0)
+                                                            ifood.IdEntrega = mCint(wabk.orderNumber, 0)
                                                             ifood.AppDelivery = "W"
                                                             ifood.CancelarIFood(ifood)
 

@@ -273,23 +273,23 @@ ProcessaStatus:
                                 request.AddHeader("Authorization", "Bearer " & XTokenIFoodMerchant.accessToken)
                                 request.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                                 If QT = 1 Then
-                                    request.AddParameter("undefined", "x-polling-merchants=" & VIdLoja1IFoodMerchant & "&undefined=", ParameterType.RequestBody)
+                                    request.AddHeader("x-polling-merchants", VIdLoja1IFoodMerchant)
                                     If VIdLoja1IFoodMerchant.Trim.Length > 0 Then
                                         merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja1IFoodMerchant})
                                     ElseIf VIdLoja2IFoodMerchant.Trim.Length > 0 Then
                                         merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja2IFoodMerchant})
                                     End If
                                 ElseIf QT = 2 Then
-                                    request.AddParameter("undefined", "x-polling-merchants=" & VIdLoja1IFoodMerchant & "," & VIdLoja2IFoodMerchant & "&undefined=", ParameterType.RequestBody)
+                                    request.AddHeader("x-polling-merchants", VIdLoja1IFoodMerchant & "," & VIdLoja2IFoodMerchant)
                                     merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja1IFoodMerchant})
                                     merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja2IFoodMerchant})
                                 ElseIf QT = 3 Then
-                                    request.AddParameter("undefined", "x-polling-merchants=" & VIdLoja1IFoodMerchant & "," & VIdLoja2IFoodMerchant & "," & VIdLoja3IFoodMerchant & "&undefined=", ParameterType.RequestBody)
+                                    request.AddHeader("x-polling-merchants", VIdLoja1IFoodMerchant & "," & VIdLoja2IFoodMerchant & "," & VIdLoja3IFoodMerchant)
                                     merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja1IFoodMerchant})
                                     merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja2IFoodMerchant})
                                     merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja3IFoodMerchant})
                                 ElseIf QT = 4 Then
-                                    request.AddParameter("undefined", "x-polling-merchants=" & VIdLoja1IFoodMerchant & "," & VIdLoja2IFoodMerchant & "," & VIdLoja3IFoodMerchant & "," & VIdLoja4IFoodMerchant & "&undefined=", ParameterType.RequestBody)
+                                    request.AddHeader("x-polling-merchants", VIdLoja1IFoodMerchant & "," & VIdLoja2IFoodMerchant & "," & VIdLoja3IFoodMerchant & "," & VIdLoja4IFoodMerchant)
                                     merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja1IFoodMerchant})
                                     merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja2IFoodMerchant})
                                     merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja3IFoodMerchant})
@@ -1008,7 +1008,7 @@ ProcessaStatus:
                                                     xIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
                                                     xIFood.Situacao = "C"
                                                     xIFood.AppDelivery = "H"
-                                                    xIFood.IdDelivery = mCstr(r.id.Trim)
+                                                    xIFood.IdDelivery = mCstr(r.orderId.Trim)
                                                     If xIFood.AtualizarIFood(xIFood) Then
                                                         InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Orders v1.0-" & MerchantsId, 3, "Cancelada", "", mCstr(r.orderId).Trim, "Status", "", "OK", "", "", "", "", "", "", "", "", "", "")
                                                     End If
@@ -1159,7 +1159,7 @@ ProcessaStatus:
                                                                     xIFooodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
                                                                     xIFooodMerchant.Situacao = "C"
                                                                     xIFooodMerchant.AppDelivery = "H"
-                                                                    xIFooodMerchant.IdDelivery = mCstr(r.id.Trim)
+                                                                    xIFooodMerchant.IdDelivery = mCstr(r.orderId.Trim)
                                                                     If xIFooodMerchant.AtualizarIFood(xIFooodMerchant) Then
                                                                         InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Orders v1.0-" & MerchantsId, 3, "Cancelada Consumidor", "", mCstr(r.orderId).Trim, "Status", "", "OK", "", "", "", "", "", "", "", "", "", "")
                                                                     End If

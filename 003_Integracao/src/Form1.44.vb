@@ -139,7 +139,7 @@ Partial Public Class Form1
                                     .NumEntrega = XEntrega.NUMERO
                                     .PastaLeitura = ""
                                     .Situacao = "L"
-                                    .IdEntrega = mCint(IdEntrega, 0)
+                                    .IdEntrega = mCint(XEntrega.IDENTREGA, 0)
                                     ' This branch writes "H" and the Delivery Much branch writes
                                     ' "M", so stored records can be told apart by platform.
                                     .AppDelivery = "H"

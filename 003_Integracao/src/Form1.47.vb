@@ -366,11 +366,12 @@ Partial Public Class Form1
                                     ' Only interruptions whose start..end window covers today are
                                     ' deleted. Entries outside that window are left untouched and
                                     ' produce no message.
-                                    If mCdate(Item.start) <= Now.ToShortDateString And mCdate(Item.end) >= Now.ToShortDateString Then
+                                    If CDate(mCdate(Item.start)) <= Now.ToShortDateString And CDate(mCdate(Item.end)) >= Now.ToShortDateString Then
 
                                         'DELETANDO INTERRUPÇÃO
                                         Dim client1 As RestClient = New RestClient("https://merchant-api.ifood.com.br/merchant/v1.0/merchants/" & ComboBox5.Text & "/interruptions/" & Item.id.Trim)
                                         Dim request1 As RestRequest = New RestRequest(Method.DELETE)
+                                        request1.AddHeader("Authorization", "Bearer " & XTokenIFoodMerchant.accessToken)
 
                                         Dim response1 As IRestResponse = client1.Execute(request1)
 

@@ -251,10 +251,9 @@ Public Class IFood
     Private Function Polling(r As Req) As Resp
         Dim a = AppOf(r)
         If a Is Nothing Then Return Resp.Err(401, "invalid token")
-        ' iFood reads the merchants from the x-polling-merchants header; the program sends them as a
-        ' form body, which is read too. Without either, every merchant of the app is polled.
+        ' iFood reads the merchants from the x-polling-merchants header; without it, every merchant
+        ' of the app is polled.
         Dim wanted = r.Headers.GetValueOrDefault("x-polling-merchants")
-        If String.IsNullOrEmpty(wanted) Then wanted = r.Form().GetValueOrDefault("x-polling-merchants")
         Dim ids = If(String.IsNullOrEmpty(wanted), a.Merchants.Select(Function(m) Str(m, "id")).ToList(), wanted.Split(","c).Select(Function(x) x.Trim()).ToList())
         If ids.Any(Function(id) Not Reaches(a, id)) Then Return Resp.Err(403, "merchant not reachable with this token")
         Dim list As New JsonArray

@@ -5,7 +5,8 @@
 '
 ' An account's orders are listed by orders/pending while they hold a change the integrator has not
 ' taken: a new order until a status call with isProcessed=true, and again after a change made on
-' the platform's side. A cancelled order (7) takes no other status. Stand-in paths on this host:
+' the platform's side; a cancellation is listed once, as the integrator posts no status for it. A
+' cancelled order (7) takes no other status. Stand-in paths on this host:
 '   POST /_stub/credentials {"username","password"}  registers (or replaces) an account; other
 '        usernames and passwords are refused.
 '   POST /_stub/orders[?account=username]  an order, or a list, as orders/pending returns it (the
@@ -86,6 +87,7 @@ Public Class Wabiz
         Dim list As New JsonArray
         For Each o In S.Orders.Where(Function(x) x.Account = account AndAlso x.Pending)
             list.Add(o.Json.DeepClone())
+            If Str(o.Json, "status") = "7" Then o.Pending = False
         Next
         Return Resp.Json(200, list)
     End Function

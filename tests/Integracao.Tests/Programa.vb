@@ -11,6 +11,9 @@ Public Class Programa
     Public Shared ReadOnly Mensagens As New List(Of String)
     Public Shared Senha As String = ""
     Public Shared AceitarPedido As Boolean = True
+    ' A test's own answer to other forms (InputBox, FileDialog, FrmNegociacao...): called on the
+    ' watcher's thread for every visible form; True when it answered that form.
+    Public Shared Atende As Func(Of Form, Boolean)
     Private Shared Vigia As Timer
 
     Shared Sub New()
@@ -29,6 +32,7 @@ Public Class Programa
         Try
             For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
                 If Not F.IsHandleCreated Or Not F.Visible Then Continue For
+                If Atende IsNot Nothing AndAlso Atende(F) Then Continue For
                 If F.GetType.Name = "MessageBoxForm" Then
                     Dim Texto = CStr(F.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F))
                     F.BeginInvoke(Sub()

@@ -1079,7 +1079,7 @@ Namespace IFoodMerchantAPI
                             ' The globals are updated only after the token has been stored in
                             ' Config.
                             If TmpFuncoes.GravaCodigoAutorizacao(XTokenIFoodMerchant.refreshToken, XTokenIFoodMerchant.accessToken, XTokenIFoodMerchant.DataExpiracao) = True Then
-                                VCodigoAutorizacaoIFoodMerchant = XFrmSenha
+                                VCodigoAutorizacaoIFoodMerchant = mmUserCode.userCode
                                 VAuthorizationCodeVerifierIFoodMerchant = mmUserCode.authorizationCodeVerifier
                                 VRefreshTokenIFoodMerchant = XTokenIFoodMerchant.refreshToken
                                 InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "oauth - " & StatusRetornoCodi, 2, "Eventos", "", "", "Status", "", response.StatusCode.ToString(), "", "", "", "", "", "", "", "", "", "")
