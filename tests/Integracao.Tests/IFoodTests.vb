@@ -49,7 +49,7 @@ Public Class IFoodTests
     End Function
 
     Private Function Chamou(Caminho As String) As Boolean
-        Return Chamadas(Host, Caminho).Any(Function(C) C.Contains(" 20"))
+        Return Chamadas(Host, Caminho).Any(Function(C) C.Split(" "c)(2).StartsWith("20"))
     End Function
 
     Private Function NaoLidos(Id As String, Optional Codigo As String = "") As Integer
@@ -240,7 +240,7 @@ Public Class IFoodTests
         Assert.True(Programa.Viu("Operação Efetuada Com Sucesso"))
         Assert.Equal(Codigo, Programa.Valor("Select CodigoAutorizacaoIFoodMerchant From Config"))
         Assert.Equal(Frm.XTokenIFoodMerchant.accessToken, Programa.Valor("Select AccessTokenIFoodMerchant From Config"))
-        Assert.True(Chamou("/oauth/userCode"))
+        Assert.Contains(Chamadas(Host, "/oauth/userCode"), Function(C) C.EndsWith("clientId=" & App & "&undefined="))
     End Sub
 
     ' C2: "Cancelar" asks the permission password and a reason, then requests the cancellation.
