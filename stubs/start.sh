@@ -9,8 +9,8 @@ if ! listening 1433; then
   dotnet build stubs/sqlserver -nologo -v q >/dev/null || exit 1
   nohup dotnet stubs/sqlserver/bin/Debug/net10.0/SqlServerStandIn.dll > "$log/sqlserver-standin.log" 2>&1 &
 fi
+bash stubs/setup.sh >/dev/null || exit 1
 if ! listening 443; then
-  bash stubs/setup.sh >/dev/null || exit 1
   dotnet build stubs/platforms -nologo -v q >/dev/null || exit 1
   nohup dotnet stubs/platforms/bin/Debug/net10.0/PlatformStandIns.dll > "$log/platforms-standin.log" 2>&1 &
 fi

@@ -3,7 +3,7 @@
 Public Class LoginTests
 
     Private Function Login(Codigo As String, Senha As String, Optional Marcar As Func(Of FrmLogin, CheckBox) = Nothing) As Form1
-        Programa.Inicia()
+        Programa.ConfigDoInicio()
         Dim Frm As New FrmLogin
         Frm.Show()
         Programa.Espera(300)

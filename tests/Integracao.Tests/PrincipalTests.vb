@@ -5,8 +5,7 @@ Imports System.Reflection
 Public Class PrincipalTests
 
     Private Shared Function Abre() As Form1
-        Programa.Inicia()
-        PegaPastasConfig()
+        Programa.ConfigDoInicio()
         Operador = "1" : VCodLoja = 2300 : FonteDeIntegracao = Space(26) : IntegrarPedidos = False
         Dim F As New Form1
         F.DataNeemo.Text = Now.ToShortDateString : F.HoraNeemo.Text = "00:00:00"
@@ -31,7 +30,7 @@ Public Class PrincipalTests
 
     <Fact>
     Public Sub StartWithoutImporting_NeedsTheDailyPassword()
-        Programa.Inicia()
+        Programa.ConfigDoInicio()
         Dim Frm As New FrmLogin
         Frm.Show()
         Programa.Espera(300)

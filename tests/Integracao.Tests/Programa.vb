@@ -16,10 +16,25 @@ Public Class Programa
     Public Shared AceitarPedido As Boolean = True
     Public Shared Arquivo As String = ""
     Public Shared Resposta As String = ""
+    ' A test's own answer to other forms (InputBox, FileDialog, FrmNegociacao...): called on the
+    ' watcher's thread for every visible form; True when it answered that form.
+    Public Shared Atende As Func(Of Form, Boolean)
+    ' Config columns a test wrote; ConfigDoInicio gives them back the value they had when the tests began.
+    Public Shared ReadOnly ConfigAlterada As New List(Of String)
+    Private Shared ReadOnly ConfigInicial As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
     Private Shared Vigia As Timer
 
     Shared Sub New()
         PegaServidorUdl()
+        Using Cn As New SqlConnection(cnmySQL), Cmd As New SqlCommand("Select * From Config", Cn)
+            Cn.Open()
+            Using R = Cmd.ExecuteReader
+                R.Read()
+                For I = 0 To R.FieldCount - 1
+                    ConfigInicial(R.GetName(I)) = R.GetValue(I)
+                Next
+            End Using
+        End Using
         Vigia = New Timer(AddressOf Responde, Nothing, 200, 200)
     End Sub
 
@@ -29,12 +44,24 @@ Public Class Programa
             Mensagens.Clear()
             Senhas.Clear()
         End SyncLock
+        Senha = "" : AceitarPedido = True : Arquivo = "" : Resposta = ""
+    End Sub
+
+    ' Before a log in: the platform settings other tests wrote would tick their platforms.
+    Public Shared Sub ConfigDoInicio()
+        Inicia()
+        For Each Coluna In ConfigAlterada.Distinct.ToList
+            Executa("Update Config Set " & Coluna & "=@p0", ConfigInicial(Coluna))
+        Next
+        ConfigAlterada.Clear()
+        PegaPastasConfig()
     End Sub
 
     Private Shared Sub Responde(Estado As Object)
         Try
             For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
                 If Not F.IsHandleCreated Or Not F.Visible Then Continue For
+                If Atende IsNot Nothing AndAlso Atende(F) Then Continue For
                 If F.GetType.Name = "MessageBoxForm" Then
                     Dim Texto = CStr(F.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F))
                     F.BeginInvoke(Sub()

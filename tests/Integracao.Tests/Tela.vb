@@ -7,7 +7,7 @@ Public Class Tela
     Public Shared Function Principal() As Form1
         Dim Aberta = Application.OpenForms.OfType(Of Form1).LastOrDefault
         If Aberta IsNot Nothing Then Return Aberta
-        Programa.Inicia()
+        Programa.ConfigDoInicio()
         Dim Login As New FrmLogin
         Login.Show()
         Programa.Espera(300)
