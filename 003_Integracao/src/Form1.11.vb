@@ -309,12 +309,12 @@ Partial Public Class Form1
                                                 End If
                                             Else
                                                 ' A rejected order gets a grid row and an "R" record
-                                                ' with AppDelivery "M". CancelarEntrega then works
+                                                ' with AppDelivery "R". CancelarEntrega then works
                                                 ' on the current row, so the new row must be made
                                                 ' current before it is called.
                                                 DataGridView1.Rows.Add(False, "UaiRango",
                                                "Rejeitada", XInsereEntrega,
-                                               "OK", " ", " ",
+                                               "OK", "Token", " ",
                                                "OK", LSeq, Now.ToShortDateString & " " & Now.ToShortTimeString,
                                                XPedido.cod_pedido.Trim, " ", XPedido.cod_pedido, False, " ")
                                                 DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
@@ -322,7 +322,7 @@ Partial Public Class Form1
                                                 'Grava Dados de Integração
                                                 Dim XiFood As New IFood
                                                 XiFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString : XiFood.Motivo = "" : XiFood.NumEntrega = LSeq : XiFood.PastaLeitura = ""
-                                                XiFood.Situacao = "R" : XiFood.IdEntrega = mCint(XInsereEntrega, 0) : XiFood.AppDelivery = "M" : XiFood.IdDelivery = XPedido.cod_pedido.Trim : XiFood.TipoLcto = " " : XiFood.InsereIFood(XiFood)
+                                                XiFood.Situacao = "R" : XiFood.IdEntrega = mCint(XInsereEntrega, 0) : XiFood.AppDelivery = "R" : XiFood.IdDelivery = XPedido.cod_pedido.Trim : XiFood.TipoLcto = " " : XiFood.InsereIFood(XiFood)
                                                 ' The row index passed here is the rejection row
                                                 ' just selected above.
                                                 CancelarEntrega(DataGridView1.CurrentRow.Index, "Cancelado Pelo Operador Com Senha", "UaiRango", False, False, "")
@@ -503,7 +503,7 @@ Partial Public Class Form1
                                             Else
                                                 DataGridView1.Rows.Add(False, "UaiRango",
                                                         "Rejeitada", XInsereEntrega,
-                                                        "OK", " ", " ",
+                                                        "OK", "Token1", " ",
                                                         "OK", LSeq, Now.ToShortDateString & " " & Now.ToShortTimeString,
                                                         XPedido.cod_pedido.Trim, " ", XPedido.cod_pedido, False, " ")
                                                 DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
@@ -511,7 +511,7 @@ Partial Public Class Form1
                                                 'Grava Dados de Integração
                                                 Dim XiFood As New IFood
                                                 XiFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString : XiFood.Motivo = "" : XiFood.NumEntrega = LSeq : XiFood.PastaLeitura = ""
-                                                XiFood.Situacao = "R" : XiFood.IdEntrega = mCint(XInsereEntrega, 0) : XiFood.AppDelivery = "M" : XiFood.IdDelivery = XPedido.cod_pedido.Trim : XiFood.TipoLcto = " " : XiFood.InsereIFood(XiFood)
+                                                XiFood.Situacao = "R" : XiFood.IdEntrega = mCint(XInsereEntrega, 0) : XiFood.AppDelivery = "R" : XiFood.IdDelivery = XPedido.cod_pedido.Trim : XiFood.TipoLcto = " " : XiFood.InsereIFood(XiFood)
                                                 CancelarEntrega(DataGridView1.CurrentRow.Index, "Cancelado Pelo Operador Com Senha", "UaiRango", False, False, "")
                                             End If
                                         End If

@@ -61,8 +61,8 @@ Partial Public Class Form1
                     Next
                 End If
             Else
-                ' This is reset to False on every call, so each call starts with the OPENED /
-                ' WAITING_COMPANY query.
+                ' This is reset to False on every call. It only decides whether the order list just
+                ' fetched is saved to a file.
                 Dim TesteSemAprovarPedidos = False
                 ' All four credentials are required. If any of them is empty, no request is made
                 ' and only a log row is added.
@@ -139,12 +139,13 @@ Partial Public Class Form1
                                     End If
                                 End If
                                 If VLojaDeliveryMuchAberta = True Then
-                                    ' This loop runs exactly once.
-                                    For x = 1 To 1
+                                    ' The first pass asks for OPENED / WAITING_COMPANY orders, the second
+                                    ' for CANCELED ones.
+                                    For x = 1 To 2
                                         Dim rs = New RestClient("https://api.deliverymuch.com.br/orders")
                                         Dim rq = New RestRequest(Method.GET)
                                         rq.AddHeader("Authorization", "Bearer " & DeliveryMuchToken.access_token)
-                                        If TesteSemAprovarPedidos = False Then
+                                        If x = 1 Then
                                             rq.AddParameter("status", "OPENED")
                                             rq.AddParameter("stage", "WAITING_COMPANY")
                                         Else
@@ -375,9 +376,7 @@ Partial Public Class Form1
                                                                             ValiCancelar.DataEfetivacao = Now().ToShortDateString & " " & Now().ToShortTimeString
                                                                             ValiCancelar.Motivo = "Cancelado Pela Plataforma"
                                                                             ValiCancelar.Situacao = "C"
-                                                                            ' The cancelled record is saved with AppDelivery "R"
-                                                                            ' instead of "M".
-                                                                            ValiCancelar.AppDelivery = "R"
+                                                                            ValiCancelar.AppDelivery = "M"
                                                                             ValiCancelar.CancelarIFood(ValiCancelar)
                                                                             DataGridView1.Rows.Add(False, "Delivery Much", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", xEntrega.NUMERO, Now().ToShortDateString & " " & Now().ToShortTimeString, pd.id.Trim, " ", pd.code, False, " ")
                                                                             DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red

@@ -28,9 +28,9 @@ Partial Public Class Form1
     ''' DataGridRequisicao instead of being thrown.
     ''' </summary>
     Public Function ProcuraPedidosPendentesUberEats(PegarPedidosCriados As Boolean, PegarPedidosCancelados As Boolean, Optional ArqJson As String = "")
-        ' Static keeps this counter across calls. With both store ids set, calls alternate: store
-        ' 1 runs and sets it to 2, the next call runs store 2 and sets it back to 1. With only the
-        ' first store set, it stays 1.
+        ' Static keeps this counter across calls. With both store ids set, a call for cancelled
+        ' orders moves it to the other store, so each store gets a created-orders call and a
+        ' cancelled-orders call in turn. With only the first store set, it stays 1.
         Static var_conta As Integer = 1
         Dim token_url As String = ""
         Dim token_url2 As String
@@ -39,13 +39,13 @@ Partial Public Class Form1
             Dim Funcoes As UberEats.Funcoes = New UberEats.Funcoes
             If Module1.Vid_loja_UberEats.Length > 0 And var_conta = 1 Then
                 mCodLoja = Module1.Vid_loja_UberEats
-                If Module1.Vid_loja_UberEats2.Length > 0 Then
+                If Module1.Vid_loja_UberEats2.Length > 0 And PegarPedidosCancelados Then
                     var_conta = 2
                 End If
 
             ElseIf Module1.Vid_loja_UberEats2.Length > 0 And var_conta = 2 Then
                 mCodLoja = Module1.Vid_loja_UberEats2
-                If Module1.Vid_loja_UberEats.Length > 0 Then
+                If Module1.Vid_loja_UberEats.Length > 0 And PegarPedidosCancelados Then
                     var_conta = 1
                 End If
             End If
@@ -75,7 +75,7 @@ Partial Public Class Form1
                         Dim IdEntrega As Long = 0
 
                         ' Success is judged by id, not by the returned IdEntrega.
-                        IdEntrega = mEntrega.InsereEntrega(mEntrega, id, mMovEntra, True, False, False, False, False, Nothing, True, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False)
+                        IdEntrega = mEntrega.InsereEntrega(mEntrega, id, mMovEntra, True, False, False, False, False, Nothing, False, False, False, True, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False)
                         If id > 0 Then
                             DataGridView1.Rows.Add(New Object() {False, "UberEats", "Integrada", IdEntrega, "OK",
                                                                   " ", " ", "OK", id, Date.Now.ToShortDateString & " " & Date.Now.ToShortTimeString, Order.id,

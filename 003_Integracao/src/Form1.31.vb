@@ -284,9 +284,9 @@ Partial Public Class Form1
                                                     xMovEntra.id_entrega = IdGeradoEntrega
                                                 Next
                                                 If ByFood = True Then
-                                                    DataGridView1.Rows.Add(False, "ByFood", "Integrada", IdGeradoEntrega, "OK", " ", " ", "OK", NumGeradoEntrega, Now.ToShortDateString & " " & Now.ToShortTimeString, pByFood.id.Trim, " ", pByFood.reference, IIf(XEntrega.RETIRARBALCAO = "S", True, False), "E", ArqJson)
+                                                    DataGridView1.Rows.Add(False, "ByFood", "Integrada", IdGeradoEntrega, "OK", " ", " ", "OK", NumGeradoEntrega, Now.ToShortDateString & " " & Now.ToShortTimeString, pByFood.reference.Trim, " ", pByFood.id, IIf(XEntrega.RETIRARBALCAO = "S", True, False), "E", ArqJson)
                                                 ElseIf PedeAgora = True Then
-                                                    DataGridView1.Rows.Add(False, "PedeAgora", "Integrada", IdGeradoEntrega, "OK", " ", " ", "OK", NumGeradoEntrega, Now.ToShortDateString & " " & Now.ToShortTimeString, pByFood.id.Trim, " ", pByFood.reference, IIf(XEntrega.RETIRARBALCAO = "S", True, False), "E", ArqJson)
+                                                    DataGridView1.Rows.Add(False, "PedeAgora", "Integrada", IdGeradoEntrega, "OK", " ", " ", "OK", NumGeradoEntrega, Now.ToShortDateString & " " & Now.ToShortTimeString, pByFood.reference.Trim, " ", pByFood.id, IIf(XEntrega.RETIRARBALCAO = "S", True, False), "E", ArqJson)
                                                 End If
 
                                                 DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)

@@ -277,7 +277,7 @@ Partial Public Class Form1
                                 request2.AddHeader("Authorization", "Bearer " & access_token_uber_eats)
                                 request2.AddHeader("content-type", "application/json")
                                 ' The reason sent is XMotivo prefixed with "Pedido Rejeitado - ".
-                                request2.AddBody(New With {.reason = "Pedido Rejeitado - " & XMotivo})
+                                request2.AddJsonBody(New With {.reason = "Pedido Rejeitado - " & XMotivo})
                                 Dim ResultadoRegistro As IRestResponse = client2.Execute(request2)
                                 If ResultadoRegistro.StatusCode >= 200 And ResultadoRegistro.StatusCode <= 205 Then
                                     If AtualizarRegIFood Then
@@ -513,7 +513,7 @@ Partial Public Class Form1
                             If CancelarRegEntrega Then
                                 Dim IdPedido As Long = mCint(DataGridView1.Rows(Indice).Cells(8).Value.ToString().Trim(), 0)
                                 Dim Fr As New Entrega
-                                Fr.CancelaEntrega("", "", IdPedido, 0, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False, False, False)
+                                Fr.CancelaEntrega("", "", IdPedido, 0, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False)
                             End If
                             MRetorno = True
                         End If

@@ -247,7 +247,7 @@ Partial Public Class Form1
                                                                     .NumEntrega = Xentrega.NUMERO
                                                                     .PastaLeitura = ""
                                                                     .Situacao = "L"
-                                                                    .IdEntrega = mCint(IdEntrega, 0)
+                                                                    .IdEntrega = mCint(DataGridView1.Rows(XCont2).Cells(3).Value, 0)
                                                                     .AppDelivery = "M"
                                                                     .IdDelivery = Xentrega.IDENTREGA
                                                                 End With

@@ -5,12 +5,13 @@ Imports System.Threading
 ' Joins the tests to the program as its start does: PegaServidorUdl reads TALTATIX.UDL beside the
 ' executable (the SQL Server stand-in that stubs/start.sh starts), and the program's dialogs are
 ' answered as an operator would: message boxes are read and closed, FrmSenha gets Senha typed,
-' FrmExibePedido is accepted or rejected.
+' FrmExibePedido is accepted or rejected, an InputBox gets Digitado typed.
 Public Class Programa
 
     Public Shared ReadOnly Mensagens As New List(Of String)
     Public Shared Senha As String = ""
     Public Shared AceitarPedido As Boolean = True
+    Public Shared Digitado As String = ""
     Private Shared Vigia As Timer
 
     Shared Sub New()
@@ -45,6 +46,11 @@ Public Class Programa
                                   End Sub)
                 ElseIf TypeOf F Is FrmExibePedido Then
                     F.BeginInvoke(Sub() F.DialogResult = If(AceitarPedido, DialogResult.OK, DialogResult.Cancel))
+                ElseIf F.GetType Is GetType(Form) AndAlso F.AcceptButton IsNot Nothing AndAlso F.Controls.OfType(Of TextBox).Count = 1 Then
+                    F.BeginInvoke(Sub()
+                                      F.Controls.OfType(Of TextBox).First.Text = Digitado
+                                      F.AcceptButton.PerformClick()
+                                  End Sub)
                 End If
             Next
         Catch

@@ -1,0 +1,73 @@
+Imports System.Net
+Imports Newtonsoft.Json
+Imports Newtonsoft.Json.Linq
+
+' The platform stand-ins (stubs/platforms) seen from the tests, and the main window opened as
+' FrmLogin opens it once the licence check has passed: the platform's letter in FonteDeIntegracao,
+' the operator, the store and the Config values PegaPastasConfig reads.
+Public Class ApiPlataforma
+
+    ' A call to a stand-in; the body may be written with single quotes ('a':'b').
+    Public Shared Function Envia(Metodo As String, Url As String, Optional Corpo As String = "") As JToken
+        Using W As New WebClient
+            W.Encoding = Text.Encoding.UTF8
+            W.Headers(HttpRequestHeader.ContentType) = "application/json"
+            If Corpo.Length > 0 Then Corpo = JToken.Parse(Corpo).ToString(Formatting.None)
+            Dim Texto = If(Metodo = "GET", W.DownloadString(Url), W.UploadString(Url, Metodo, Corpo))
+            Return If(Texto.Length = 0, Nothing, JToken.Parse(Texto))
+        End Using
+    End Function
+
+    ' The calls the program made on the host whose method and path hold the given texts.
+    Public Shared Function Chamadas(Host As String, Metodo As String, Trecho As String) As List(Of JToken)
+        Return Envia("GET", "https://" & Host & "/_stub/calls?path=" & Uri.EscapeDataString(Trecho)).Where(Function(C) C("method").ToString = Metodo).ToList
+    End Function
+
+    ' Config columns (name, value, ...) written, then read back into the globals by PegaPastasConfig.
+    Public Shared Sub Configura(ParamArray Colunas() As Object)
+        For I = 0 To Colunas.Length - 1 Step 2
+            Programa.Executa("Update Config Set " & Colunas(I) & "=@p0", Colunas(I + 1))
+        Next
+        PegaPastasConfig()
+    End Sub
+
+    ' Form1 with only the platform at Posicao (1-26) ticked, its timer left off.
+    Public Shared Function Principal(Posicao As Integer, Letra As String) As Form1
+        Programa.Inicia()
+        For Each F In Application.OpenForms.OfType(Of Form1).ToList : F.Dispose() : Next
+        FonteDeIntegracao = Space(Posicao - 1) & Letra & Space(26 - Posicao)
+        Operador = "1" : NomeOperador = "Operador" : VCodLoja = 2300
+        IntegrarPedidos = False
+        Dim Frm As New Form1
+        Frm.Show()
+        Programa.Espera(200)
+        Return Frm
+    End Function
+
+    ' Ticks the grid row of the order with this platform id (cell 10) and status text.
+    Public Shared Function Marca(Frm As Form1, IdApi As String, Situacao As String) As DataGridViewRow
+        For Each R As DataGridViewRow In Frm.DataGridView1.Rows
+            R.Cells(0).Value = CStr(R.Cells(10).Value) = IdApi AndAlso CStr(R.Cells(2).Value) = Situacao
+        Next
+        Return Frm.DataGridView1.Rows.Cast(Of DataGridViewRow).Last(Function(R) CBool(R.Cells(0).Value))
+    End Function
+
+    ' A button of the main window pressed; the timer its handler turns back on is turned off again.
+    Public Shared Sub Pressiona(Frm As Form1, Botao As Button)
+        Botao.PerformClick()
+        Programa.Espera(200)
+        Frm.Timer1.Enabled = False
+    End Sub
+
+    ' An order saved in the platform's folder as the program saves it on Windows (lines ending in
+    ' CRLF), read back as Button9 (C8) reads the chosen file.
+    Public Shared Function Arquivo(Pasta As String, Nome As String, Texto As String) As String
+        Dim Caminho = IO.Path.Combine(Application.StartupPath, Pasta, Nome)
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Caminho))
+        IO.File.WriteAllText(Caminho, Texto & vbCrLf)
+        Using Leitura As New IO.StreamReader(Caminho)
+            Return Leitura.ReadToEnd
+        End Using
+    End Function
+
+End Class

@@ -1,0 +1,144 @@
+' B11 Delivery Much (password-grant JWT, company read from it, store online), C2, C3, C6, C7, C8
+' and A4 behind the licence check, on the stand-in stubs/platforms/DeliveryMuch.vb.
+<Collection("Programa")>
+Public Class DeliveryMuchTests
+
+    Private Const Api = "https://api.deliverymuch.com.br"
+    Private Const Host = "api.deliverymuch.com.br"
+
+    Private Function Pedido(Produto As String) As String
+        Return "{'consumer':{'id':'DMC1','name':'Davi Reis','phone':'11955554444'},'delivery_form':{'method':'DELIVERY','address':{'street':'Rua C','number':'30','district':'Vila'," &
+            "'city':'Sao Paulo','state_acronym':'SP','postal_code':'01000-000'}},'payment':{'subtotal':65.9,'delivery':6,'total':71.9,'change':0,'payment_form':{'method':'Dinheiro'}}," &
+            "'products':[{'id_erp':'2','name':'PIZZA MUSSARELA','description':'Grande','quantity':1,'total_price':49.9},{'id_erp':'','name':'" & Produto & "','description':'500 ml','quantity':2,'total_price':16}]}"
+    End Function
+
+    Private Function Poe(Optional Produto As String = "REFRIGERANTE LATA") As String
+        Return ApiPlataforma.Envia("POST", Api & "/_stub/orders?company=DM-CO1", Pedido(Produto))(0)("id").ToString
+    End Function
+
+    Private Function Abre(Optional Automatica As String = "S") As Form1
+        ApiPlataforma.Envia("POST", "https://auth.deliverymuch.com.br/_stub/credentials", "{'clientId':'DMID','clientSecret':'DMSEC','username':'loja@dm','password':'dm1','companies':['DM-CO1']}")
+        ApiPlataforma.Configura("DeliveryMuchClientID", "DMID", "DeliveryMuchClientSecret", "DMSEC", "DeliveryMuchUserName", "loja@dm", "DeliveryMuchPassword", "dm1",
+                                "AprovacaoAutomaticaIntegracaoIFoodAPI", Automatica)
+        ApiPlataforma.Envia("DELETE", Api & "/_stub/calls")
+        VLojaDeliveryMuchAberta = False
+        Return ApiPlataforma.Principal(11, "B")
+    End Function
+
+    ' The company read from the token is put online; an opened order's unknown product is inserted
+    ' into Produto, the order received, then accepted (by the operator or automatically) or
+    ' rejected and cancelled on the platform.
+    <Theory>
+    <InlineData("N", True)>
+    <InlineData("S", True)>
+    <InlineData("N", False)>
+    Public Sub OpenedOrderIsAcceptedOrRejected(Automatica As String, Aceitar As Boolean)
+        Dim Produto = "SUCO " & Now.Ticks Mod 1000000
+        Dim Frm = Abre(Automatica)
+        Dim Id = Poe(Produto)
+        Programa.AceitarPedido = Aceitar
+        Frm.ProcuraPedidosPendentesDeliveryMuch("")
+        Programa.AceitarPedido = True
+
+        Assert.Single(ApiPlataforma.Chamadas(Host, "PATCH", "/companies/DM-CO1/online"))
+        Assert.Single(ApiPlataforma.Chamadas(Host, "PATCH", "/orders/" & Id & If(Aceitar, "/accept", "/cancel")))
+        Assert.Equal(If(Aceitar, "T", "R"), Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='M'", Id))
+        Assert.Equal(8D, CDec(Programa.Valor("Select PVenda From Produto Where Nome=@p0", Produto)))
+        Frm.Dispose()
+    End Sub
+
+    ' The second pass of a poll reads CANCELED orders: one cancelled on the platform is cancelled
+    ' in the database.
+    <Fact>
+    Public Sub OrderCancelledOnThePlatformIsCancelledInTheDatabase()
+        Dim Frm = Abre()
+        Dim Id = Poe()
+        Frm.ProcuraPedidosPendentesDeliveryMuch("")
+        ApiPlataforma.Envia("POST", Api & "/_stub/orders/" & Id & "/cancel")
+        Frm.ProcuraPedidosPendentesDeliveryMuch("")
+
+        Assert.Equal("C", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='M'", Id))
+        Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='M'", "DM" & Id))
+        Frm.Dispose()
+    End Sub
+
+    ' C2 cancel and C3 dispatch with a courier: PATCH cancel / ready, then the database.
+    <Theory>
+    <InlineData("Cancelar")>
+    <InlineData("Expedir")>
+    Public Sub CancelAndDispatchButtonsCallThePlatform(Acao As String)
+        Dim Frm = Abre()
+        Dim Id = Poe()
+        Frm.ProcuraPedidosPendentesDeliveryMuch("")
+        Programa.Senha = "123" : Programa.Digitado = "Cliente desistiu do pedido"
+        Frm.ComboEntregador.SelectedIndex = 0
+        ApiPlataforma.Marca(Frm, Id, "Integrada")
+        ApiPlataforma.Pressiona(Frm, If(Acao = "Cancelar", Frm.Button6, Frm.Button7))
+
+        Assert.Single(ApiPlataforma.Chamadas(Host, "PATCH", "/orders/" & Id & If(Acao = "Cancelar", "/cancel", "/ready")))
+        Assert.Equal(If(Acao = "Cancelar", "C", "E"), Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='M'", Id))
+        Assert.Equal(If(Acao = "Cancelar", "C", "N"), Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='M'", "DM" & Id))
+        Frm.Dispose()
+    End Sub
+
+    ' C6: "Requisitar Logística" posts the delivery as an offline order of the open company and
+    ' records the request ('L').
+    <Fact>
+    Public Sub LogisticsRequestPostsAnOfflineOrder()
+        Dim Frm = Abre()
+        Dim Id = Poe()
+        Frm.ProcuraPedidosPendentesDeliveryMuch("")
+        Frm.TxTempoEntrega.Text = "40"
+        Dim Linha = ApiPlataforma.Marca(Frm, Id, "Integrada")
+        ApiPlataforma.Pressiona(Frm, Frm.Button10)
+
+        Dim IdEntrega = CLng(Linha.Cells(3).Value)
+        Assert.Contains("""estimated_time"":40", ApiPlataforma.Chamadas(Host, "POST", "/companies/DM-CO1/offline-orders").Last()("body").ToString)
+        Assert.Equal("L", Programa.Valor("Select Situacao From IFood Where IdEntrega=@p0 And App='M' And Situacao='L'", IdEntrega))
+        Assert.True(Programa.Viu("Operação Efetuada Com Sucesso"))
+        Frm.Dispose()
+    End Sub
+
+    ' C7: "Tempo Entrega" sends the delivery and pickup times to the company.
+    <Fact>
+    Public Sub DeliveryTimeButtonPatchesTheCompany()
+        Dim Frm = Abre()
+        Frm.ProcuraPedidosPendentesDeliveryMuch("")
+        Frm.ComboBox1.Text = "Delivery Much"
+        Frm.TxTempoEntrega.Text = "45" : Frm.TxTempoRetirada.Text = "20"
+        ApiPlataforma.Pressiona(Frm, Frm.Button12)
+
+        Assert.Equal("{""delivery_time"":45,""pickup_time"":20}", ApiPlataforma.Chamadas(Host, "PATCH", "/companies/DM-CO1").Last()("body").ToString)
+        Assert.True(Programa.Viu("Operação Efetuada Com Sucesso"))
+        Frm.Dispose()
+    End Sub
+
+    ' C8: a saved order list is imported as Delivery Much deliveries, with no platform call.
+    <Fact>
+    Public Sub SavedOrderFileIsImported()
+        Dim Id = CStr(Now.Ticks Mod 1000000000)
+        Dim Lista = Newtonsoft.Json.Linq.JObject.Parse("{'total':1,'docs':[" & Pedido("REFRIGERANTE LATA").Replace("{'consumer'", "{'id':'" & Id & "','code':'DMM" & Id & "','created_at':'2026-01-01T12:00:00Z','consumer'") & "]}")
+        Dim Frm = Abre()
+        Frm.ProcuraPedidosPendentesDeliveryMuch(ApiPlataforma.Arquivo("DeliveryMuch", "Ped" & Id & ".Json", Lista.ToString(Newtonsoft.Json.Formatting.None)))
+
+        Assert.Equal("S", Programa.Valor("Select IntegracaoManual From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='M'", "DMM" & Id))
+        Assert.Empty(ApiPlataforma.Chamadas(Host, "PATCH", Id))
+        Frm.Dispose()
+    End Sub
+
+    ' A4: "Sair" with the operator's password sets the open store offline before the exit.
+    <Fact>
+    Public Sub ExitSetsTheStoreOffline()
+        Dim Frm = Abre()
+        Frm.ProcuraPedidosPendentesDeliveryMuch("")
+        Assert.True(VLojaDeliveryMuchAberta)
+        Programa.Senha = "123"
+        Frm.Button2.PerformClick()
+        Programa.Espera(200)
+
+        Assert.False(VLojaDeliveryMuchAberta)
+        Assert.False(ApiPlataforma.Envia("GET", Api & "/_stub/state")("companies").Single(Function(C) C("id").ToString = "DM-CO1").Value(Of Boolean)("is_online"))
+        Assert.Single(ApiPlataforma.Chamadas(Host, "PATCH", "/companies/DM-CO1/offline"))
+    End Sub
+
+End Class

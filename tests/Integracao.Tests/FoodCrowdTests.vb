@@ -1,0 +1,53 @@
+' B8 FoodCrowd (the Valvonex files), behind the licence check as Timer1_Tick calls it: orders
+' from the stand-in (stubs/platforms/FoodCrowd.vb) read back from the database and its record.
+<Collection("Programa")>
+Public Class FoodCrowdTests
+
+    Private Const Host = "https://apimktprod.foodcrowd.com.br"
+
+    Private Function Pedido(Pagamento As String) As String
+        Return Newtonsoft.Json.Linq.JObject.Parse("{'OrderDate':'" & Now.ToString("dd/MM/yyyy HH:mm") & "','OrderEmail':'ana@exemplo.com','OrderTotalItens':'25,90','OrderTotal':'30,90','OrderTotalFrete':'5,00'," &
+            "'Customer':{'id':'FC" & Now.Ticks & "','name':'Ana Prado','adressStreet':'Rua A','addressNumber':'10','addressCity':'Sao Paulo','addressState':'SP','phonesPhoneDDD':'11','phonesPhoneNumber':'999990000'}," &
+            "'ItensDoPedido':[{'NomeProduto':'X-BURGUER','Preco_Unitario':'25.90','Quantidade':'1','sellerSKU':'1'}],'deliveryName':'Ana Prado','deliveryAddressStreet':'Rua A'," &
+            "'deliveryAddressNumber':'10','deliveryAddressCounty':'Centro','deliveryAddressCity':'Sao Paulo','deliveryPhoneDDD':'11','deliveryPhoneNumber':'999990000','paymentTypeId':'" & Pagamento & "','status':'001'}").ToString
+    End Function
+
+    Private Function Abre() As Form1
+        ApiPlataforma.Envia("POST", Host & "/_stub/credentials", "{'apiKey':'FCK1'}")
+        ApiPlataforma.Configura("ValvonexApiKey", "FCK1")
+        Return ApiPlataforma.Principal(8, "8")
+    End Function
+
+    ' An order with payment 22 is integrated (customer, Entrega, IFood 'T') and confirmed; one with
+    ' another payment is cancelled on the platform with its reason.
+    <Fact>
+    Public Sub OrderListIntegratesAndConfirmsOrCancelsTheIneligible()
+        Dim Ids = ApiPlataforma.Envia("POST", Host & "/_stub/orders", "[" & Pedido("22") & "," & Pedido("7") & "]").Select(Function(P) P("orderId").ToString).ToArray
+        Dim Frm = Abre()
+        Frm.ProcuraPedidosPendentesValvonex()
+
+        Dim Cliente = Programa.Valor("Select Cliente From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='O'", Ids(0))
+        Assert.Equal("Ana Prado", Programa.Valor("Select Nome From Clientes Where Codigo=@p0", Cliente))
+        Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='O'", Ids(0)))
+        Assert.Single(ApiPlataforma.Chamadas("apimktprod.foodcrowd.com.br", "PUT", "/order/confirm/" & Ids(0)))
+        Assert.Contains("Status Incorreto", ApiPlataforma.Chamadas("apimktprod.foodcrowd.com.br", "PUT", "/order/cancel/" & Ids(1)).Single()("body").ToString)
+        Assert.Null(Programa.Valor("Select IdEntrega From Entrega Where NumeroPedidoDelivery=@p0", Ids(1)))
+        Frm.Dispose()
+    End Sub
+
+    ' An integrated order cancelled on the platform (status 005) is cancelled in the database.
+    <Fact>
+    Public Sub OrderCancelledOnThePlatformIsCancelledInTheDatabase()
+        Dim Id = ApiPlataforma.Envia("POST", Host & "/_stub/orders", Pedido("22"))(0)("orderId").ToString
+        Dim Frm = Abre()
+        Frm.ProcuraPedidosPendentesValvonex()
+        ApiPlataforma.Envia("POST", Host & "/_stub/orders/" & Id & "/status", "{'status':'005'}")
+        Frm.ProcuraPedidosPendentesValvonex()
+
+        Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='O'", Id))
+        Assert.Equal("C", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='O'", Id))
+        Assert.Contains("""Cancelado""", ApiPlataforma.Chamadas("apimktprod.foodcrowd.com.br", "PUT", "/order/cancel/" & Id).Single()("body").ToString)
+        Frm.Dispose()
+    End Sub
+
+End Class

@@ -1,0 +1,82 @@
+' B9 Uber Eats behind the licence check, as Timer1_Tick calls it (created and cancelled orders in
+' turn, the two stores in turn), on the stand-ins stubs/platforms/UberEats.vb and GoogleMaps.vb.
+<Collection("Programa")>
+Public Class UberEatsTests
+
+    Private Const Api = "https://api.uber.com"
+
+    Private Function Abre(Automatica As String) As Form1
+        ApiPlataforma.Envia("POST", "https://login.uber.com/_stub/credentials", "{'clientId':'UEC1','clientSecret':'UES1','stores':['UE-LOJA1','UE-LOJA2']}")
+        ApiPlataforma.Envia("POST", "https://maps.googleapis.com/_stub/credentials", "{'key':'YOUR_GOOGLE_API_KEY'}")
+        ApiPlataforma.Envia("POST", "https://maps.googleapis.com/_stub/places", "{'place_id':'UE-PLACE1','address_components':[" &
+            "{'long_name':'123','short_name':'123','types':['street_number']},{'long_name':'Rua das Flores','short_name':'R. das Flores','types':['route']}," &
+            "{'long_name':'Jardins','short_name':'Jardins','types':['sublocality_level_1','sublocality']},{'long_name':'São Paulo','short_name':'São Paulo','types':['administrative_area_level_2']}," &
+            "{'long_name':'São Paulo','short_name':'SP','types':['administrative_area_level_1']},{'long_name':'01234-000','short_name':'01234-000','types':['postal_code']}]}")
+        ApiPlataforma.Configura("client_id_UberEats", "UEC1", "client_secret_UberEats", "UES1", "id_loja_UberEats", "UE-LOJA1", "id_loja_UberEats2", "UE-LOJA2",
+                                "AprovacaoAutomaticaIntegracaoIFoodAPI", Automatica)
+        Return ApiPlataforma.Principal(9, "9")
+    End Function
+
+    Private Const Pedido = "{'type':'DELIVERY_BY_RESTAURANT','external_reference_id':'EXT1','eater':{'first_name':'Bia','last_name':'Lima','phone':'11988887777','phone_code':'55'," &
+        "'delivery':{'location':{'type':'GOOGLE_PLACE','google_place_id':'UE-PLACE1','unit_number':'ap 5'},'notes':'portao azul'}},'Store':{'id':'UE-LOJA1','name':'Loja'}," &
+        "'cart':{'items':[{'id':'i1','title':'PIZZA MUSSARELA','external_data':'2','quantity':1,'price':{'unit_price':{'amount':4990,'currency_code':'BRL','formatted_amount':'R$49.90'}}}]}," &
+        "'payment':{'charges':{'total':{'amount':5590,'currency_code':'BRL','formatted_amount':'R$55.90'},'sub_total':{'amount':4990,'currency_code':'BRL','formatted_amount':'R$49.90'}," &
+        "'total_fee':{'amount':600,'currency_code':'BRL','formatted_amount':'R$6.00'}}}}"
+
+    Private Function Poe(Loja As String) As String
+        Return ApiPlataforma.Envia("POST", Api & "/_stub/orders?store=" & Loja, Pedido)(0)("id").ToString
+    End Function
+
+    ' STD-IMPORT: accepted by the operator or automatically, the order is inserted with the address
+    ' looked up by its place id and accepted on the platform; rejected, it is denied there.
+    <Theory>
+    <InlineData("N", True)>
+    <InlineData("S", True)>
+    <InlineData("N", False)>
+    Public Sub CreatedOrderIsAcceptedOrDenied(Automatica As String, Aceitar As Boolean)
+        Dim Frm = Abre(Automatica)
+        Dim Id = Poe("UE-LOJA1")
+        Programa.AceitarPedido = Aceitar
+        Frm.ProcuraPedidosPendentesUberEats(True, False, "")
+        Programa.AceitarPedido = True
+
+        Dim Chamada = If(Aceitar, "/accept_pos_order", "/deny_pos_order")
+        Assert.Single(ApiPlataforma.Chamadas("api.uber.com", "POST", Id & Chamada))
+        Assert.Equal(If(Aceitar, "T", "R"), Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='U'", Id))
+        Assert.Equal(If(Aceitar, "Rua das Flores -  123", Nothing), Programa.Valor("Select Endereco From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='U'", Id))
+        Frm.Dispose()
+    End Sub
+
+    ' Calls alternate created and cancelled orders and move on to the other store after each
+    ' cancelled-orders call: an order cancelled on the platform is cancelled in the database, and
+    ' the second store's created orders are reached.
+    <Fact>
+    Public Sub BothStoresGetCreatedAndCancelledOrdersInTurn()
+        Dim Frm = Abre("S")
+        Dim Primeiro = Poe("UE-LOJA1")
+        Dim Segundo = Poe("UE-LOJA2")
+        Frm.ProcuraPedidosPendentesUberEats(True, False, "")
+        ApiPlataforma.Envia("POST", Api & "/_stub/orders/" & Primeiro & "/cancel")
+        Frm.ProcuraPedidosPendentesUberEats(False, True, "")
+        Frm.ProcuraPedidosPendentesUberEats(True, False, "")
+
+        Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='U'", Primeiro))
+        Assert.Equal("C", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='U'", Primeiro))
+        Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='U'", Segundo))
+        Frm.Dispose()
+    End Sub
+
+    ' C8: a saved order file is imported as an Uber Eats delivery, with no platform call.
+    <Fact>
+    Public Sub SavedOrderFileIsImported()
+        Dim Id = "UE-MANUAL-" & Now.Ticks
+        Dim Texto = ApiPlataforma.Arquivo("UberEats", "Ped" & Id & ".Json", Newtonsoft.Json.Linq.JObject.Parse(Pedido.Replace("'type'", "'id':'" & Id & "','current_state':'CREATED','type'")).ToString(Newtonsoft.Json.Formatting.None))
+        Dim Frm = Abre("N")
+        Frm.ProcuraPedidosPendentesUberEats(False, False, Texto)
+
+        Assert.Equal("S", Programa.Valor("Select IntegracaoManual From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='U'", Id))
+        Assert.Empty(ApiPlataforma.Chamadas("api.uber.com", "POST", Id))
+        Frm.Dispose()
+    End Sub
+
+End Class
