@@ -36,7 +36,6 @@ Public Class Plataformas
         For Each F In Application.OpenForms.OfType(Of Form1).ToList : F.Dispose() : Next
         For I = 0 To Config.Length - 1 Step 2
             Programa.Executa("Update Config Set " & CStr(Config(I)) & "=@p0", Config(I + 1))
-            Programa.ConfigAlterada.Add(CStr(Config(I)))
         Next
         PegaPastasConfig()
         Dim Posicao = "123456789ABCDEFGHIJKLMNOPQ".IndexOf(Codigo)
