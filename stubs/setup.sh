@@ -54,7 +54,7 @@ cd "$dir"
 # Certificate authority.
 if [ ! -s ca.crt ] || [ ! -s ca.key ]; then
   openssl req -x509 -newkey rsa:2048 -nodes -sha256 -days 3650 -keyout ca.key -out ca.crt \
-    -subj "/CN=Integracao platform stand-ins CA" \
+    -subj "/CN=Integracao platform stand-ins CA $(od -An -N4 -tx4 /dev/urandom | tr -d ' ')" \
     -addext "basicConstraints=critical,CA:TRUE" -addext "keyUsage=critical,keyCertSign,cRLSign" 2>/dev/null
   rm -f server.crt
 fi
@@ -81,8 +81,9 @@ if [ "$fresh" = 1 ]; then
 fi
 chmod 600 ca.key server.key
 
-# System store, then Mono's (Mono keeps its own copy of the trusted roots).
-dest=/usr/local/share/ca-certificates/integracao-platform-stand-ins.crt
+# System store, then Mono's (Mono keeps its own copy of the trusted roots). Each authority has a
+# name of its own, so the authorities of other checkouts on this machine stay trusted too.
+dest=/usr/local/share/ca-certificates/integracao-platform-stand-ins-$(openssl x509 -hash -noout -in ca.crt).crt
 if ! cmp -s ca.crt "$dest"; then
   cp ca.crt "$dest"
   update-ca-certificates >/dev/null 2>&1
