@@ -44,6 +44,8 @@ hosts=(
   integracao.sandbox.cardapioweb.com
   meucardapio.stand-in
   jimirobo.stand-in
+  pedizap.stand-in
+  pedizap2.stand-in
 )
 
 here=$(cd "$(dirname "$0")" && pwd)
