@@ -349,7 +349,7 @@ Partial Public Class Form1
                                                     ' ArqJson is reused to hold this order's JSON, which
                                                     ' goes into the grid row and the IFood record.
                                                     ArqJson = Newtonsoft.Json.JsonConvert.SerializeObject(xPEDIDO)
-                                                    NumEntrega = Entrega.InsereEntrega(Entrega, IdEntrega, TMoventra, False, False, False, False, False, Nothing, True, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False)
+                                                    NumEntrega = Entrega.InsereEntrega(Entrega, IdEntrega, TMoventra, False, False, False, False, False, Nothing, False, False, False, False, False, False, False, False, False, False, True, False, True, False, False, False, False, False, False, False, False)
                                                     If IdEntrega > 0 Then
                                                         ' PREPARO is sent only after the delivery was
                                                         ' inserted locally. If the request fails, only the

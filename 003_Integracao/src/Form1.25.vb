@@ -30,7 +30,7 @@ Partial Public Class Form1
                     Dim MovEntrega As New Entrega
                     Dim TMoventrega As New List(Of MovEntra)
                     Dim Clientes As New Clientes
-                    TrataEntregaPedZap.RetornaEntregaPedZap(zObjRoot, "", MovEntrega, TMoventrega, Clientes)
+                    TrataEntregaPedZap.RetornaEntregaPedZap(zObjRoot, zObjRoot.ped_id, MovEntrega, TMoventrega, Clientes)
                     Dim NumeroEntrega As Long = 0
                     Dim IdEntrega As Long = 0
                     ' This call differs from the one on the fetched path only in the fourth

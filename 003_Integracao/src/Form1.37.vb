@@ -545,7 +545,7 @@ Partial Public Class Form1
                         If CancelarRegEntrega Then
                             Dim IdPedidoDelivery As Long = mCint(DataGridView1.Rows(Indice).Cells(8).Value.ToString().Trim(), 0)
                             Dim Fr As New Entrega
-                            Fr.CancelaEntrega("", "", IdPedidoDelivery, 0, False, False, False, False, False, False, False, False, True, False, True, False, False, False, False, False, False, False, False, False, False, False)
+                            Fr.CancelaEntrega("", "", IdPedidoDelivery, 0, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False)
                         End If
                         MRetorno = True
                     End If

@@ -4,7 +4,7 @@ Public Class Funcoes
         Try
 
             XEntrega.Aplicacao = "I" 'Extensao padrao para ser colocada "I" no LF_TIPOENTREGA
-            XEntrega.Plataforma = "PediZap"
+            XEntrega.Plataforma = "PedZap"
             XEntrega.TipoDelivery = ""
             XEntrega.NumeroPedidoDelivery = Id
             XEntrega.BAIRRO = mCstr(Pedido.ped_bairro)
