@@ -42,6 +42,7 @@ hosts=(
   api-integration.goomer.ninja
   integracao.cardapioweb.com
   integracao.sandbox.cardapioweb.com
+  oimenu.test
 )
 
 here=$(cd "$(dirname "$0")" && pwd)
