@@ -33,6 +33,7 @@ Partial Public Class Form1
                                 ' depends on the current culture reading the day first.
                                 Dim Dt As Date = CDate(Mid(Pedido.created_at, 9, 2) + "/" + Mid(Pedido.created_at, 6, 2) + "/" + Mid(Pedido.created_at, 1, 4))
                                 If Dt < DtNeemo Then
+                                    PedidoValido = False
                                 End If
                             End If
                         End If
@@ -160,6 +161,7 @@ Partial Public Class Form1
                                                     DtNeemo = CDate(DataNeemo.Text)
                                                     Dim Dt As Date = CDate(Mid(Pedido.created_at, 9, 2) + "/" + Mid(Pedido.created_at, 6, 2) + "/" + Mid(Pedido.created_at, 1, 4))
                                                     If Dt < DtNeemo Then
+                                                        PedidoValido = False
                                                     End If
                                                 End If
                                             End If
@@ -221,7 +223,7 @@ Partial Public Class Form1
                                                             End If
                                                             'Melrelio Segue para próxima Etapa
                                                             'Abre o RestSharp para definirmos o endpoint
-                                                            Dim clientNext As New RestClient("https://api.melrelio.app/order/" & Pedido._id.Trim & "/next")
+                                                            Dim clientNext As New RestClient("https://api.melrelio.app/v1/order/" & Pedido._id.Trim & "/next")
                                                             Dim RespostaClientNext As New RestRequest(RestSharp.Method.POST)
 
                                                             'adiciona no Header o token para que possa fazer a requisição

@@ -1,0 +1,90 @@
+Imports Newtonsoft.Json.Linq
+
+' Melrelio (JOBS.md B4, C3, C8) against the stand-in of stubs/platforms/Melrelio.vb.
+<Collection("Programa")>
+Public Class MelrelioTests
+
+    Private Const Url As String = "https://api.melrelio.app"
+
+    Private Shared Function Pedido(Id As String, Criado As Date) As String
+        Return $"{{""_id"":""{Id}"",""sequential"":""{Id}"",""delivery"":true,""created_at"":""{Criado:yyyy-MM-dd}T12:00:00.000Z"",""date"":""{Today:yyyy-MM-dd}T12:00:00.000Z""," &
+               $"""user"":{{""_id"":""u{Id}"",""name"":""CLIENTE {Id}"",""email"":""m@x.com"",""phone"":""11977776666""}}," &
+               """address"":{""address"":""RUA C"",""number"":""30"",""district"":""CENTRO"",""city"":""SAO PAULO"",""state"":""SP"",""zip"":""01000000""}," &
+               """payment"":{""name"":""Dinheiro"",""cod"":""DIN""},""discount"":""0"",""subtotal"":""31.90"",""deliveryTax"":""5.00"",""total"":""36.90"",""change"":""0""," &
+               """products"":[{""id"":""p1"",""name"":""X-BURGUER"",""quantity"":""1"",""total"":""25.90"",""externalVendorCode"":""1""}," &
+               "{""id"":""p2"",""name"":""REFRIGERANTE"",""quantity"":""1"",""total"":""6.00"",""externalVendorCode"":""3""}]}"
+    End Function
+
+    ' Form1 with a user of its own network on the stand-in; the orders are put in for it.
+    Private Shared Function Abre(Net As String, ParamArray Pedidos() As String) As Form1
+        Bancada.Stub(Url & "/_stub/credentials", "POST", $"{{""email"":""op{Net}@loja.com"",""password"":""s{Net}"",""network"":""net{Net}""}}")
+        For Each P In Pedidos
+            Bancada.Stub(Url & "/_stub/orders", "POST", P.Replace("""_id""", $"""network"":""net{Net}"",""_id"""))
+        Next
+        Return Bancada.Abre("4", "MelrelioEmail", $"op{Net}@loja.com", "MelrelioSenha", "s" & Net, "MelrelioNetwork", "net" & Net)
+    End Function
+
+    Private Shared Function Situacao(Id As String) As String
+        Return CStr(Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='A'", Id))
+    End Function
+
+    ' The order's statuses on the platform, as the stand-in keeps them.
+    Private Shared Function Etapas(Id As String) As String
+        Return String.Join(",", CType(JObject.Parse(Bancada.Stub(Url & "/_stub/state"))("orders"), JArray).Where(Function(O) CStr(O("_id")) = Id).Single()("status").Select(Function(E) CStr(E)))
+    End Function
+
+    ' B4: login, the day's pending orders saved with no dialog and moved to the next status; an
+    ' order made before the search date is rejected and not saved.
+    <Fact>
+    Public Sub B4_PollSavesTodaysOrdersAndRejectsOlderOnes()
+        Dim Id = Bancada.Novo(), Velho = "v" & Id
+        Dim Frm = Abre(Id, Pedido(Id, Today), Pedido(Velho, Today.AddDays(-1)))
+        Try
+            Programa.AceitarPedido = False
+            Bancada.Tique(Frm)
+            Assert.Contains(Bancada.Chamadas(Url, "/v1/order/pending"), Function(C) C.Contains(Today.ToString("yyyy-MM-dd")) And C.Contains(Today.AddDays(1).ToString("yyyy-MM-dd")) And C.Contains(" 200 "))
+            Assert.Equal("T", Situacao(Id))
+            Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra A Inner Join Entrega B On A.Id_Entrega=B.IdEntrega Where B.NumeroPedidoDelivery=@p0", Id)))
+            Assert.Equal("Realizado,Em Preparo", Etapas(Id))
+            Assert.Equal("R", Situacao(Velho))
+            Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Velho)))
+        Finally
+            Bancada.Fecha(Frm)
+        End Try
+    End Sub
+
+    ' C3: dispatched with a courier: a new login and the next-status call.
+    <Fact>
+    Public Sub C3_DispatchMovesTheOrderToItsNextStatus()
+        Dim Id = Bancada.Novo()
+        Dim Frm = Abre(Id, Pedido(Id, Today))
+        Try
+            Bancada.Tique(Frm)
+            Bancada.Marca(Frm, Id)
+            Frm.ComboEntregador.SelectedIndex = 0
+            Frm.Button7.PerformClick()
+            Assert.Equal("E", Situacao(Id))
+            Assert.Equal("Realizado,Em Preparo,Saiu para Entrega", Etapas(Id))
+        Finally
+            Bancada.Fecha(Frm)
+        End Try
+    End Sub
+
+    ' C8: a saved order list is imported with no call to the platform.
+    <Fact>
+    Public Sub C8_SavedOrderListIsImported()
+        Dim Id = Bancada.Novo()
+        Dim Arquivo = IO.Path.Combine(IO.Path.GetTempPath, "Melrelio" & Id & ".Json")
+        IO.File.WriteAllText(Arquivo, "[" & Pedido(Id, Today) & "]" & vbCrLf)
+        Dim Frm = Bancada.Abre("4")
+        Try
+            Bancada.ImportaArquivo(Frm, "Melrelio", Arquivo)
+            Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra A Inner Join Entrega B On A.Id_Entrega=B.IdEntrega Where B.NumeroPedidoDelivery=@p0", Id)))
+            Assert.Empty(Bancada.Chamadas(Url, Id))
+        Finally
+            Bancada.Fecha(Frm)
+            IO.File.Delete(Arquivo)
+        End Try
+    End Sub
+
+End Class
