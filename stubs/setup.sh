@@ -42,7 +42,9 @@ hosts=(
   api-integration.goomer.ninja
   integracao.cardapioweb.com
   integracao.sandbox.cardapioweb.com
-  oimenu.test
+  meucardapio.stand-in
+  jimirobo.stand-in
+  oimenu.stand-in
 )
 
 here=$(cd "$(dirname "$0")" && pwd)
