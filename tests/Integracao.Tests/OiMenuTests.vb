@@ -1,11 +1,11 @@
 Imports Newtonsoft.Json.Linq
 
 ' OiMenu (JOBS.md B6) against the stand-in of stubs/platforms/OiMenu.vb, reached as Config's
-' OiMenuIPPorta points: http://oimenu.test on this machine.
+' OiMenuIPPorta points: http://oimenu.stand-in on this machine.
 <Collection("Programa")>
 Public Class OiMenuTests
 
-    Private Const Url As String = "http://oimenu.test"
+    Private Const Url As String = "http://oimenu.stand-in"
 
     ' Form1 with a token of its own, the tables/cards Mesas in Cartao, and the orders put in.
     Private Shared Function Abre(Token As String, Mesas As Integer(), Sincroniza As Boolean, ParamArray Pedidos() As String) As Form1
