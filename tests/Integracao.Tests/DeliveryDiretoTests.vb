@@ -17,11 +17,11 @@ Public Class DeliveryDiretoTests
 
     ' Form1 with a store of its own (app and admin login) on the stand-in; the orders are put in for it.
     Private Shared Function Abre(Loja As String, ParamArray Pedidos() As String) As Form1
-        Bancada.Stub(Url & "/_stub/credentials", "POST", $"{{""storeId"":""{Loja}"",""clientId"":""app{Loja}"",""clientSecret"":""seg{Loja}"",""username"":""adm{Loja}"",""password"":""s{Loja}""}}")
+        Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""storeId"":""{Loja}"",""clientId"":""app{Loja}"",""clientSecret"":""seg{Loja}"",""username"":""adm{Loja}"",""password"":""s{Loja}""}}")
         For Each P In Pedidos
-            Bancada.Stub(Url & "/_stub/orders?storeId=" & Loja, "POST", P)
+            Plataformas.Stub("POST", Url & "/_stub/orders?storeId=" & Loja, P)
         Next
-        Return Bancada.Abre("7", "XDeliveryDiretoID", Loja, "ClientIdDeliveryDireto", "app" & Loja, "ClientSecretDeliveryDireto", "seg" & Loja,
+        Return Integracoes.Principal("7", "XDeliveryDiretoID", Loja, "ClientIdDeliveryDireto", "app" & Loja, "ClientSecretDeliveryDireto", "seg" & Loja,
                             "LoginDeliveryDireto", "adm" & Loja, "SenhaDeliveryDireto", "s" & Loja, "IdPedidoDeliveryDireto", 0)
     End Function
 
@@ -34,12 +34,12 @@ Public Class DeliveryDiretoTests
     ' the table order goes onto its tab, both APPROVED on the platform; the last id kept in Config.
     <Fact>
     Public Sub B7_PollSavesDeliveryAndTableOrdersAndApprovesThem()
-        Dim Id = Bancada.Novo(), Mesa = 5000 + CInt(Id) Mod 4000, IdMesa = (CLng(Id) + 1).ToString
+        Dim Id = Plataformas.Novo, Mesa = 5000 + CInt(Id) Mod 4000, IdMesa = (CLng(Id) + 1).ToString
         Programa.Executa("Insert Into Cartao (Cartao, Situac, Sequencia, Tipo, Codloja, Comissao) Values (@p0, 'L', 0, '0', 2300, 'S')", Mesa.ToString)
         Dim Frm = Abre("dd" & Id, Pedido(Id), Pedido(IdMesa, "TABLE", Mesa))
         Try
             Programa.AceitarPedido = False
-            Bancada.Tique(Frm)
+            Frm.ProcuraPedidosPendentesDeliveryDireto("", "")
             Assert.Equal(2, Bancada.Chamadas(Url, "/token").Where(Function(C) C.Contains(" 200 ") And C.Contains("""appdd" & Id & """")).Count)
             Assert.Contains(Bancada.Chamadas(Url, "/admin-api/v1/orders"), Function(C) C.Contains("dateStart=" & Today.ToString("yyyy-MM-dd")) And C.Contains("status=WAITING"))
             Assert.Equal(36.9, CDbl(Programa.Valor("Select Total From Entrega Where NumeroPedidoDelivery=@p0", Id)))
@@ -49,7 +49,7 @@ Public Class DeliveryDiretoTests
             Assert.Equal("APPROVED", Status(IdMesa))
             Assert.Equal(CInt(IdMesa), CInt(Programa.Valor("Select IdPedidoDeliveryDireto From Config")))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
             Programa.Executa("Delete From Termin1 Where Mesa=@p0", Mesa)
             Programa.Executa("Delete From Cartao Where Cartao=@p0", Mesa.ToString)
         End Try
@@ -58,20 +58,20 @@ Public Class DeliveryDiretoTests
     ' C3 then C5: dispatched with a courier (IN_TRANSIT), then finished (DONE).
     <Fact>
     Public Sub C3_C5_DispatchAndFinishSendInTransitAndDone()
-        Dim Id = Bancada.Novo()
+        Dim Id = Plataformas.Novo
         Dim Frm = Abre("dd" & Id, Pedido(Id))
         Try
-            Bancada.Tique(Frm)
-            Bancada.Marca(Frm, Id)
+            Frm.ProcuraPedidosPendentesDeliveryDireto("", "")
+            Integracoes.Marca(Frm, Id)
             Frm.ComboEntregador.SelectedIndex = 0
             Frm.Button7.PerformClick()
             Assert.Equal("E", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='D'", Id))
-            Bancada.Marca(Frm, Id)
+            Integracoes.Marca(Frm, Id)
             Frm.Button8.PerformClick()
             Assert.Equal("F", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='D'", Id))
             Assert.Equal("APPROVED,IN_TRANSIT,DONE", Status(Id))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
@@ -79,18 +79,18 @@ Public Class DeliveryDiretoTests
     ' folder, is imported with no call to the platform.
     <Fact>
     Public Sub C8_SavedOrderFilesAreImported()
-        Dim Id = Bancada.Novo()
+        Dim Id = Plataformas.Novo
         Dim Pasta = IO.Path.Combine(Application.StartupPath, "DeliveryDireto")
         Dim Arquivo = IO.Path.Combine(Pasta, "PedSimplificado_" & Id & ".Json")
         IO.Directory.CreateDirectory(Pasta)
         IO.File.WriteAllText(Arquivo, Pedido(Id) & vbCrLf)
-        Dim Frm = Bancada.Abre("7")
+        Dim Frm = Integracoes.Principal("7")
         Try
             Bancada.ImportaArquivo(Frm, "Delivery Direto", Arquivo)
             Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra A Inner Join Entrega B On A.Id_Entrega=B.IdEntrega Where B.NumeroPedidoDelivery=@p0", Id)))
             Assert.Empty(Bancada.Chamadas(Url, Id))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
             IO.File.Delete(Arquivo)
         End Try
     End Sub

@@ -17,11 +17,11 @@ Public Class MelrelioTests
 
     ' Form1 with a user of its own network on the stand-in; the orders are put in for it.
     Private Shared Function Abre(Net As String, ParamArray Pedidos() As String) As Form1
-        Bancada.Stub(Url & "/_stub/credentials", "POST", $"{{""email"":""op{Net}@loja.com"",""password"":""s{Net}"",""network"":""net{Net}""}}")
+        Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""email"":""op{Net}@loja.com"",""password"":""s{Net}"",""network"":""net{Net}""}}")
         For Each P In Pedidos
-            Bancada.Stub(Url & "/_stub/orders", "POST", P.Replace("""_id""", $"""network"":""net{Net}"",""_id"""))
+            Plataformas.Stub("POST", Url & "/_stub/orders", P.Replace("""_id""", $"""network"":""net{Net}"",""_id"""))
         Next
-        Return Bancada.Abre("4", "MelrelioEmail", $"op{Net}@loja.com", "MelrelioSenha", "s" & Net, "MelrelioNetwork", "net" & Net)
+        Return Integracoes.Principal("4", "MelrelioEmail", $"op{Net}@loja.com", "MelrelioSenha", "s" & Net, "MelrelioNetwork", "net" & Net)
     End Function
 
     Private Shared Function Situacao(Id As String) As String
@@ -30,18 +30,18 @@ Public Class MelrelioTests
 
     ' The order's statuses on the platform, as the stand-in keeps them.
     Private Shared Function Etapas(Id As String) As String
-        Return String.Join(",", CType(JObject.Parse(Bancada.Stub(Url & "/_stub/state"))("orders"), JArray).Where(Function(O) CStr(O("_id")) = Id).Single()("status").Select(Function(E) CStr(E)))
+        Return String.Join(",", CType(CType(Plataformas.Stub("GET", Url & "/_stub/state"), JObject)("orders"), JArray).Where(Function(O) CStr(O("_id")) = Id).Single()("status").Select(Function(E) CStr(E)))
     End Function
 
     ' B4: login, the day's pending orders saved with no dialog and moved to the next status; an
     ' order made before the search date is rejected and not saved.
     <Fact>
     Public Sub B4_PollSavesTodaysOrdersAndRejectsOlderOnes()
-        Dim Id = Bancada.Novo(), Velho = "v" & Id
+        Dim Id = Plataformas.Novo, Velho = "v" & Id
         Dim Frm = Abre(Id, Pedido(Id, Today), Pedido(Velho, Today.AddDays(-1)))
         Try
             Programa.AceitarPedido = False
-            Bancada.Tique(Frm)
+            Frm.ProcuraPedidosPendentesMelrelio("")
             Assert.Contains(Bancada.Chamadas(Url, "/v1/order/pending"), Function(C) C.Contains(Today.ToString("yyyy-MM-dd")) And C.Contains(Today.AddDays(1).ToString("yyyy-MM-dd")) And C.Contains(" 200 "))
             Assert.Equal("T", Situacao(Id))
             Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra A Inner Join Entrega B On A.Id_Entrega=B.IdEntrega Where B.NumeroPedidoDelivery=@p0", Id)))
@@ -49,40 +49,40 @@ Public Class MelrelioTests
             Assert.Equal("R", Situacao(Velho))
             Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Velho)))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
     ' C3: dispatched with a courier: a new login and the next-status call.
     <Fact>
     Public Sub C3_DispatchMovesTheOrderToItsNextStatus()
-        Dim Id = Bancada.Novo()
+        Dim Id = Plataformas.Novo
         Dim Frm = Abre(Id, Pedido(Id, Today))
         Try
-            Bancada.Tique(Frm)
-            Bancada.Marca(Frm, Id)
+            Frm.ProcuraPedidosPendentesMelrelio("")
+            Integracoes.Marca(Frm, Id)
             Frm.ComboEntregador.SelectedIndex = 0
             Frm.Button7.PerformClick()
             Assert.Equal("E", Situacao(Id))
             Assert.Equal("Realizado,Em Preparo,Saiu para Entrega", Etapas(Id))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
     ' C8: a saved order list is imported with no call to the platform.
     <Fact>
     Public Sub C8_SavedOrderListIsImported()
-        Dim Id = Bancada.Novo()
+        Dim Id = Plataformas.Novo
         Dim Arquivo = IO.Path.Combine(IO.Path.GetTempPath, "Melrelio" & Id & ".Json")
         IO.File.WriteAllText(Arquivo, "[" & Pedido(Id, Today) & "]" & vbCrLf)
-        Dim Frm = Bancada.Abre("4")
+        Dim Frm = Integracoes.Principal("4")
         Try
             Bancada.ImportaArquivo(Frm, "Melrelio", Arquivo)
             Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra A Inner Join Entrega B On A.Id_Entrega=B.IdEntrega Where B.NumeroPedidoDelivery=@p0", Id)))
             Assert.Empty(Bancada.Chamadas(Url, Id))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
             IO.File.Delete(Arquivo)
         End Try
     End Sub

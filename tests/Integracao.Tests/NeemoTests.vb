@@ -14,10 +14,10 @@ Public Class NeemoTests
 
     ' Form1 with its own account token(s) on the stand-in, the order Id put in under the first.
     Private Shared Function Abre(Id As String, Optional Automatica As Boolean = False, Optional Pagamento As String = "DINHEIRO", Optional Token2 As Boolean = False) As Form1
-        Bancada.Stub(Url & "/_stub/credentials", "POST", $"{{""token"":""nm{Id}""}}")
-        Bancada.Stub(Url & "/_stub/orders?token=nm" & Id, "POST", Pedido(Id, Pagamento))
-        If Token2 Then Bancada.Stub(Url & "/_stub/credentials", "POST", $"{{""token"":""nm{Id}b""}}")
-        Return Bancada.Abre("3", "NeemoToken", "nm" & Id, "NeemoToken2", If(Token2, $"nm{Id}b", ""),
+        Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""token"":""nm{Id}""}}")
+        Plataformas.Stub("POST", Url & "/_stub/orders?token=nm" & Id, Pedido(Id, Pagamento))
+        If Token2 Then Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""token"":""nm{Id}b""}}")
+        Return Integracoes.Principal("3", "NeemoToken", "nm" & Id, "NeemoToken2", If(Token2, $"nm{Id}b", ""),
                             "AprovacaoAutomaticaIntegracaoIFoodAPI", If(Automatica, "S", "N"))
     End Function
 
@@ -37,11 +37,11 @@ Public Class NeemoTests
     <InlineData(False, False)>
     <InlineData(False, True)>
     Public Sub B3_PollAcceptsOrCancelsTheOrder(Aceita As Boolean, Automatica As Boolean)
-        Dim Id = Bancada.Novo()
+        Dim Id = Plataformas.Novo
         Dim Frm = Abre(Id, Automatica)
         Try
             Programa.AceitarPedido = Aceita
-            Bancada.Tique(Frm)
+            Frm.ProcuraPedidosPendentesNeemo("")
             Assert.Contains(Bancada.Chamadas(Url, "/api/integration/v1/order"), Function(C) C.StartsWith("POST /api/integration/v1/order 200 token_account=nm" & Id & "&created_at=" & Today.ToString("yyyy-MM-dd")))
             If Aceita Or Automatica Then
                 Dim IdEntrega = CLng(Programa.Valor("Select IdEntrega From IFood Where IdDelivery=@p0 And App='N' And Situacao='T'", Id))
@@ -54,24 +54,24 @@ Public Class NeemoTests
                 Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Id)))
             End If
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
     ' B3: with a second token, the polls take the two accounts in turn.
     <Fact>
     Public Sub B3_TwoTokensArePolledInTurn()
-        Dim Id = Bancada.Novo(), Id2 = (CLng(Id) + 1).ToString
+        Dim Id = Plataformas.Novo, Id2 = (CLng(Id) + 1).ToString
         Dim Frm = Abre(Id, True, Token2:=True)
         Try
-            Bancada.Stub(Url & "/_stub/orders?token=nm" & Id & "b", "POST", Pedido(Id2))
-            Bancada.Tique(Frm)
-            Bancada.Tique(Frm)
+            Plataformas.Stub("POST", Url & "/_stub/orders?token=nm" & Id & "b", Pedido(Id2))
+            Frm.ProcuraPedidosPendentesNeemo("")
+            Frm.ProcuraPedidosPendentesNeemo("")
             Assert.Equal({"token_account=nm" & Id & "&status=1"}, Status(Id))
             Assert.Equal({"token_account=nm" & Id & "b&status=1"}, Status(Id2))
             Assert.Equal("T", Situacao(Id2))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
@@ -79,16 +79,16 @@ Public Class NeemoTests
     ' and in the ledger, and no delivery is saved.
     <Fact>
     Public Sub B3_ConvenioNotAuthorisedIsCancelled()
-        Dim Id = Bancada.Novo()
+        Dim Id = Plataformas.Novo
         Programa.Executa("Insert Into Ticket (Codigo, Nome, CodFinalizadora, CodFinalizadoraNeemo, PagamentoOnLineNeemo) Values (@p0, 'CONVENIO', '06', @p1, 'N')", CInt(Id) Mod 100000, "CONV" & Id)
         Dim Frm = Abre(Id, True, "CONV" & Id)
         Try
-            Bancada.Tique(Frm)
+            Frm.ProcuraPedidosPendentesNeemo("")
             Assert.Equal("C", Situacao(Id))
             Assert.Equal({"token_account=nm" & Id & "&status=3"}, Status(Id))
             Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Id)))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
             Programa.Executa("Delete From Ticket Where CodFinalizadoraNeemo=@p0", "CONV" & Id)
         End Try
     End Sub
@@ -96,42 +96,43 @@ Public Class NeemoTests
     ' An order taken by the poll with the automatic approval, ticked in the grid.
     Private Shared Function Importado(Id As String) As Form1
         Dim Frm = Abre(Id, True)
-        Bancada.Tique(Frm)
-        Bancada.Marca(Frm, Id)
+        Frm.ProcuraPedidosPendentesNeemo("")
+        Integracoes.Marca(Frm, Id)
         Return Frm
     End Function
 
     ' C2: the operator cancels; status 3 on the platform, the delivery and the ledger cancelled.
     <Fact>
     Public Sub C2_CancelSendsStatus3AndCancelsTheDelivery()
-        Dim Id = Bancada.Novo()
+        Dim Id = Plataformas.Novo
         Dim Frm = Importado(Id)
         Try
             Programa.Senha = "123"
-            Bancada.Responde(AddressOf Frm.Button6.PerformClick, "Cliente desistiu do pedido")
+            Programa.Resposta = "Cliente desistiu do pedido"
+            Frm.Button6.PerformClick()
             Assert.Equal("C", Situacao(Id))
             Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0", Id))
             Assert.Equal("token_account=nm" & Id & "&status=3", Status(Id).Last)
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
     ' C3 then C5: dispatched with a courier (status 4), then finished (status 2).
     <Fact>
     Public Sub C3_C5_DispatchAndFinishSendStatus4And2()
-        Dim Id = Bancada.Novo()
+        Dim Id = Plataformas.Novo
         Dim Frm = Importado(Id)
         Try
             Frm.ComboEntregador.SelectedIndex = 0
             Frm.Button7.PerformClick()
             Assert.Equal("E", Situacao(Id))
-            Bancada.Marca(Frm, Id)
+            Integracoes.Marca(Frm, Id)
             Frm.Button8.PerformClick()
             Assert.Equal("F", Situacao(Id))
             Assert.Equal({"1", "4", "2"}, Status(Id).Select(Function(C) C.Substring(C.Length - 1)))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
@@ -139,13 +140,13 @@ Public Class NeemoTests
     ' complement with a product code becomes an item, the one without is a note on its item.
     <Fact>
     Public Sub C8_SavedOrderFileIsImportedWithItsComplements()
-        Dim Id = Bancada.Novo()
+        Dim Id = Plataformas.Novo
         Dim Itens = "[{""title"":""X-BURGUER"",""name"":""X-BURGUER"",""quantity"":""1"",""price"":""25.90"",""total"":""25.90"",""ref"":""1"",""ComplementCategories"":[" &
                     "{""title"":""Bebida"",""Complements"":[{""quantity"":""1"",""title"":""REFRIGERANTE LATA"",""price_un"":""0"",""total"":""0"",""ref"":""3""}]}," &
                     "{""title"":""Obs"",""Complements"":[{""quantity"":""1"",""title"":""SEM CEBOLA"",""price_un"":""0"",""total"":""0"",""ref"":""""}]}]}]"
         Dim Arquivo = IO.Path.Combine(IO.Path.GetTempPath, "Neemo" & Id & ".Json")
         IO.File.WriteAllText(Arquivo, "{""code"":""200"",""Order"":" & Pedido(Id, Itens:=Itens) & "}" & vbCrLf)
-        Dim Frm = Bancada.Abre("3")
+        Dim Frm = Integracoes.Principal("3")
         Try
             Bancada.ImportaArquivo(Frm, "Neemo", Arquivo)
             Dim IdEntrega = CLng(Programa.Valor("Select IdEntrega From Entrega Where NumeroPedidoDelivery=@p0", Id))
@@ -153,7 +154,7 @@ Public Class NeemoTests
             Assert.Contains("SEM CEBOLA", CStr(Programa.Valor("Select Obs From Moventra Where Id_Entrega=@p0 And Produto=1", IdEntrega)))
             Assert.Empty(Status(Id))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
             IO.File.Delete(Arquivo)
         End Try
     End Sub

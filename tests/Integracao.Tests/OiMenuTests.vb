@@ -12,15 +12,16 @@ Public Class OiMenuTests
         For Each M In Mesas
             Programa.Executa("Insert Into Cartao (Cartao, Situac, Sequencia, Tipo, Codloja, Comissao) Values (@p0, 'L', 0, '0', 2300, 'S')", M.ToString)
         Next
-        Bancada.Stub(Url & "/_stub/credentials", "POST", $"{{""token"":""{Token}""}}")
+        Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""token"":""{Token}""}}")
         For Each P In Pedidos
-            Bancada.Stub(Url & "/_stub/orders?token=" & Token, "POST", P)
+            Plataformas.Stub("POST", Url & "/_stub/orders?token=" & Token, P)
         Next
-        Return Bancada.Abre("6", "OiMenuToken", Token, "OiMenuIPPorta", Url, "UtilizaOiMenuNaMesa", If(Sincroniza, "S", "N"))
+        DataConfig = mCdate(Programa.Valor("Select CData From Config"))
+        Return Integracoes.Principal("6", "OiMenuToken", Token, "OiMenuIPPorta", Url, "UtilizaOiMenuNaMesa", If(Sincroniza, "S", "N"))
     End Function
 
     Private Shared Sub Fecha(Frm As Form1, Mesas As Integer())
-        Bancada.Fecha(Frm)
+        Integracoes.Fecha(Frm)
         For Each M In Mesas
             For Each T In {"Termin1 Where Mesa=@p0", "Cartao Where Cartao=@p0", "UData Where Cartao Like @p1", "TData Where CartaoOrigem Like @p1"}
                 Programa.Executa("Delete From " & T, M.ToString, M & "%")
@@ -34,11 +35,11 @@ Public Class OiMenuTests
     End Function
 
     Private Shared Function Mesa() As Integer
-        Return 5000 + CInt(Bancada.Novo()) Mod 4000
+        Return 5000 + CInt(Plataformas.Novo) Mod 4000
     End Function
 
     Private Shared Function Estado() As JObject
-        Return JObject.Parse(Bancada.Stub(Url & "/_stub/state"))
+        Return CType(Plataformas.Stub("GET", Url & "/_stub/state"), JObject)
     End Function
 
     ' B6: a table order and a card order go onto their tabs (Termin1) with the kitchen print flags
@@ -48,7 +49,7 @@ Public Class OiMenuTests
         Dim T = Mesa(), C = T + 1, Id = "o" & T
         Dim Frm = Abre("om" & T, {T, C}, False, Pedido(Id, T, 0), Pedido(Id & "c", 0, C))
         Try
-            Bancada.Tique(Frm)
+            Frm.ProcuraPedidosPendentesOiMenu("")
             Assert.Equal("N", Programa.Valor("Select Impresso From Termin1 Where IdAppIntegracaoMesaOiMenu=@p0 And Cartao=@p1 And Tipo='C'", Id, T & "   0"))
             Assert.Equal(28.9, CDbl(Programa.Valor("Select Valor From Termin1 Where IdAppIntegracaoMesaOiMenu=@p0", Id)))
             Assert.Contains("SEM CEBOLA", CStr(Programa.Valor("Select Obs From Termin1 Where IdAppIntegracaoMesaOiMenu=@p0", Id)))
@@ -67,9 +68,9 @@ Public Class OiMenuTests
         Dim T = Mesa()
         Dim Frm = Abre("om" & T, {T}, False)
         Try
-            Bancada.Stub(Url & "/_stub/events?token=om" & T, "POST", $"{{""type"":""THE-CHECK"",""data"":{{""table"":""{T}""}}}}")
-            Bancada.Stub(Url & "/_stub/events?token=om" & T, "POST", $"{{""type"":""CALL-WAITER"",""data"":{{""table"":""{T}"",""options"":[""Agua"",""Gelo""]}}}}")
-            Bancada.Tique(Frm)
+            Plataformas.Stub("POST", Url & "/_stub/events?token=om" & T, $"{{""type"":""THE-CHECK"",""data"":{{""table"":""{T}""}}}}")
+            Plataformas.Stub("POST", Url & "/_stub/events?token=om" & T, $"{{""type"":""CALL-WAITER"",""data"":{{""table"":""{T}"",""options"":[""Agua"",""Gelo""]}}}}")
+            Frm.ProcuraPedidosPendentesOiMenu("")
             Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From PocEnviaConta Where Arg1=@p0", T & "   0")))
             Assert.Equal("S", Programa.Valor("Select ChamaGarcon From Cartao Where Cartao=@p0 And Situac='U'", T.ToString))
             Assert.Equal("Agua\Gelo", Programa.Valor("Select MsgChamaGarcon From Cartao Where Cartao=@p0", T.ToString))
@@ -87,7 +88,7 @@ Public Class OiMenuTests
         Dim Frm = Abre("om" & T, {T, D}, True)
         Try
             Programa.Executa("Insert Into Termin1 (Cartao, Mesa, Prod, NomeProd, Quant, Valor, IndiceAgru, Cancela) Values (@p0, @p1, 3, 'REFRIGERANTE LATA', 2, 6, 'A', '')", T & "   0", T)
-            Bancada.Tique(Frm)
+            Frm.ProcuraPedidosPendentesOiMenu("")
             Dim Item = CStr(Programa.Valor("Select IdLanctoAppIntegracao From Termin1 Where Mesa=@p0 And TransferidoAPIOiMenu='S'", T))
             Assert.Equal(2, CInt(Estado()("tables")(T.ToString)("items").Single(Function(I) CStr(I("id")) = Item)("quantity")))
 
@@ -95,7 +96,7 @@ Public Class OiMenuTests
             Dim Caixa = Programa.Valor("Select IdCaixa From Caixa A Inner Join Config B On A.DataCaixa=B.CData")
             Programa.Executa("Insert Into TData (IdCaixa, Data, CartaoOrigem, CartaoDestino, Produto, Quantidade, TransferenciaTotal, TransferidoAPIOiMenu, IdLanctoAppIntegracao) Values (@p0, GetDate(), @p1, @p2, 3, 2, 'S', 'N', @p3)", Caixa, T & "   0", D & "   0", Item)
             Programa.Executa("Insert Into UData (Cartao, IdCaixa, Tipo, EnviarFechamentoMesaParaOiMenu) Values (@p0, @p1, 'M', 'S')", D & "   0", Caixa)
-            Bancada.Tique(Frm)
+            Frm.ProcuraPedidosPendentesOiMenu("")
             Assert.Equal("S", Programa.Valor("Select TransferidoCancelamentoAPIOiMenu From Termin1 Where Mesa=@p0", T))
             Assert.Equal("S", Programa.Valor("Select TransferidoAPIOiMenu From TData Where CartaoOrigem=@p0", T & "   0"))
             Assert.Equal("N", Programa.Valor("Select EnviarFechamentoMesaParaOiMenu From UData Where Cartao=@p0", D & "   0"))

@@ -17,9 +17,9 @@ Public Class ZenvafenTests
     ' Form1 with a store of its own on the stand-in; the order Nro is put in for it.
     Private Shared Function Abre(Nro As String, Optional Automatica As Boolean = False, Optional Retira As String = "0") As Form1
         Dim Token = "zv" & Nro
-        Bancada.Stub(Url & "/_stub/credentials", "POST", $"{{""token"":""{Token}"",""codFilial"":""F{Nro}""}}")
-        Bancada.Stub(Url & "/_stub/orders", "POST", Pedido(Nro, "F" & Nro, Retira))
-        Return Bancada.Abre("2", "ZENVAFENToken", Token, "CodigoFilialZENVAFEN", "F" & Nro,
+        Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""token"":""{Token}"",""codFilial"":""F{Nro}""}}")
+        Plataformas.Stub("POST", Url & "/_stub/orders", Pedido(Nro, "F" & Nro, Retira))
+        Return Integracoes.Principal("2", "ZENVAFENToken", Token, "CodigoFilialZENVAFEN", "F" & Nro,
                             "AprovacaoAutomaticaIntegracaoIFoodAPI", If(Automatica, "S", "N"))
     End Function
 
@@ -35,11 +35,11 @@ Public Class ZenvafenTests
     <InlineData(False, False)>
     <InlineData(False, True)>
     Public Sub B2_PollImportsAcceptedOrRefusesRejectedOrder(Aceita As Boolean, Automatica As Boolean)
-        Dim Nro = Bancada.Novo()
+        Dim Nro = Plataformas.Novo
         Dim Frm = Abre(Nro, Automatica)
         Try
             Programa.AceitarPedido = Aceita
-            Bancada.Tique(Frm)
+            Frm.ProcuraPedidosPendentesZENVAFEN("", False)
             Assert.Contains(Bancada.Chamadas(Url, "/wsccm_v2.php"), Function(C) C.Contains("Ping&codFilial=F" & Nro))
             Dim Feito = Chamadas(Nro)
             If Aceita Or Automatica Then
@@ -54,20 +54,20 @@ Public Class ZenvafenTests
                 Assert.Equal("C", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='C'", Nro))
                 Assert.Contains(Feito, Function(C) C.Contains("funcao=recusarPedido&pedido=" & Nro & "&msg=Cancelado%20Pelo%20Operador%20Com%20Senha 200"))
                 ' The refused order comes back in the feed as "Pedido Recusado" and is taken off it.
-                Bancada.Tique(Frm)
+                Frm.ProcuraPedidosPendentesZENVAFEN("", False)
                 Assert.Contains(Chamadas(Nro), Function(C) C.StartsWith("GET /wsccm.php?token=zv" & Nro & "&import=" & Nro & " 200 "))
                 Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Nro)))
             End If
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
     ' An order taken by the poll with the automatic approval, ticked in the grid.
     Private Shared Function Importado(Nro As String, Optional Retira As String = "0") As Form1
         Dim Frm = Abre(Nro, True, Retira)
-        Bancada.Tique(Frm)
-        Bancada.Marca(Frm, Nro)
+        Frm.ProcuraPedidosPendentesZENVAFEN("", False)
+        Integracoes.Marca(Frm, Nro)
         Return Frm
     End Function
 
@@ -79,25 +79,26 @@ Public Class ZenvafenTests
     ' the customer told, and the delivery cancelled in the point of sale.
     <Fact>
     Public Sub C2_CancelRefusesOnThePlatformAndCancelsTheDelivery()
-        Dim Nro = Bancada.Novo()
+        Dim Nro = Plataformas.Novo
         Dim Frm = Importado(Nro)
         Try
             Programa.Senha = "123"
-            Bancada.Responde(AddressOf Frm.Button6.PerformClick, "Cliente desistiu do pedido")
+            Programa.Resposta = "Cliente desistiu do pedido"
+            Frm.Button6.PerformClick()
             Assert.Equal("C", Situacao(Nro))
             Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0", Nro))
             Dim Feito = Chamadas(Nro)
             Assert.Contains(Feito, Function(C) C.Contains("funcao=recusarPedido&pedido=" & Nro & "&msg=Cliente%20desistiu%20do%20pedido 200"))
             Assert.Contains(Feito, Function(C) C.Contains("funcao=pushCliente&msgPush=Pedido%20Cancelado"))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
     ' C3 then C5: dispatched with a courier (updateStatus 5), then finished (updateStatus 6).
     <Fact>
     Public Sub C3_C5_DispatchAndFinishUpdateTheStatusOnThePlatform()
-        Dim Nro = Bancada.Novo()
+        Dim Nro = Plataformas.Novo
         Dim Frm = Importado(Nro)
         Try
             Frm.ComboEntregador.SelectedIndex = 0
@@ -105,44 +106,44 @@ Public Class ZenvafenTests
             Assert.Equal("E", Situacao(Nro))
             Assert.Equal("S", Programa.Valor("Select Expedido From Entrega Where NumeroPedidoDelivery=@p0", Nro))
             Assert.Contains(Chamadas(Nro), Function(C) C.StartsWith("GET /wsccm.php?token=zv" & Nro & "&funcao=updateStatus&pedido=" & Nro & "&valor=5 200"))
-            Bancada.Marca(Frm, Nro)
+            Integracoes.Marca(Frm, Nro)
             Frm.Button8.PerformClick()
             Assert.Equal("F", Situacao(Nro))
             Assert.Contains(Chamadas(Nro), Function(C) C.StartsWith("GET /wsccm.php?token=zv" & Nro & "&funcao=updateStatus&pedido=" & Nro & "&valor=6 200"))
-            Assert.Contains("Entregue", Bancada.Stub(Url & "/_stub/state"))
+            Assert.Contains("Entregue", Plataformas.Stub("GET", Url & "/_stub/state").ToString)
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
     ' C4: a counter pickup marked collected makes the dispatch call without a courier.
     <Fact>
     Public Sub C4_PickupCollectedUpdatesTheStatusOnThePlatform()
-        Dim Nro = Bancada.Novo()
+        Dim Nro = Plataformas.Novo
         Dim Frm = Importado(Nro, "1")
         Try
             Frm.Button19.PerformClick()
             Assert.Equal("E", Situacao(Nro))
             Assert.Contains(Chamadas(Nro), Function(C) C.Contains("funcao=updateStatus&pedido=" & Nro & "&valor=5 200"))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
         End Try
     End Sub
 
     ' C8: a saved feed file is imported with no call to the platform.
     <Fact>
     Public Sub C8_SavedFeedFileIsImported()
-        Dim Nro = Bancada.Novo()
+        Dim Nro = Plataformas.Novo
         Dim Arquivo = IO.Path.Combine(IO.Path.GetTempPath, "Ped" & Nro & ".Json")
         IO.File.WriteAllText(Arquivo, "<pedidos>" & vbLf & Pedido(Nro, "F0") & vbLf & "</pedidos>")
-        Dim Frm = Bancada.Abre("2")
+        Dim Frm = Integracoes.Principal("2")
         Try
             Bancada.ImportaArquivo(Frm, "ZENVAFEN", Arquivo)
             Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra A Inner Join Entrega B On A.Id_Entrega=B.IdEntrega Where B.NumeroPedidoDelivery=@p0", Nro)))
             Assert.Equal("T", Situacao(Nro))
             Assert.Empty(Chamadas(Nro))
         Finally
-            Bancada.Fecha(Frm)
+            Integracoes.Fecha(Frm)
             IO.File.Delete(Arquivo)
         End Try
     End Sub
