@@ -22,7 +22,7 @@ Public Class DeliveryDiretoTests
             Plataformas.Stub("POST", Url & "/_stub/orders?storeId=" & Loja, P)
         Next
         Return Integracoes.Principal("7", "XDeliveryDiretoID", Loja, "ClientIdDeliveryDireto", "app" & Loja, "ClientSecretDeliveryDireto", "seg" & Loja,
-                            "LoginDeliveryDireto", "adm" & Loja, "SenhaDeliveryDireto", "s" & Loja, "IdPedidoDeliveryDireto", 0)
+                                           "LoginDeliveryDireto", "adm" & Loja, "SenhaDeliveryDireto", "s" & Loja, "IdPedidoDeliveryDireto", 0)
     End Function
 
     ' The status the program sent for the order, in order.

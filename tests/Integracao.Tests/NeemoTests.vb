@@ -18,7 +18,7 @@ Public Class NeemoTests
         Plataformas.Stub("POST", Url & "/_stub/orders?token=nm" & Id, Pedido(Id, Pagamento))
         If Token2 Then Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""token"":""nm{Id}b""}}")
         Return Integracoes.Principal("3", "NeemoToken", "nm" & Id, "NeemoToken2", If(Token2, $"nm{Id}b", ""),
-                            "AprovacaoAutomaticaIntegracaoIFoodAPI", If(Automatica, "S", "N"))
+                                           "AprovacaoAutomaticaIntegracaoIFoodAPI", If(Automatica, "S", "N"))
     End Function
 
     Private Shared Function Situacao(Id As String) As String

@@ -20,7 +20,7 @@ Public Class ZenvafenTests
         Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""token"":""{Token}"",""codFilial"":""F{Nro}""}}")
         Plataformas.Stub("POST", Url & "/_stub/orders", Pedido(Nro, "F" & Nro, Retira))
         Return Integracoes.Principal("2", "ZENVAFENToken", Token, "CodigoFilialZENVAFEN", "F" & Nro,
-                            "AprovacaoAutomaticaIntegracaoIFoodAPI", If(Automatica, "S", "N"))
+                                           "AprovacaoAutomaticaIntegracaoIFoodAPI", If(Automatica, "S", "N"))
     End Function
 
     Private Shared Function Chamadas(Nro As String) As List(Of String)
