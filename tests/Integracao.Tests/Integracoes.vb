@@ -32,7 +32,6 @@ Public Module Integracoes
     Public Sub Configura(ParamArray Valores() As Object)
         For I = 0 To Valores.Length - 1 Step 2
             Programa.Executa("Update Config Set " & Valores(I) & "=@p0", Valores(I + 1))
-            Programa.ConfigAlterada.Add(Valores(I))
             If Not Colunas.Contains(Valores(I)) Then Colunas.Add(Valores(I))
         Next
         PegaPastasConfig()

@@ -19,8 +19,7 @@ Public Class Programa
     ' A test's own answer to other forms (InputBox, FileDialog, FrmNegociacao...): called on the
     ' watcher's thread for every visible form; True when it answered that form.
     Public Shared Atende As Func(Of Form, Boolean)
-    ' Config columns a test wrote; ConfigDoInicio gives them back the value they had when the tests began.
-    Public Shared ReadOnly ConfigAlterada As New List(Of String)
+    ' The Config row as the tests found it (the seed); ConfigDoInicio writes it back.
     Private Shared ReadOnly ConfigInicial As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
     Private Shared Vigia As Timer
 
@@ -50,10 +49,7 @@ Public Class Programa
     ' Before a log in: the platform settings other tests wrote would tick their platforms.
     Public Shared Sub ConfigDoInicio()
         Inicia()
-        For Each Coluna In ConfigAlterada.Distinct.ToList
-            Executa("Update Config Set " & Coluna & "=@p0", ConfigInicial(Coluna))
-        Next
-        ConfigAlterada.Clear()
+        Executa("Update Config Set " & String.Join(",", ConfigInicial.Keys.Select(Function(Coluna, I) Coluna & "=@p" & I)), ConfigInicial.Values.ToArray)
         PegaPastasConfig()
     End Sub
 
