@@ -46,6 +46,7 @@ hosts=(
   jimirobo.stand-in
   pedizap.stand-in
   pedizap2.stand-in
+  oimenu.stand-in
 )
 
 here=$(cd "$(dirname "$0")" && pwd)
