@@ -27,7 +27,7 @@ Public Class ByFood
     Private Accounts As New Dictionary(Of String, String)
     Private Tokens As New Dictionary(Of String, String)
     Private Orders As New List(Of Order)
-    Private NextRef As Long = Date.UtcNow.Ticks \ 10000000 - 63900000000
+    Private NextRef As Long = Date.UtcNow.Ticks \ 10000000 - 63900000000 + 300000000
 
     Protected Overrides Sub Reset()
         Accounts.Clear() : Tokens.Clear() : Orders.Clear()

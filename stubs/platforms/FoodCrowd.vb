@@ -28,7 +28,7 @@ Public Class FoodCrowd
 
     Private Keys As New HashSet(Of String)
     Private Orders As New List(Of Order)
-    Private NextId As Long = Date.UtcNow.Ticks \ 10000000 - 63900000000
+    Private NextId As Long = Date.UtcNow.Ticks \ 10000000 - 63900000000 + 600000000
 
     Protected Overrides Sub Reset()
         Keys = New HashSet(Of String)

@@ -37,7 +37,7 @@ Public Class UaiRango
     Private Estabs As New List(Of Estab)
     Private Logins As New Dictionary(Of String, String)
     Private Orders As New List(Of Order)
-    Private NextCod As Long = Date.UtcNow.Ticks \ 10000000 - 63900000000
+    Private NextCod As Long = Date.UtcNow.Ticks \ 10000000 - 63900000000 + 900000000
 
     Protected Overrides Sub Reset()
         Accounts.Clear() : Estabs.Clear() : Logins.Clear() : Orders.Clear()

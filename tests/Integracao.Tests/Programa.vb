@@ -43,12 +43,13 @@ Public Class Programa
             Mensagens.Clear()
             Senhas.Clear()
         End SyncLock
-        Senha = "" : AceitarPedido = True : Arquivo = "" : Resposta = ""
     End Sub
 
-    ' Before a log in: the platform settings other tests wrote would tick their platforms.
+    ' Before a log in: the platform settings other tests wrote would tick their platforms, and
+    ' their answers to the dialogs would stand.
     Public Shared Sub ConfigDoInicio()
         Inicia()
+        Senha = "" : AceitarPedido = True : Arquivo = "" : Resposta = ""
         Executa("Update Config Set " & String.Join(",", ConfigInicial.Keys.Select(Function(Coluna, I) Coluna & "=@p" & I)), ConfigInicial.Values.ToArray)
         PegaPastasConfig()
     End Sub
