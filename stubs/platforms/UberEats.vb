@@ -97,7 +97,8 @@ Public Class UberEats
         Dim o = Find(r)
         If o Is Nothing Then Return Resp.Json(404, New JsonObject From {{"code", "not_found"}, {"message", "order not found"}})
         o.Reasons.Add(New JsonObject From {{"state", state}, {"body", r.Body}})
-        If Str(o.Json, "current_state") <> "CREATED" Then Return Resp.Json(409, New JsonObject From {{"code", "conflict"}, {"message", "order is " & Str(o.Json, "current_state")}})
+        ' An accepted order can still be denied: that is how the program cancels it (C2).
+        If Str(o.Json, "current_state") <> "CREATED" AndAlso Not (state = "DENIED" AndAlso Str(o.Json, "current_state") = "ACCEPTED") Then Return Resp.Json(409, New JsonObject From {{"code", "conflict"}, {"message", "order is " & Str(o.Json, "current_state")}})
         o.Json("current_state") = state
         Return Resp.Empty(204)
     End Function

@@ -66,6 +66,23 @@ Public Class UberEatsTests
         Frm.Dispose()
     End Sub
 
+    ' C2: "Cancelar" with the permission password and a reason denies the accepted order on the
+    ' platform and cancels it in the database.
+    <Fact>
+    Public Sub CancelDeniesTheAcceptedOrder()
+        Dim Frm = Abre("S")
+        Dim Id = Poe("UE-LOJA1")
+        Frm.ProcuraPedidosPendentesUberEats(True, False, "")
+        Programa.Senha = "123" : Programa.Resposta = "Cliente desistiu do pedido"
+        ApiPlataforma.Marca(Frm, Id, "Integrada")
+        ApiPlataforma.Pressiona(Frm, Frm.Button6)
+
+        Assert.Single(ApiPlataforma.Chamadas("api.uber.com", "POST", Id & "/deny_pos_order"))
+        Assert.Equal("C", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='U'", Id))
+        Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='U'", Id))
+        Frm.Dispose()
+    End Sub
+
     ' C8: a saved order file is imported as an Uber Eats delivery, with no platform call.
     <Fact>
     Public Sub SavedOrderFileIsImported()
