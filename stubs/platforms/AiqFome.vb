@@ -189,7 +189,7 @@ Public Class AiqFome
         Dim store = r.Query.GetValueOrDefault("store")
         If Not S.Accounts.Values.Any(Function(a) a.StoreId = store) Then Return Resp.Err(400, "?store= must name a registered store")
         Dim body = r.Json()
-        Dim items = If(TypeOf body Is JsonArray, CType(body, JsonArray).ToList(), New List(Of JsonNode) From {body})
+        Dim items = Itens(body)
         If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
         For Each item As JsonObject In items

@@ -92,7 +92,7 @@ Public Class ByFood
         Dim account = r.Query.GetValueOrDefault("account")
         If account Is Nothing OrElse Not Accounts.ContainsKey(account) Then Return Resp.Err(400, "?account= must name a registered account")
         Dim body = r.Json()
-        Dim items = If(TypeOf body Is JsonArray, CType(body, JsonArray).ToList(), New List(Of JsonNode) From {body})
+        Dim items = Itens(body)
         If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
         For Each item As JsonObject In items

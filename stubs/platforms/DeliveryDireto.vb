@@ -133,7 +133,7 @@ Public Class DeliveryDireto
         Dim id = If(r.Query.GetValueOrDefault("storeId"), S.Stores.Keys.FirstOrDefault())
         If id Is Nothing OrElse Not S.Stores.ContainsKey(id) Then Return Resp.Err(400, "register the store first (POST /_stub/credentials)")
         Dim body = r.Json()
-        Dim items = If(TypeOf body Is JsonArray, CType(body, JsonArray).ToList(), New List(Of JsonNode) From {body})
+        Dim items = Itens(body)
         If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
         For Each item As JsonObject In items

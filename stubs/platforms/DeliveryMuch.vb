@@ -190,7 +190,7 @@ Public Class DeliveryMuch
         Dim company = r.Query.GetValueOrDefault("company")
         If company Is Nothing OrElse Not Companies.ContainsKey(company) Then Return Resp.Err(400, "?company= must name a registered company")
         Dim body = r.Json()
-        Dim items = If(TypeOf body Is JsonArray, CType(body, JsonArray).ToList(), New List(Of JsonNode) From {body})
+        Dim items = Itens(body)
         If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
         For Each item As JsonObject In items

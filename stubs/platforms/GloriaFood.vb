@@ -60,7 +60,7 @@ Public Class GloriaFood
         Dim key = If(r.Query.GetValueOrDefault("key"), S.Keys.FirstOrDefault())
         If key Is Nothing OrElse Not S.Keys.Contains(key) Then Return Resp.Err(400, "register the key first (POST /_stub/credentials)")
         Dim body = r.Json()
-        Dim items = If(TypeOf body Is JsonArray, CType(body, JsonArray).ToList(), New List(Of JsonNode) From {body})
+        Dim items = Itens(body)
         If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
         For Each item As JsonObject In items

@@ -103,6 +103,11 @@ Module Program
         End Try
     End Function
 
+    ' What a tester posts to a stand-in (POST /_stub/orders...): one object, or a list of them.
+    Public Function Itens(body As JsonNode) As List(Of JsonNode)
+        Return If(TypeOf body Is JsonArray, CType(body, JsonArray).ToList(), New List(Of JsonNode) From {body})
+    End Function
+
     ' A member as text, whether the JSON holds it as a string or a number; Nothing when absent.
     Public Function Str(node As JsonNode, key As String) As String
         Dim o = TryCast(node, JsonObject)

@@ -141,7 +141,7 @@ Public Class Rappi
         Dim store = If(r.Query.GetValueOrDefault("store"), e.Clients.Values.Select(Function(c) c.Store).FirstOrDefault())
         If store Is Nothing Then Return Resp.Err(400, "register a client and its store first (POST /_stub/credentials)")
         Dim body = r.Json()
-        Dim items = If(TypeOf body Is JsonArray, CType(body, JsonArray).ToList(), New List(Of JsonNode) From {body})
+        Dim items = Itens(body)
         If items.Any(Function(x) TypeOf x IsNot JsonObject OrElse TypeOf x("order_detail") IsNot JsonObject) Then Return Resp.Err(400, "body must be an order (with order_detail) or a list of them")
         Dim result As New JsonArray
         For Each item As JsonObject In items

@@ -154,7 +154,7 @@ Public Class UaiRango
         Dim estab = r.Query.GetValueOrDefault("estabelecimento")
         If estab Is Nothing OrElse Not Estabs.Any(Function(e) e.Id = estab) Then Return Resp.Err(400, "?estabelecimento= must name a registered establishment")
         Dim body = r.Json()
-        Dim items = If(TypeOf body Is JsonArray, CType(body, JsonArray).ToList(), New List(Of JsonNode) From {body})
+        Dim items = Itens(body)
         If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
         For Each item As JsonObject In items
