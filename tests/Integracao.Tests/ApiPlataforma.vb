@@ -1,27 +1,7 @@
-Imports System.Net
-Imports Newtonsoft.Json
-Imports Newtonsoft.Json.Linq
-
-' The platform stand-ins (stubs/platforms) seen from the tests, and the main window opened as
-' FrmLogin opens it once the licence check has passed: the platform's letter in FonteDeIntegracao,
-' the operator, the store and the Config values PegaPastasConfig reads.
+' The main window opened as FrmLogin opens it once the licence check has passed: the platform's
+' letter in FonteDeIntegracao, the operator, the store and the Config values PegaPastasConfig reads
+' (the stand-ins themselves are reached through Plataformas).
 Public Class ApiPlataforma
-
-    ' A call to a stand-in; the body may be written with single quotes ('a':'b').
-    Public Shared Function Envia(Metodo As String, Url As String, Optional Corpo As String = "") As JToken
-        Using W As New WebClient
-            W.Encoding = Text.Encoding.UTF8
-            W.Headers(HttpRequestHeader.ContentType) = "application/json"
-            If Corpo.Length > 0 Then Corpo = JToken.Parse(Corpo).ToString(Formatting.None)
-            Dim Texto = If(Metodo = "GET", W.DownloadString(Url), W.UploadString(Url, Metodo, Corpo))
-            Return If(Texto.Length = 0, Nothing, JToken.Parse(Texto))
-        End Using
-    End Function
-
-    ' The calls the program made on the host whose method and path hold the given texts.
-    Public Shared Function Chamadas(Host As String, Metodo As String, Trecho As String) As List(Of JToken)
-        Return Envia("GET", "https://" & Host & "/_stub/calls?path=" & Uri.EscapeDataString(Trecho)).Where(Function(C) C("method").ToString = Metodo).ToList
-    End Function
 
     ' Config columns (name, value, ...) written, then read back into the globals by PegaPastasConfig.
     Public Shared Sub Configura(ParamArray Colunas() As Object)
@@ -42,14 +22,6 @@ Public Class ApiPlataforma
         Frm.Show()
         Programa.Espera(200)
         Return Frm
-    End Function
-
-    ' Ticks the grid row of the order with this platform id (cell 10) and status text.
-    Public Shared Function Marca(Frm As Form1, IdApi As String, Situacao As String) As DataGridViewRow
-        For Each R As DataGridViewRow In Frm.DataGridView1.Rows
-            R.Cells(0).Value = CStr(R.Cells(10).Value) = IdApi AndAlso CStr(R.Cells(2).Value) = Situacao
-        Next
-        Return Frm.DataGridView1.Rows.Cast(Of DataGridViewRow).Last(Function(R) CBool(R.Cells(0).Value))
     End Function
 
     ' A button of the main window pressed; the timer its handler turns back on is turned off again.

@@ -11,12 +11,12 @@ Public Class ByFoodTests
         "'subItemsPrice':'0','totalPrice':'25.90'}],'payments':[{'code':'DIN','name':'Dinheiro','value':'30.90','prepaid':false}],'deliveryFee':'5.00','discount':'0','subTotal':'25.90','totalPrice':'30.90'}"
 
     Private Function Poe(Conta As String, Optional Json As String = Pedido) As String
-        Return ApiPlataforma.Envia("POST", Host & "/_stub/orders?account=" & Conta, Json)(0)("reference").ToString
+        Return Plataformas.Stub("POST", Host & "/_stub/orders?account=" & Conta, JToken.Parse(Json))(0)("reference").ToString
     End Function
 
     Private Function Abre(Posicao As Integer, Letra As String, Optional Automatica As String = "S") As Form1
-        ApiPlataforma.Envia("POST", Host & "/_stub/credentials", "{'username':'byfood@loja','password':'bf1'}")
-        ApiPlataforma.Envia("POST", Host & "/_stub/credentials", "{'username':'pedeagora@loja','password':'pa1'}")
+        Plataformas.Stub("POST", Host & "/_stub/credentials", JToken.Parse("{'username':'byfood@loja','password':'bf1'}"))
+        Plataformas.Stub("POST", Host & "/_stub/credentials", JToken.Parse("{'username':'pedeagora@loja','password':'pa1'}"))
         ApiPlataforma.Configura("ByFoodClientID", "BFID", "ByFoodClientSecret", "BFSEC", "ByFoodUserName", "byfood@loja", "ByFoodPassword", "bf1",
                                 "PedeAgoraUserName", "pedeagora@loja", "PedeAgoraPassWord", "pa1", "AprovacaoAutomaticaIntegracaoIFoodAPI", Automatica)
         VTokenByFood = "" : VTokenPedeAgora = ""
@@ -37,7 +37,7 @@ Public Class ByFoodTests
         Frm.ProcuraPedidosPendentesByFood(ByFood, Not ByFood, "")
         Programa.AceitarPedido = True
 
-        Dim Estado = ApiPlataforma.Envia("GET", Host & "/_stub/state")("orders").Single(Function(O) O("reference").ToString = Ref)
+        Dim Estado = Plataformas.Stub("GET", Host & "/_stub/state")("orders").Single(Function(O) O("reference").ToString = Ref)
         Assert.Equal(If(Aceitar, "CONFIRMED", "CANCELLED"), Estado("status").ToString)
         Assert.Equal(If(Aceitar, "T", "R"), Programa.Valor("Select Situacao From IFood Where (IdDelivery=@p0 Or Code=@p0) And App=@p1", Ref, App))
         Assert.Equal(If(Aceitar, 1, 0), CInt(Programa.Valor("Select Count(*) From Entrega Where Delivery=@p1 And IdEntrega In (Select IdEntrega From IFood Where IdDelivery=@p0)", Ref, App)))
@@ -55,7 +55,7 @@ Public Class ByFoodTests
         Dim Ref = Poe("pedeagora@loja", Pedido.Replace("'type':'DELIVERY'", "'type':'INDOOR','indoor':{'table':'Mesa " & Mesa & "'}"))
         Frm.ProcuraPedidosPendentesByFood(False, True, "")
 
-        Dim Id = ApiPlataforma.Envia("GET", Host & "/_stub/state")("orders").Single(Function(O) O("reference").ToString = Ref)("id").ToString
+        Dim Id = Plataformas.Stub("GET", Host & "/_stub/state")("orders").Single(Function(O) O("reference").ToString = Ref)("id").ToString
         Assert.Equal("C", Programa.Valor("Select Tipo From Termin1 Where Cartao Like @p0 And IdLanctoAppIntegracao=@p1 And Prod=1", Cartao & "%", Id))
         Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='G'", Ref))
         Frm.Dispose()
@@ -72,10 +72,10 @@ Public Class ByFoodTests
         Frm.ProcuraPedidosPendentesByFood(ByFood, Not ByFood, "")
         Programa.Senha = "123" : Programa.Resposta = "Cliente desistiu do pedido"
         Frm.ComboEntregador.SelectedIndex = 0
-        ApiPlataforma.Marca(Frm, Ref, "Integrada")
+        Plataformas.Linha(Frm, Ref, True, "Integrada")
         ApiPlataforma.Pressiona(Frm, If(ByFood, Frm.Button6, Frm.Button7))
 
-        Dim Estado = ApiPlataforma.Envia("GET", Host & "/_stub/state")("orders").Single(Function(O) O("reference").ToString = Ref)
+        Dim Estado = Plataformas.Stub("GET", Host & "/_stub/state")("orders").Single(Function(O) O("reference").ToString = Ref)
         Assert.Equal(If(ByFood, "CANCELLED", "DISPATCHED"), Estado("status").ToString)
         Assert.Equal(If(ByFood, "C", "E"), Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0", Ref))
         Assert.Equal(If(ByFood, "C", "S"), Programa.Valor("Select " & If(ByFood, "Baixa", "Expedido") & " From Entrega Where IdEntrega=(Select IdEntrega From IFood Where IdDelivery=@p0)", Ref))

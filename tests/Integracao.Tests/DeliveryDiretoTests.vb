@@ -27,7 +27,7 @@ Public Class DeliveryDiretoTests
 
     ' The status the program sent for the order, in order.
     Private Shared Function Status(Id As String) As String
-        Return String.Join(",", Bancada.Chamadas(Url, "/orders/" & Id & "/status").Select(Function(C) C.Substring(C.IndexOf("""status"":""") + 10).TrimEnd("}"c, """"c)))
+        Return String.Join(",", Plataformas.Chamadas(Url, "/orders/" & Id & "/status", True).Select(Function(C) C.Substring(C.IndexOf("""status"":""") + 10).TrimEnd("}"c, """"c)))
     End Function
 
     ' B7: store and admin tokens, the waiting orders since the login date; the delivery is saved and
@@ -40,8 +40,8 @@ Public Class DeliveryDiretoTests
         Try
             Programa.AceitarPedido = False
             Frm.ProcuraPedidosPendentesDeliveryDireto("", "")
-            Assert.Equal(2, Bancada.Chamadas(Url, "/token").Where(Function(C) C.Contains(" 200 ") And C.Contains("""appdd" & Id & """")).Count)
-            Assert.Contains(Bancada.Chamadas(Url, "/admin-api/v1/orders"), Function(C) C.Contains("dateStart=" & Today.ToString("yyyy-MM-dd")) And C.Contains("status=WAITING"))
+            Assert.Equal(2, Plataformas.Chamadas(Url, "/token", True).Where(Function(C) C.Contains(" 200 ") And C.Contains("""appdd" & Id & """")).Count)
+            Assert.Contains(Plataformas.Chamadas(Url, "/admin-api/v1/orders", True), Function(C) C.Contains("dateStart=" & Today.ToString("yyyy-MM-dd")) And C.Contains("status=WAITING"))
             Assert.Equal(36.9, CDbl(Programa.Valor("Select Total From Entrega Where NumeroPedidoDelivery=@p0", Id)))
             Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='D'", Id))
             Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Termin1 Where IdLanctoAppIntegracao=@p0 And Cartao=@p1 And Impresso='N'", IdMesa, Mesa & "   0")))
@@ -62,11 +62,11 @@ Public Class DeliveryDiretoTests
         Dim Frm = Abre("dd" & Id, Pedido(Id))
         Try
             Frm.ProcuraPedidosPendentesDeliveryDireto("", "")
-            Integracoes.Marca(Frm, Id)
+            Plataformas.Linha(Frm, Id, True)
             Frm.ComboEntregador.SelectedIndex = 0
             Frm.Button7.PerformClick()
             Assert.Equal("E", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='D'", Id))
-            Integracoes.Marca(Frm, Id)
+            Plataformas.Linha(Frm, Id, True)
             Frm.Button8.PerformClick()
             Assert.Equal("F", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='D'", Id))
             Assert.Equal("APPROVED,IN_TRANSIT,DONE", Status(Id))
@@ -88,7 +88,7 @@ Public Class DeliveryDiretoTests
         Try
             Bancada.ImportaArquivo(Frm, "Delivery Direto", Arquivo)
             Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra A Inner Join Entrega B On A.Id_Entrega=B.IdEntrega Where B.NumeroPedidoDelivery=@p0", Id)))
-            Assert.Empty(Bancada.Chamadas(Url, Id))
+            Assert.Empty(Plataformas.Chamadas(Url, Id, True))
         Finally
             Integracoes.Fecha(Frm)
             IO.File.Delete(Arquivo)

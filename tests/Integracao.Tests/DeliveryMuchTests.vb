@@ -13,14 +13,14 @@ Public Class DeliveryMuchTests
     End Function
 
     Private Function Poe(Optional Produto As String = "REFRIGERANTE LATA") As String
-        Return ApiPlataforma.Envia("POST", Api & "/_stub/orders?company=DM-CO1", Pedido(Produto))(0)("id").ToString
+        Return Plataformas.Stub("POST", Api & "/_stub/orders?company=DM-CO1", JToken.Parse(Pedido(Produto)))(0)("id").ToString
     End Function
 
     Private Function Abre(Optional Automatica As String = "S") As Form1
-        ApiPlataforma.Envia("POST", "https://auth.deliverymuch.com.br/_stub/credentials", "{'clientId':'DMID','clientSecret':'DMSEC','username':'loja@dm','password':'dm1','companies':['DM-CO1']}")
+        Plataformas.Stub("POST", "https://auth.deliverymuch.com.br/_stub/credentials", JToken.Parse("{'clientId':'DMID','clientSecret':'DMSEC','username':'loja@dm','password':'dm1','companies':['DM-CO1']}"))
         ApiPlataforma.Configura("DeliveryMuchClientID", "DMID", "DeliveryMuchClientSecret", "DMSEC", "DeliveryMuchUserName", "loja@dm", "DeliveryMuchPassword", "dm1",
                                 "AprovacaoAutomaticaIntegracaoIFoodAPI", Automatica)
-        ApiPlataforma.Envia("DELETE", Api & "/_stub/calls")
+        Plataformas.Stub("DELETE", Api & "/_stub/calls")
         VLojaDeliveryMuchAberta = False
         Return ApiPlataforma.Principal(11, "B")
     End Function
@@ -40,8 +40,8 @@ Public Class DeliveryMuchTests
         Frm.ProcuraPedidosPendentesDeliveryMuch("")
         Programa.AceitarPedido = True
 
-        Assert.Single(ApiPlataforma.Chamadas(Host, "PATCH", "/companies/DM-CO1/online"))
-        Assert.Single(ApiPlataforma.Chamadas(Host, "PATCH", "/orders/" & Id & If(Aceitar, "/accept", "/cancel")))
+        Assert.Single(Plataformas.Registros(Host, "/companies/DM-CO1/online", "PATCH"))
+        Assert.Single(Plataformas.Registros(Host, "/orders/" & Id & If(Aceitar, "/accept", "/cancel"), "PATCH"))
         Assert.Equal(If(Aceitar, "T", "R"), Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='M'", Id))
         Assert.Equal(8D, CDec(Programa.Valor("Select PVenda From Produto Where Nome=@p0", Produto)))
         Frm.Dispose()
@@ -54,7 +54,7 @@ Public Class DeliveryMuchTests
         Dim Frm = Abre()
         Dim Id = Poe()
         Frm.ProcuraPedidosPendentesDeliveryMuch("")
-        ApiPlataforma.Envia("POST", Api & "/_stub/orders/" & Id & "/cancel")
+        Plataformas.Stub("POST", Api & "/_stub/orders/" & Id & "/cancel")
         Frm.ProcuraPedidosPendentesDeliveryMuch("")
 
         Assert.Equal("C", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='M'", Id))
@@ -72,10 +72,10 @@ Public Class DeliveryMuchTests
         Frm.ProcuraPedidosPendentesDeliveryMuch("")
         Programa.Senha = "123" : Programa.Resposta = "Cliente desistiu do pedido"
         Frm.ComboEntregador.SelectedIndex = 0
-        ApiPlataforma.Marca(Frm, Id, "Integrada")
+        Plataformas.Linha(Frm, Id, True, "Integrada")
         ApiPlataforma.Pressiona(Frm, If(Acao = "Cancelar", Frm.Button6, Frm.Button7))
 
-        Assert.Single(ApiPlataforma.Chamadas(Host, "PATCH", "/orders/" & Id & If(Acao = "Cancelar", "/cancel", "/ready")))
+        Assert.Single(Plataformas.Registros(Host, "/orders/" & Id & If(Acao = "Cancelar", "/cancel", "/ready"), "PATCH"))
         Assert.Equal(If(Acao = "Cancelar", "C", "E"), Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='M'", Id))
         Assert.Equal(If(Acao = "Cancelar", "C", "N"), Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='M'", "DM" & Id))
         Frm.Dispose()
@@ -89,11 +89,11 @@ Public Class DeliveryMuchTests
         Dim Id = Poe()
         Frm.ProcuraPedidosPendentesDeliveryMuch("")
         Frm.TxTempoEntrega.Text = "40"
-        Dim Linha = ApiPlataforma.Marca(Frm, Id, "Integrada")
+        Dim Linha = Plataformas.Linha(Frm, Id, True, "Integrada")
         ApiPlataforma.Pressiona(Frm, Frm.Button10)
 
         Dim IdEntrega = CLng(Linha.Cells(3).Value)
-        Assert.Contains("""estimated_time"":40", ApiPlataforma.Chamadas(Host, "POST", "/companies/DM-CO1/offline-orders").Last()("body").ToString)
+        Assert.Contains("""estimated_time"":40", Plataformas.Registros(Host, "/companies/DM-CO1/offline-orders", "POST").Last()("body").ToString)
         Assert.Equal("L", Programa.Valor("Select Situacao From IFood Where IdEntrega=@p0 And App='M' And Situacao='L'", IdEntrega))
         Assert.True(Programa.Viu("Operação Efetuada Com Sucesso"))
         Frm.Dispose()
@@ -108,7 +108,7 @@ Public Class DeliveryMuchTests
         Frm.TxTempoEntrega.Text = "45" : Frm.TxTempoRetirada.Text = "20"
         ApiPlataforma.Pressiona(Frm, Frm.Button12)
 
-        Assert.Equal("{""delivery_time"":45,""pickup_time"":20}", ApiPlataforma.Chamadas(Host, "PATCH", "/companies/DM-CO1").Last()("body").ToString)
+        Assert.Equal("{""delivery_time"":45,""pickup_time"":20}", Plataformas.Registros(Host, "/companies/DM-CO1", "PATCH").Last()("body").ToString)
         Assert.True(Programa.Viu("Operação Efetuada Com Sucesso"))
         Frm.Dispose()
     End Sub
@@ -122,7 +122,7 @@ Public Class DeliveryMuchTests
         Frm.ProcuraPedidosPendentesDeliveryMuch(ApiPlataforma.Arquivo("DeliveryMuch", "Ped" & Id & ".Json", Lista.ToString(Newtonsoft.Json.Formatting.None)))
 
         Assert.Equal("S", Programa.Valor("Select IntegracaoManual From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='M'", "DMM" & Id))
-        Assert.Empty(ApiPlataforma.Chamadas(Host, "PATCH", Id))
+        Assert.Empty(Plataformas.Registros(Host, Id, "PATCH"))
         Frm.Dispose()
     End Sub
 
@@ -137,8 +137,8 @@ Public Class DeliveryMuchTests
         Programa.Espera(200)
 
         Assert.False(VLojaDeliveryMuchAberta)
-        Assert.False(ApiPlataforma.Envia("GET", Api & "/_stub/state")("companies").Single(Function(C) C("id").ToString = "DM-CO1").Value(Of Boolean)("is_online"))
-        Assert.Single(ApiPlataforma.Chamadas(Host, "PATCH", "/companies/DM-CO1/offline"))
+        Assert.False(Plataformas.Stub("GET", Api & "/_stub/state")("companies").Single(Function(C) C("id").ToString = "DM-CO1").Value(Of Boolean)("is_online"))
+        Assert.Single(Plataformas.Registros(Host, "/companies/DM-CO1/offline", "PATCH"))
     End Sub
 
 End Class

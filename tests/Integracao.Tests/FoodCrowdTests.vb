@@ -13,7 +13,7 @@ Public Class FoodCrowdTests
     End Function
 
     Private Function Abre() As Form1
-        ApiPlataforma.Envia("POST", Host & "/_stub/credentials", "{'apiKey':'FCK1'}")
+        Plataformas.Stub("POST", Host & "/_stub/credentials", JToken.Parse("{'apiKey':'FCK1'}"))
         ApiPlataforma.Configura("ValvonexApiKey", "FCK1")
         Return ApiPlataforma.Principal(8, "8")
     End Function
@@ -22,15 +22,15 @@ Public Class FoodCrowdTests
     ' another payment is cancelled on the platform with its reason.
     <Fact>
     Public Sub OrderListIntegratesAndConfirmsOrCancelsTheIneligible()
-        Dim Ids = ApiPlataforma.Envia("POST", Host & "/_stub/orders", "[" & Pedido("22") & "," & Pedido("7") & "]").Select(Function(P) P("orderId").ToString).ToArray
+        Dim Ids = Plataformas.Stub("POST", Host & "/_stub/orders", JToken.Parse("[" & Pedido("22") & "," & Pedido("7") & "]")).Select(Function(P) P("orderId").ToString).ToArray
         Dim Frm = Abre()
         Frm.ProcuraPedidosPendentesValvonex()
 
         Dim Cliente = Programa.Valor("Select Cliente From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='O'", Ids(0))
         Assert.Equal("Ana Prado", Programa.Valor("Select Nome From Clientes Where Codigo=@p0", Cliente))
         Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='O'", Ids(0)))
-        Assert.Single(ApiPlataforma.Chamadas("apimktprod.foodcrowd.com.br", "PUT", "/order/confirm/" & Ids(0)))
-        Assert.Contains("Status Incorreto", ApiPlataforma.Chamadas("apimktprod.foodcrowd.com.br", "PUT", "/order/cancel/" & Ids(1)).Single()("body").ToString)
+        Assert.Single(Plataformas.Registros("apimktprod.foodcrowd.com.br", "/order/confirm/" & Ids(0), "PUT"))
+        Assert.Contains("Status Incorreto", Plataformas.Registros("apimktprod.foodcrowd.com.br", "/order/cancel/" & Ids(1), "PUT").Single()("body").ToString)
         Assert.Null(Programa.Valor("Select IdEntrega From Entrega Where NumeroPedidoDelivery=@p0", Ids(1)))
         Frm.Dispose()
     End Sub
@@ -38,15 +38,15 @@ Public Class FoodCrowdTests
     ' An integrated order cancelled on the platform (status 005) is cancelled in the database.
     <Fact>
     Public Sub OrderCancelledOnThePlatformIsCancelledInTheDatabase()
-        Dim Id = ApiPlataforma.Envia("POST", Host & "/_stub/orders", Pedido("22"))(0)("orderId").ToString
+        Dim Id = Plataformas.Stub("POST", Host & "/_stub/orders", JToken.Parse(Pedido("22")))(0)("orderId").ToString
         Dim Frm = Abre()
         Frm.ProcuraPedidosPendentesValvonex()
-        ApiPlataforma.Envia("POST", Host & "/_stub/orders/" & Id & "/status", "{'status':'005'}")
+        Plataformas.Stub("POST", Host & "/_stub/orders/" & Id & "/status", JToken.Parse("{'status':'005'}"))
         Frm.ProcuraPedidosPendentesValvonex()
 
         Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='O'", Id))
         Assert.Equal("C", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='O'", Id))
-        Assert.Contains("""Cancelado""", ApiPlataforma.Chamadas("apimktprod.foodcrowd.com.br", "PUT", "/order/cancel/" & Id).Single()("body").ToString)
+        Assert.Contains("""Cancelado""", Plataformas.Registros("apimktprod.foodcrowd.com.br", "/order/cancel/" & Id, "PUT").Single()("body").ToString)
         Frm.Dispose()
     End Sub
 

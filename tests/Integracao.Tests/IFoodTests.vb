@@ -12,8 +12,8 @@ Public Class IFoodTests
     Private ReadOnly Frm As Form1
 
     Public Sub New()
-        Stub(Host, "POST", "/_stub/credentials", $"{{""clientId"":""{App}"",""clientSecret"":""s3"",""merchants"":[{{""id"":""{Loja}"",""name"":""LOJA TESTE""}}]}}")
-        Dim Aut = JObject.Parse(Stub(Host, "POST", "/_stub/authorize", $"{{""clientId"":""{App}""}}"))
+        Plataformas.Stub("POST", "https://" & Host & "/_stub/credentials", $"{{""clientId"":""{App}"",""clientSecret"":""s3"",""merchants"":[{{""id"":""{Loja}"",""name"":""LOJA TESTE""}}]}}")
+        Dim Aut = Plataformas.Stub("POST", "https://" & Host & "/_stub/authorize", $"{{""clientId"":""{App}""}}")
         Programa.Executa("Insert Into Observac(Codigo,Descricao,Codloja) Select 77,'SEM CEBOLA',2300 Where Not Exists (Select 1 From Observac Where Codigo=77)")
         Frm = Principal("1", "ClientIdIFoodMerchant", App, "ClientSecretIFoodMerchant", "s3", "IdLoja1IFoodMerchant", Loja,
                         "CodigoAutorizacaoIFoodMerchant", CStr(Aut("authorizationCode")), "authorizationCodeVerifierIFoodMerchant", CStr(Aut("authorizationCodeVerifier")))
@@ -34,13 +34,13 @@ Public Class IFoodTests
     ' A new order put in on the platform, then one poll as Timer1_Tick makes it.
     Private Function Importa(Optional Json As String = Nothing, Optional Id As String = Nothing) As String
         Id = If(Id, Novo())
-        Stub(Host, "POST", "/_stub/orders", If(Json, Pedido(Id)))
+        Plataformas.Stub("POST", "https://" & Host & "/_stub/orders", If(Json, Pedido(Id)))
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
         Return Id
     End Function
 
     Private Sub Evento(Id As String, Codigo As String, Optional Metadados As String = "{}")
-        Stub(Host, "POST", "/_stub/events", $"{{""orderId"":""{Id}"",""code"":""{Codigo}"",""metadata"":{Metadados}}}")
+        Plataformas.Stub("POST", "https://" & Host & "/_stub/events", $"{{""orderId"":""{Id}"",""code"":""{Codigo}"",""metadata"":{Metadados}}}")
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
     End Sub
 
@@ -49,11 +49,11 @@ Public Class IFoodTests
     End Function
 
     Private Function Chamou(Caminho As String) As Boolean
-        Return Chamadas(Host, Caminho).Any(Function(C) C.Split(" "c)(2).StartsWith("20"))
+        Return Plataformas.Chamadas(Host, Caminho, True).Any(Function(C) C.Split(" "c)(2).StartsWith("20"))
     End Function
 
     Private Function NaoLidos(Id As String, Optional Codigo As String = "") As Integer
-        Return JObject.Parse(Stub(Host, "GET", "/_stub/state"))("events").Count(Function(E) CStr(E("orderId")) = Id And CStr(E("code")).StartsWith(Codigo) And Not CBool(E("acknowledged")))
+        Return Plataformas.Stub("GET", "https://" & Host & "/_stub/state")("events").Count(Function(E) CStr(E("orderId")) = Id And CStr(E("code")).StartsWith(Codigo) And Not CBool(E("acknowledged")))
     End Function
 
     ' B1 and D5: the code and verifier left in Config are exchanged for tokens, written to Config;
@@ -74,7 +74,7 @@ Public Class IFoodTests
 
         Frm.XTokenIFoodMerchant.DataExpiracao = Now
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
-        Assert.Contains(Chamadas(Host, "/oauth/token"), Function(C) C.Contains(" 200 grantType=refresh_token&clientId=" & App))
+        Assert.Contains(Plataformas.Chamadas(Host, "/oauth/token", True), Function(C) C.Contains(" 200 grantType=refresh_token&clientId=" & App))
         Assert.True(Frm.XTokenIFoodMerchant.DataExpiracao > Now.AddHours(1))
     End Sub
 
@@ -88,7 +88,7 @@ Public Class IFoodTests
         Programa.AceitarPedido = False
         Dim Id = Importa()
         Assert.Equal(Ledger, Programa.Valor("Select Situacao From IFood Where IdPedidoIFood=@p0 And App='H'", Id))
-        Assert.Equal(Not Automatica, Chamadas(Host, $"/orders/{Id}/requestCancellation").Any(Function(C) C.Contains("""cancellationCode"" : 509")))
+        Assert.Equal(Not Automatica, Plataformas.Chamadas(Host, $"/orders/{Id}/requestCancellation", True).Any(Function(C) C.Contains("""cancellationCode"" : 509")))
         Assert.Equal(Automatica, Chamou($"/orders/{Id}/confirm"))
     End Sub
 
@@ -101,7 +101,7 @@ Public Class IFoodTests
         Importa(Pedido(Id, Cliente), Id)
         Assert.Equal("R", Programa.Valor("Select Situacao From IFood Where IdPedidoIFood=@p0 And App='H'", Id))
         Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Id)))
-        Assert.Contains(Chamadas(Host, $"/orders/{Id}/requestCancellation"), Function(C) C.Contains("""cancellationCode"" : 507"))
+        Assert.Contains(Plataformas.Chamadas(Host, $"/orders/{Id}/requestCancellation", True), Function(C) C.Contains("""cancellationCode"" : 507"))
     End Sub
 
     ' B1: the platform's events move the ledger (the program's confirm already gave a CFM).
@@ -121,7 +121,7 @@ Public Class IFoodTests
     <Fact>
     Public Sub B1_CollectedStoresThePickupCode()
         Dim Id = Importa()
-        Stub(Host, "POST", "/_stub/orders", Pedido(Id).Replace("""mode"":""DEFAULT""", """mode"":""DEFAULT"",""pickupCode"":""4321"""))
+        Plataformas.Stub("POST", "https://" & Host & "/_stub/orders", Pedido(Id).Replace("""mode"":""DEFAULT""", """mode"":""DEFAULT"",""pickupCode"":""4321"""))
         Evento(Id, "CLT")
         Assert.Equal("4321", Programa.Valor("Select CodigoColeta From Entrega Where NumeroPedidoDelivery=@p0", Id))
     End Sub
@@ -199,14 +199,14 @@ Public Class IFoodTests
     ' D3: the store's interruptions are listed, and the one covering today deleted.
     <Fact>
     Public Sub D3_InterruptionIsListedAndDeleted()
-        Stub(Host, "POST", "/_stub/interruptions", $"{{""merchantId"":""{Loja}"",""id"":""int1"",""description"":""Feriado"",""start"":""{Today:s}"",""end"":""{Today.AddHours(23):s}""}}")
+        Plataformas.Stub("POST", "https://" & Host & "/_stub/interruptions", $"{{""merchantId"":""{Loja}"",""id"":""int1"",""description"":""Feriado"",""start"":""{Today:s}"",""end"":""{Today.AddHours(23):s}""}}")
         Loja5()
         Frm.Button15.PerformClick()
         Assert.Contains(Frm.DataGridRequisicao.Rows.Cast(Of DataGridViewRow), Function(L) CStr(L.Cells(2).Value).Contains("Id-Interrupção: int1 - Descrição: Feriado"))
         Frm.TxIdInterrupcao.Text = "int1"
         Frm.Button4.PerformClick()
         Assert.True(Programa.Viu("Interrupção=int1 - Deletada"))
-        Assert.Empty(JObject.Parse(Stub(Host, "GET", "/_stub/state"))("interruptions").Where(Function(I) CStr(I("merchantId")) = Loja))
+        Assert.Empty(Plataformas.Stub("GET", "https://" & Host & "/_stub/state")("interruptions").Where(Function(I) CStr(I("merchantId")) = Loja))
     End Sub
 
     ' D4: the store's details go to the request grid.
@@ -227,7 +227,7 @@ Public Class IFoodTests
                               If Not (TypeOf F Is FrmSenha AndAlso F.Text.Contains("Autorização")) Then Return False
                               If Codigo = "" Then
                                   Dim UserCode = Programa.Mensagens.Last(Function(M) M.StartsWith("IFoodMerchant -  ")).Substring(17)
-                                  Codigo = CStr(JObject.Parse(Stub(Host, "GET", "/_stub/authorize?userCode=" & UserCode))("authorizationCode"))
+                                  Codigo = CStr(Plataformas.Stub("GET", "https://" & Host & "/_stub/authorize?userCode=" & UserCode)("authorizationCode"))
                               End If
                               F.BeginInvoke(Sub()
                                                 DirectCast(F, FrmSenha).TxSenha.Text = Codigo
@@ -240,7 +240,7 @@ Public Class IFoodTests
         Assert.True(Programa.Viu("Operação Efetuada Com Sucesso"))
         Assert.Equal(Codigo, Programa.Valor("Select CodigoAutorizacaoIFoodMerchant From Config"))
         Assert.Equal(Frm.XTokenIFoodMerchant.accessToken, Programa.Valor("Select AccessTokenIFoodMerchant From Config"))
-        Assert.Contains(Chamadas(Host, "/oauth/userCode"), Function(C) C.EndsWith("clientId=" & App & "&undefined="))
+        Assert.Contains(Plataformas.Chamadas(Host, "/oauth/userCode", True), Function(C) C.EndsWith("clientId=" & App & "&undefined="))
     End Sub
 
     ' C2: "Cancelar" asks the permission password and a reason, then requests the cancellation.
@@ -249,9 +249,9 @@ Public Class IFoodTests
         Dim Id = Importa()
         Programa.Senha = "123"
         Programa.Atende = Function(F) Responde(F, "Cliente desistiu do pedido")
-        Marca(Frm, Id)
+        Plataformas.Linha(Frm, Id, True)
         Frm.Button6.PerformClick()
-        Assert.Contains(Chamadas(Host, $"/orders/{Id}/requestCancellation"), Function(C) C.Contains("""reason"" : ""Cliente desistiu do pedido"""))
+        Assert.Contains(Plataformas.Chamadas(Host, $"/orders/{Id}/requestCancellation", True), Function(C) C.Contains("""reason"" : ""Cliente desistiu do pedido"""))
         Assert.Equal("C", Situacao(Id))
         Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0", Id))
     End Sub
@@ -264,7 +264,7 @@ Public Class IFoodTests
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
         Programa.Executa("Update Empresa Set Marca='SAT'")
         Try
-            Marca(Frm, Id)
+            Plataformas.Linha(Frm, Id, True)
             Frm.ComboEntregador.SelectedIndex = 0
             Frm.CheckCFe.Checked = True
             Frm.Button7.PerformClick()
@@ -283,7 +283,7 @@ Public Class IFoodTests
         Dim Id = Novo()
         Importa(Pedido(Id).Replace("""mode"":""DEFAULT""", """mode"":""TAKEOUT"""), Id)
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
-        Marca(Frm, Id)
+        Plataformas.Linha(Frm, Id, True)
         Frm.Button19.PerformClick()
         Assert.True(Chamou($"/orders/{Id}/readyToPickup"))
         Assert.Equal("E", Situacao(Id))
@@ -294,7 +294,7 @@ Public Class IFoodTests
     Public Sub C6_LogisticsIsRequested()
         Dim Id = Importa()
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
-        Marca(Frm, Id)
+        Plataformas.Linha(Frm, Id, True)
         Frm.Button10.PerformClick()
         Assert.True(Chamou($"/orders/{Id}/readyToPickup"))
         Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From IFood Where App='H' And Situacao='L' And NumEntrega=(Select Numero From Entrega Where NumeroPedidoDelivery=@p0)", Id)))
@@ -325,23 +325,23 @@ Public Class IFoodTests
         Frm.Button9.PerformClick()
         IO.File.Delete(Arquivo)
         Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Id)))
-        Assert.Empty(Chamadas(Host, Id))
+        Assert.Empty(Plataformas.Chamadas(Host, Id, True))
     End Sub
 
     ' Timer1_Tick polls one platform a tick, in the order of FonteDeIntegracao: iFood, then Wabiz.
     <Fact>
     Public Sub Timer1_TickPollsEachSetPlatformInTurn()
         Dim Conta = Novo()
-        Stub("delivery.wabiz.com.br", "POST", "/_stub/credentials", $"{{""username"":""{Conta}"",""password"":""pw""}}")
+        Plataformas.Stub("POST", "https://delivery.wabiz.com.br/_stub/credentials", $"{{""username"":""{Conta}"",""password"":""pw""}}")
         Configura("EmailLoginWabiz", Conta, "SenhaLoginWabiz", "pw")
         FonteDeIntegracao = "1   5" & Space(21)
-        Dim Ifood = Chamadas(Host, "events:polling").Count, Wabiz = Chamadas("delivery.wabiz.com.br", "orders/pending").Count
+        Dim Ifood = Plataformas.Chamadas(Host, "events:polling", True).Count, Wabiz = Plataformas.Chamadas("delivery.wabiz.com.br", "orders/pending", True).Count
         Tique(Frm)
-        Assert.Equal(Ifood + 1, Chamadas(Host, "events:polling").Count)
-        Assert.Equal(Wabiz, Chamadas("delivery.wabiz.com.br", "orders/pending").Count)
+        Assert.Equal(Ifood + 1, Plataformas.Chamadas(Host, "events:polling", True).Count)
+        Assert.Equal(Wabiz, Plataformas.Chamadas("delivery.wabiz.com.br", "orders/pending", True).Count)
         Tique(Frm)
-        Assert.Equal(Ifood + 1, Chamadas(Host, "events:polling").Count)
-        Assert.Equal(Wabiz + 1, Chamadas("delivery.wabiz.com.br", "orders/pending").Count)
+        Assert.Equal(Ifood + 1, Plataformas.Chamadas(Host, "events:polling", True).Count)
+        Assert.Equal(Wabiz + 1, Plataformas.Chamadas("delivery.wabiz.com.br", "orders/pending", True).Count)
     End Sub
 
 End Class

@@ -1,7 +1,4 @@
-Imports System.Net
 Imports System.Reflection
-Imports System.Text
-Imports Newtonsoft.Json.Linq
 
 ' The platform jobs begin behind the licence check (the seed licenses no integration): Form1 is
 ' opened with Module1's globals as FrmLogin sets them after the check, and its job methods are
@@ -14,27 +11,12 @@ Public Module Integracoes
         Return Guid.NewGuid.ToString
     End Function
 
-    Public Function Stub(Host As String, Metodo As String, Caminho As String, Optional Corpo As String = "") As String
-        Using W As New WebClient With {.Encoding = Encoding.UTF8}
-            W.Headers(HttpRequestHeader.ContentType) = "application/json"
-            If Metodo = "GET" Then Return W.DownloadString("https://" & Host & Caminho)
-            Return W.UploadString("https://" & Host & Caminho, Metodo, Corpo)
-        End Using
-    End Function
-
-    ' The calls the program made on Host whose path holds Parte: "METHOD path status body" each.
-    Public Function Chamadas(Host As String, Parte As String) As List(Of String)
-        Return JArray.Parse(Stub(Host, "GET", "/_stub/calls?path=" & Uri.EscapeDataString(Parte))).
-            Select(Function(C) $"{C("method")} {C("path")} {C("status")} {C("body")}").ToList
-    End Function
-
-    ' Writes Config's columns (name, value, ...) and loads them as FrmLogin does (PegaPastasConfig).
+    ' ApiPlataforma.Configura, the columns kept for Fecha to put back.
     Public Sub Configura(ParamArray Valores() As Object)
+        ApiPlataforma.Configura(Valores)
         For I = 0 To Valores.Length - 1 Step 2
-            Programa.Executa("Update Config Set " & Valores(I) & "=@p0", Valores(I + 1))
             If Not Colunas.Contains(Valores(I)) Then Colunas.Add(Valores(I))
         Next
-        PegaPastasConfig()
     End Sub
 
     ' Form1 as FrmLogin opens it after the licence check, with the platform codes at their places
@@ -71,13 +53,6 @@ Public Module Integracoes
         PegaPastasConfig()
         FonteDeIntegracao = ""
     End Sub
-
-    ' The grid row of a platform order (column 10), ticked for the operator's buttons.
-    Public Function Marca(Frm As Form1, Id As String) As DataGridViewRow
-        Dim Linha = Frm.DataGridView1.Rows.Cast(Of DataGridViewRow).Last(Function(L) CStr(L.Cells(10).Value).Trim = Id)
-        Linha.Cells(0).Value = True
-        Return Linha
-    End Function
 
     ' Answers the Interaction.InputBox (a plain Form) with Texto, and OpenFileDialog with Arquivo.
     Public Function Responde(F As Form, Texto As String, Optional Arquivo As String = "") As Boolean

@@ -42,7 +42,7 @@ Public Class MelrelioTests
         Try
             Programa.AceitarPedido = False
             Frm.ProcuraPedidosPendentesMelrelio("")
-            Assert.Contains(Bancada.Chamadas(Url, "/v1/order/pending"), Function(C) C.Contains(Today.ToString("yyyy-MM-dd")) And C.Contains(Today.AddDays(1).ToString("yyyy-MM-dd")) And C.Contains(" 200 "))
+            Assert.Contains(Plataformas.Chamadas(Url, "/v1/order/pending", True), Function(C) C.Contains(Today.ToString("yyyy-MM-dd")) And C.Contains(Today.AddDays(1).ToString("yyyy-MM-dd")) And C.Contains(" 200 "))
             Assert.Equal("T", Situacao(Id))
             Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra A Inner Join Entrega B On A.Id_Entrega=B.IdEntrega Where B.NumeroPedidoDelivery=@p0", Id)))
             Assert.Equal("Realizado,Em Preparo", Etapas(Id))
@@ -60,7 +60,7 @@ Public Class MelrelioTests
         Dim Frm = Abre(Id, Pedido(Id, Today))
         Try
             Frm.ProcuraPedidosPendentesMelrelio("")
-            Integracoes.Marca(Frm, Id)
+            Plataformas.Linha(Frm, Id, True)
             Frm.ComboEntregador.SelectedIndex = 0
             Frm.Button7.PerformClick()
             Assert.Equal("E", Situacao(Id))
@@ -80,7 +80,7 @@ Public Class MelrelioTests
         Try
             Bancada.ImportaArquivo(Frm, "Melrelio", Arquivo)
             Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra A Inner Join Entrega B On A.Id_Entrega=B.IdEntrega Where B.NumeroPedidoDelivery=@p0", Id)))
-            Assert.Empty(Bancada.Chamadas(Url, Id))
+            Assert.Empty(Plataformas.Chamadas(Url, Id, True))
         Finally
             Integracoes.Fecha(Frm)
             IO.File.Delete(Arquivo)

@@ -27,7 +27,7 @@ Public Class NeemoTests
 
     ' The status calls the program made for the order: "PUT status token".
     Private Shared Function Status(Id As String) As List(Of String)
-        Return Bancada.Chamadas(Url, "/order/" & Id).Where(Function(C) C.StartsWith("PUT ")).Select(Function(C) C.Substring(C.IndexOf(" 200 ") + 5)).ToList
+        Return Plataformas.Chamadas(Url, "/order/" & Id, True).Where(Function(C) C.StartsWith("PUT ")).Select(Function(C) C.Substring(C.IndexOf(" 200 ") + 5)).ToList
     End Function
 
     ' B3: list and detail, then accepted by the operator (or automatically) with status 1, saved with
@@ -42,7 +42,7 @@ Public Class NeemoTests
         Try
             Programa.AceitarPedido = Aceita
             Frm.ProcuraPedidosPendentesNeemo("")
-            Assert.Contains(Bancada.Chamadas(Url, "/api/integration/v1/order"), Function(C) C.StartsWith("POST /api/integration/v1/order 200 token_account=nm" & Id & "&created_at=" & Today.ToString("yyyy-MM-dd")))
+            Assert.Contains(Plataformas.Chamadas(Url, "/api/integration/v1/order", True), Function(C) C.StartsWith("POST /api/integration/v1/order 200 token_account=nm" & Id & "&created_at=" & Today.ToString("yyyy-MM-dd")))
             If Aceita Or Automatica Then
                 Dim IdEntrega = CLng(Programa.Valor("Select IdEntrega From IFood Where IdDelivery=@p0 And App='N' And Situacao='T'", Id))
                 Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra Where Id_Entrega=@p0 And Impresso='N'", IdEntrega)))
@@ -97,7 +97,7 @@ Public Class NeemoTests
     Private Shared Function Importado(Id As String) As Form1
         Dim Frm = Abre(Id, True)
         Frm.ProcuraPedidosPendentesNeemo("")
-        Integracoes.Marca(Frm, Id)
+        Plataformas.Linha(Frm, Id, True)
         Return Frm
     End Function
 
@@ -127,7 +127,7 @@ Public Class NeemoTests
             Frm.ComboEntregador.SelectedIndex = 0
             Frm.Button7.PerformClick()
             Assert.Equal("E", Situacao(Id))
-            Integracoes.Marca(Frm, Id)
+            Plataformas.Linha(Frm, Id, True)
             Frm.Button8.PerformClick()
             Assert.Equal("F", Situacao(Id))
             Assert.Equal({"1", "4", "2"}, Status(Id).Select(Function(C) C.Substring(C.Length - 1)))

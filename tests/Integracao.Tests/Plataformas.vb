@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Net
 Imports System.Text
+Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 ' The platforms' stand-ins (stubs/platforms) as a tester reaches them, and the main window as FrmLogin
@@ -9,12 +10,13 @@ Imports Newtonsoft.Json.Linq
 ' the job as Timer1_Tick calls it.
 Public Class Plataformas
 
-    ' A call to a stand-in; Corpo is JSON text or an object written as JSON.
+    ' A call to a stand-in; Corpo is text sent as it is (JSON or not), a JToken sent on one line (so
+    ' JToken.Parse lets a body be written with single quotes: 'a':'b'), or an object written as JSON.
     Public Shared Function Stub(Metodo As String, Url As String, Optional Corpo As Object = Nothing) As JToken
         Dim Pedido = CType(WebRequest.Create(Url), HttpWebRequest)
         Pedido.Method = Metodo
         If Corpo IsNot Nothing Then
-            Dim Bytes = Encoding.UTF8.GetBytes(If(TypeOf Corpo Is String, CStr(Corpo), JToken.FromObject(Corpo).ToString))
+            Dim Bytes = Encoding.UTF8.GetBytes(If(TypeOf Corpo Is String, CStr(Corpo), If(TypeOf Corpo Is JToken, DirectCast(Corpo, JToken).ToString(Formatting.None), JToken.FromObject(Corpo).ToString)))
             Pedido.ContentType = "application/json"
             Using Fluxo = Pedido.GetRequestStream
                 Fluxo.Write(Bytes, 0, Bytes.Length)
@@ -26,18 +28,22 @@ Public Class Plataformas
         End Using
     End Function
 
-    ' The calls the program made on a stand-in whose path holds Caminho: "METHOD path" each.
-    Public Shared Function Chamadas(Base As String, Optional Caminho As String = "") As List(Of String)
-        Return Stub("GET", Base & "/_stub/calls?path=" & Uri.EscapeDataString(Caminho)).Select(Function(C) CStr(C("method")) & " " & CStr(C("path"))).ToList
+    ' The calls the program made on a stand-in (a base URL, or a host reached by https) whose path
+    ' holds Caminho, as the stand-in records them, only those of Metodo when it is given.
+    Public Shared Function Registros(Base As String, Optional Caminho As String = "", Optional Metodo As String = Nothing) As List(Of JToken)
+        If Not Base.Contains("://") Then Base = "https://" & Base
+        Return Stub("GET", Base & "/_stub/calls?path=" & Uri.EscapeDataString(Caminho)).Where(Function(C) Metodo Is Nothing OrElse CStr(C("method")) = Metodo).ToList
+    End Function
+
+    ' The same calls as text: "METHOD path" each, or with Inteiras "METHOD path?query status body".
+    Public Shared Function Chamadas(Base As String, Optional Caminho As String = "", Optional Inteiras As Boolean = False) As List(Of String)
+        Return Registros(Base, Caminho).Select(Function(C) If(Inteiras, $"{C("method")} {C("path")}{C("query")} {C("status")} {C("body")}", $"{C("method")} {C("path")}")).ToList
     End Function
 
     Public Shared Function Principal(Codigo As Char, ParamArray Config() As Object) As Form1
         Programa.Inicia()
         For Each F In Application.OpenForms.OfType(Of Form1).ToList : F.Dispose() : Next
-        For I = 0 To Config.Length - 1 Step 2
-            Programa.Executa("Update Config Set " & CStr(Config(I)) & "=@p0", Config(I + 1))
-        Next
-        PegaPastasConfig()
+        ApiPlataforma.Configura(Config)
         Dim Posicao = "123456789ABCDEFGHIJKLMNOPQ".IndexOf(Codigo)
         FonteDeIntegracao = New String(" "c, Posicao) & Codigo & New String(" "c, 25 - Posicao)
         Operador = "1"
@@ -60,9 +66,17 @@ Public Class Plataformas
         Return (Now.Ticks \ 10000 Mod 1000000000).ToString
     End Function
 
-    ' The grid row of a platform order (column 10 holds the platform's id).
-    Public Shared Function Linha(Principal As Form1, Id As String) As DataGridViewRow
-        Return Principal.DataGridView1.Rows.Cast(Of DataGridViewRow).Last(Function(L) CStr(L.Cells(10).Value) = Id)
+    ' The grid row of a platform order (column 10 holds the platform's id), ticked for the operator's
+    ' buttons with Marcar; with Situacao (column 2) it is the only row left ticked.
+    Public Shared Function Linha(Principal As Form1, Id As String, Optional Marcar As Boolean = False, Optional Situacao As String = Nothing) As DataGridViewRow
+        Dim Linhas = Principal.DataGridView1.Rows.Cast(Of DataGridViewRow)
+        Dim Dela = Function(L As DataGridViewRow) Trim(CStr(L.Cells(10).Value)) = Id AndAlso (Situacao Is Nothing OrElse CStr(L.Cells(2).Value) = Situacao)
+        If Situacao IsNot Nothing Then
+            For Each L In Linhas : L.Cells(0).Value = Dela(L) : Next
+        End If
+        Dim Achada = Linhas.Last(Dela)
+        If Marcar Then Achada.Cells(0).Value = True
+        Return Achada
     End Function
 
 End Class

@@ -14,9 +14,6 @@ Public Class PrincipalTests
         Return F
     End Function
 
-    Private Shared Sub Tick(F As Form1)
-        GetType(Form1).GetMethod("Timer1_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(F, {F, EventArgs.Empty})
-    End Sub
 
     ' A delivery as an integration leaves it: Entrega, its item, and the IFood ledger row 'T'.
     Private Shared Function NovoPedido(IdDelivery As String, Cliente As String) As Long
@@ -93,7 +90,7 @@ Public Class PrincipalTests
         Programa.Executa("Insert Into Entrega (Numero, NomCliente, DataC, Aplicacao, Baixa, Expedido) Values (@p0, 'BALCAO', GetDate(), 'T', 'N', 'S')", Numero)
         Dim F = Abre()
         F.Button5.PerformClick()
-        Tick(F)
+        Tique(F)
         Dim Linha = F.DataGridView2.Rows.Cast(Of DataGridViewRow).Single(Function(R) CStr(R.Cells(8).Value) = Numero.ToString)
         Assert.Equal("TaltatixTouch", Linha.Cells(1).Value)
         Assert.Equal("Expedida", Linha.Cells(2).Value)
@@ -109,7 +106,7 @@ Public Class PrincipalTests
         RequisitarMacServidor = True
         Dim Antes = CInt(Programa.Valor("Select Count(*) From LOGOPERACIONAL Where Entidade = 'Timer_Tick-Timer' And DescricaoTexto Like '%xp_cmdshell%'"))
         For I = 1 To 10
-            Tick(F)
+            Tique(F)
         Next
         Assert.Equal(Antes + 1, CInt(Programa.Valor("Select Count(*) From LOGOPERACIONAL Where Entidade = 'Timer_Tick-Timer' And DescricaoTexto Like '%xp_cmdshell%'")))
         Assert.Contains(F.DataGridRequisicao.Rows.Cast(Of DataGridViewRow), Function(R) CStr(R.Cells(2).Value).StartsWith("Falha - "))

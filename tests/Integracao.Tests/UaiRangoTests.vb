@@ -12,12 +12,12 @@ Public Class UaiRangoTests
     End Function
 
     Private Function Poe(Estabelecimento As String, Optional Tipo As String = "delivery") As String
-        Return ApiPlataforma.Envia("POST", Host & "/_stub/orders?estabelecimento=" & Estabelecimento, Pedido(Tipo))(0)("cod_pedido").ToString
+        Return Plataformas.Stub("POST", Host & "/_stub/orders?estabelecimento=" & Estabelecimento, JToken.Parse(Pedido(Tipo)))(0)("cod_pedido").ToString
     End Function
 
     Private Function Abre(Optional Automatica As String = "S") As Form1
-        ApiPlataforma.Envia("POST", Host & "/_stub/credentials", "{'token':'UR-CONTA','establishments':[{'id_estabelecimento':'811','nome':'Loja Centro','token':'UR-TE1'}," &
-                            "{'id_estabelecimento':'812','nome':'Loja Bairro','token':'UR-TE2'},{'id_estabelecimento':'813','nome':'Loja Nova','token':'UR-TE3'}]}")
+        Plataformas.Stub("POST", Host & "/_stub/credentials", JToken.Parse("{'token':'UR-CONTA','establishments':[{'id_estabelecimento':'811','nome':'Loja Centro','token':'UR-TE1'}," &
+                            "{'id_estabelecimento':'812','nome':'Loja Bairro','token':'UR-TE2'},{'id_estabelecimento':'813','nome':'Loja Nova','token':'UR-TE3'}]}"))
         ApiPlataforma.Configura("TokenUaiRango", "UR-CONTA", "TokenEstabelecimentoUaiRango", "UR-TE1", "IdEstabelecimentoUaiRango", "811",
                                 "TokenEstabelecimento1UaiRango", "UR-TE2", "IdEstabelecimento1UaiRango", "812", "AprovacaoAutomaticaIntegracaoIFoodAPI", Automatica)
         Return ApiPlataforma.Principal(10, "A")
@@ -44,7 +44,7 @@ Public Class UaiRangoTests
 
         For Each Cod In Cods
             Assert.Equal(If(Aceitar, "T", "R"), Situacao(Cod))
-            Assert.Single(ApiPlataforma.Chamadas("www.uairango.com", "POST", If(Aceitar, "/confirma/", "/cancela/") & Cod))
+            Assert.Single(Plataformas.Registros("www.uairango.com", If(Aceitar, "/confirma/", "/cancela/") & Cod, "POST"))
             Assert.Equal(If(Aceitar, 1, 0), CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='R'", Cod)))
         Next
         Frm.Dispose()
@@ -55,7 +55,7 @@ Public Class UaiRangoTests
         Dim Frm = Abre()
         Dim Cod = Poe("811")
         Frm.ProcuraPedidosPendentesUaiRango("")
-        ApiPlataforma.Envia("POST", Host & "/_stub/orders/" & Cod & "/status", "{'status':'cancelado'}")
+        Plataformas.Stub("POST", Host & "/_stub/orders/" & Cod & "/status", JToken.Parse("{'status':'cancelado'}"))
         Frm.ProcuraPedidosPendentesUaiRango("")
 
         Assert.Equal("C", Situacao(Cod))
@@ -70,10 +70,10 @@ Public Class UaiRangoTests
         Dim Cod = Poe("812")
         Frm.ProcuraPedidosPendentesUaiRango("")
         Programa.Senha = "123" : Programa.Resposta = "Cliente desistiu do pedido"
-        ApiPlataforma.Marca(Frm, Cod, "Integrada")
+        Plataformas.Linha(Frm, Cod, True, "Integrada")
         ApiPlataforma.Pressiona(Frm, Frm.Button6)
 
-        Assert.Single(ApiPlataforma.Chamadas("www.uairango.com", "POST", "/cancela/" & Cod))
+        Assert.Single(Plataformas.Registros("www.uairango.com", "/cancela/" & Cod, "POST"))
         Assert.Equal("C", Situacao(Cod))
         Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='R'", Cod))
         Frm.Dispose()
@@ -87,11 +87,11 @@ Public Class UaiRangoTests
         Dim Frm = Abre()
         Dim Cod = Poe("811", Tipo)
         Frm.ProcuraPedidosPendentesUaiRango("")
-        ApiPlataforma.Marca(Frm, Cod, "Integrada")
+        Plataformas.Linha(Frm, Cod, True, "Integrada")
         Frm.ComboEntregador.SelectedIndex = 0
         ApiPlataforma.Pressiona(Frm, If(Tipo = "delivery", Frm.Button7, Frm.Button19))
 
-        Assert.Single(ApiPlataforma.Chamadas("www.uairango.com", "POST", "/notifica/" & Cod))
+        Assert.Single(Plataformas.Registros("www.uairango.com", "/notifica/" & Cod, "POST"))
         Assert.Equal("E", Situacao(Cod))
         Assert.Equal(Expedido, Programa.Valor("Select Expedido From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='R'", Cod))
         Frm.Dispose()
@@ -127,7 +127,7 @@ Public Class UaiRangoTests
     <Fact>
     Public Sub LinkStoreByTokenLinksItOnce()
         Dim Frm = Abre()
-        ApiPlataforma.Envia("POST", Host & "/_stub/credentials", "{'token':'UR-CONTA2','establishments':[{'id_estabelecimento':'821','nome':'Loja Sul','token':'UR-TE21'}]}")
+        Plataformas.Stub("POST", Host & "/_stub/credentials", JToken.Parse("{'token':'UR-CONTA2','establishments':[{'id_estabelecimento':'821','nome':'Loja Sul','token':'UR-TE21'}]}"))
         ApiPlataforma.Configura("TokenUaiRango", "UR-CONTA2")
         Frm.ComboBox4.Text = "UaiRango"
         For Vez = 1 To 2

@@ -6,12 +6,12 @@ Public Class UberEatsTests
     Private Const Api = "https://api.uber.com"
 
     Private Function Abre(Automatica As String) As Form1
-        ApiPlataforma.Envia("POST", "https://login.uber.com/_stub/credentials", "{'clientId':'UEC1','clientSecret':'UES1','stores':['UE-LOJA1','UE-LOJA2']}")
-        ApiPlataforma.Envia("POST", "https://maps.googleapis.com/_stub/credentials", "{'key':'YOUR_GOOGLE_API_KEY'}")
-        ApiPlataforma.Envia("POST", "https://maps.googleapis.com/_stub/places", "{'place_id':'UE-PLACE1','address_components':[" &
+        Plataformas.Stub("POST", "https://login.uber.com/_stub/credentials", JToken.Parse("{'clientId':'UEC1','clientSecret':'UES1','stores':['UE-LOJA1','UE-LOJA2']}"))
+        Plataformas.Stub("POST", "https://maps.googleapis.com/_stub/credentials", JToken.Parse("{'key':'YOUR_GOOGLE_API_KEY'}"))
+        Plataformas.Stub("POST", "https://maps.googleapis.com/_stub/places", JToken.Parse("{'place_id':'UE-PLACE1','address_components':[" &
             "{'long_name':'123','short_name':'123','types':['street_number']},{'long_name':'Rua das Flores','short_name':'R. das Flores','types':['route']}," &
             "{'long_name':'Jardins','short_name':'Jardins','types':['sublocality_level_1','sublocality']},{'long_name':'São Paulo','short_name':'São Paulo','types':['administrative_area_level_2']}," &
-            "{'long_name':'São Paulo','short_name':'SP','types':['administrative_area_level_1']},{'long_name':'01234-000','short_name':'01234-000','types':['postal_code']}]}")
+            "{'long_name':'São Paulo','short_name':'SP','types':['administrative_area_level_1']},{'long_name':'01234-000','short_name':'01234-000','types':['postal_code']}]}"))
         ApiPlataforma.Configura("client_id_UberEats", "UEC1", "client_secret_UberEats", "UES1", "id_loja_UberEats", "UE-LOJA1", "id_loja_UberEats2", "UE-LOJA2",
                                 "AprovacaoAutomaticaIntegracaoIFoodAPI", Automatica)
         Return ApiPlataforma.Principal(9, "9")
@@ -24,7 +24,7 @@ Public Class UberEatsTests
         "'total_fee':{'amount':600,'currency_code':'BRL','formatted_amount':'R$6.00'}}}}"
 
     Private Function Poe(Loja As String) As String
-        Return ApiPlataforma.Envia("POST", Api & "/_stub/orders?store=" & Loja, Pedido)(0)("id").ToString
+        Return Plataformas.Stub("POST", Api & "/_stub/orders?store=" & Loja, JToken.Parse(Pedido))(0)("id").ToString
     End Function
 
     ' STD-IMPORT: accepted by the operator or automatically, the order is inserted with the address
@@ -41,7 +41,7 @@ Public Class UberEatsTests
         Programa.AceitarPedido = True
 
         Dim Chamada = If(Aceitar, "/accept_pos_order", "/deny_pos_order")
-        Assert.Single(ApiPlataforma.Chamadas("api.uber.com", "POST", Id & Chamada))
+        Assert.Single(Plataformas.Registros("api.uber.com", Id & Chamada, "POST"))
         Assert.Equal(If(Aceitar, "T", "R"), Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='U'", Id))
         Assert.Equal(If(Aceitar, "Rua das Flores -  123", Nothing), Programa.Valor("Select Endereco From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='U'", Id))
         Frm.Dispose()
@@ -56,7 +56,7 @@ Public Class UberEatsTests
         Dim Primeiro = Poe("UE-LOJA1")
         Dim Segundo = Poe("UE-LOJA2")
         Frm.ProcuraPedidosPendentesUberEats(True, False, "")
-        ApiPlataforma.Envia("POST", Api & "/_stub/orders/" & Primeiro & "/cancel")
+        Plataformas.Stub("POST", Api & "/_stub/orders/" & Primeiro & "/cancel")
         Frm.ProcuraPedidosPendentesUberEats(False, True, "")
         Frm.ProcuraPedidosPendentesUberEats(True, False, "")
 
@@ -74,10 +74,10 @@ Public Class UberEatsTests
         Dim Id = Poe("UE-LOJA1")
         Frm.ProcuraPedidosPendentesUberEats(True, False, "")
         Programa.Senha = "123" : Programa.Resposta = "Cliente desistiu do pedido"
-        ApiPlataforma.Marca(Frm, Id, "Integrada")
+        Plataformas.Linha(Frm, Id, True, "Integrada")
         ApiPlataforma.Pressiona(Frm, Frm.Button6)
 
-        Assert.Single(ApiPlataforma.Chamadas("api.uber.com", "POST", Id & "/deny_pos_order"))
+        Assert.Single(Plataformas.Registros("api.uber.com", Id & "/deny_pos_order", "POST"))
         Assert.Equal("C", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='U'", Id))
         Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='U'", Id))
         Frm.Dispose()
@@ -92,7 +92,7 @@ Public Class UberEatsTests
         Frm.ProcuraPedidosPendentesUberEats(False, False, Texto)
 
         Assert.Equal("S", Programa.Valor("Select IntegracaoManual From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='U'", Id))
-        Assert.Empty(ApiPlataforma.Chamadas("api.uber.com", "POST", Id))
+        Assert.Empty(Plataformas.Registros("api.uber.com", Id, "POST"))
         Frm.Dispose()
     End Sub
 

@@ -11,7 +11,7 @@ Public Class WabizTests
     Private ReadOnly Frm As Form1
 
     Public Sub New()
-        Stub(Host, "POST", "/_stub/credentials", $"{{""username"":""{Conta}"",""password"":""pw""}}")
+        Plataformas.Stub("POST", "https://" & Host & "/_stub/credentials", $"{{""username"":""{Conta}"",""password"":""pw""}}")
         Frm = Principal("5", "EmailLoginWabiz", Conta, "SenhaLoginWabiz", "pw")
     End Sub
 
@@ -29,14 +29,14 @@ Public Class WabizTests
     ' A new order put in on the platform, then one poll as Timer1_Tick makes it.
     Private Function Importa(Optional Servico As String = "delivery") As String
         Dim Numero = New Random().Next(100000000, 999999999)
-        Stub(Host, "POST", "/_stub/orders?account=" & Conta, Pedido(Numero, Servico))
+        Plataformas.Stub("POST", "https://" & Host & "/_stub/orders?account=" & Conta, Pedido(Numero, Servico))
         Frm.ProcuraPedidosPendentesWabiz("")
         Return Numero.ToString
     End Function
 
     ' The newOrderStatus values the program posted for the order, in order.
     Private Function Estados(Numero As String) As String
-        Dim Ordem = JObject.Parse(Stub(Host, "GET", "/_stub/state"))("orders").Where(Function(O) CStr(O("orderNumber")) = Numero).Single
+        Dim Ordem = Plataformas.Stub("GET", "https://" & Host & "/_stub/state")("orders").Where(Function(O) CStr(O("orderNumber")) = Numero).Single
         Return String.Join(",", Ordem("statusCalls").Select(Function(C) CStr(C("newOrderStatus"))))
     End Function
 
@@ -70,8 +70,8 @@ Public Class WabizTests
     <Fact>
     Public Sub B5_OrderCancelledOnThePlatformIsCancelled()
         Dim Numero = Importa(), Outro = New Random().Next(100000000, 999999999)
-        Stub(Host, "POST", $"/_stub/orders/{Numero}/status", "{""status"":""7""}")
-        Stub(Host, "POST", "/_stub/orders?account=" & Conta, Pedido(Outro))
+        Plataformas.Stub("POST", "https://" & Host & $"/_stub/orders/{Numero}/status", "{""status"":""7""}")
+        Plataformas.Stub("POST", "https://" & Host & "/_stub/orders?account=" & Conta, Pedido(Outro))
         Tique(Frm)
         Assert.Equal("C", Baixa(Numero))
         Assert.Equal("C", Situacao(Numero))
@@ -84,7 +84,7 @@ Public Class WabizTests
         Dim Numero = Importa()
         Programa.Senha = "123"
         Programa.Atende = Function(F) Responde(F, "Cliente desistiu do pedido")
-        Marca(Frm, Numero)
+        Plataformas.Linha(Frm, Numero, True)
         Frm.Button6.PerformClick()
         Assert.Equal("2,7", Estados(Numero))
         Assert.Equal("C", Situacao(Numero))
@@ -98,7 +98,7 @@ Public Class WabizTests
         Dim Numero = Importa()
         Programa.Executa("Update Empresa Set NFCe='S'")
         Try
-            Marca(Frm, Numero)
+            Plataformas.Linha(Frm, Numero, True)
             Frm.ComboEntregador.SelectedIndex = 0
             Frm.CheckCFe.Checked = True
             Frm.Button7.PerformClick()
@@ -107,7 +107,7 @@ Public Class WabizTests
         End Try
         Assert.Equal("E", Situacao(Numero))
         Assert.Equal("X", Programa.Valor("Select StatusEnvio From NFCe Where IdEntrega=(Select IdEntrega From Entrega Where NumeroPedidoDelivery=@p0 And Expedido='S')", Numero))
-        Marca(Frm, Numero)
+        Plataformas.Linha(Frm, Numero, True)
         Frm.Button8.PerformClick()
         Assert.Equal("2,5,6", Estados(Numero))
         Assert.Equal("F", Situacao(Numero))
@@ -117,7 +117,7 @@ Public Class WabizTests
     <Fact>
     Public Sub C4_PickupIsCollected()
         Dim Numero = Importa("pickup")
-        Marca(Frm, Numero)
+        Plataformas.Linha(Frm, Numero, True)
         Frm.Button19.PerformClick()
         Assert.Equal("2,5", Estados(Numero))
         Assert.Equal("E", Situacao(Numero))
@@ -151,7 +151,7 @@ Public Class WabizTests
         Frm.Button9.PerformClick()
         IO.File.Delete(Arquivo)
         Assert.Equal("N", Baixa(Numero.ToString))
-        Assert.Empty(Chamadas(Host, "orders/status").Where(Function(C) C.Contains("k" & Numero)))
+        Assert.Empty(Plataformas.Chamadas(Host, "orders/status", True).Where(Function(C) C.Contains("k" & Numero)))
     End Sub
 
 End Class

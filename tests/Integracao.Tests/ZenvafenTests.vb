@@ -24,7 +24,7 @@ Public Class ZenvafenTests
     End Function
 
     Private Shared Function Chamadas(Nro As String) As List(Of String)
-        Return Bancada.Chamadas(Url, "/wsccm").Where(Function(C) C.Contains(Nro)).ToList
+        Return Plataformas.Chamadas(Url, "/wsccm", True).Where(Function(C) C.Contains(Nro)).ToList
     End Function
 
     ' B2: heartbeat and feed; the operator accepts (or the automatic approval does) and the order is
@@ -40,7 +40,7 @@ Public Class ZenvafenTests
         Try
             Programa.AceitarPedido = Aceita
             Frm.ProcuraPedidosPendentesZENVAFEN("", False)
-            Assert.Contains(Bancada.Chamadas(Url, "/wsccm_v2.php"), Function(C) C.Contains("Ping&codFilial=F" & Nro))
+            Assert.Contains(Plataformas.Chamadas(Url, "/wsccm_v2.php", True), Function(C) C.Contains("Ping&codFilial=F" & Nro))
             Dim Feito = Chamadas(Nro)
             If Aceita Or Automatica Then
                 Dim Id = CLng(Programa.Valor("Select IdEntrega From Entrega Where NumeroPedidoDelivery=@p0", Nro))
@@ -67,7 +67,7 @@ Public Class ZenvafenTests
     Private Shared Function Importado(Nro As String, Optional Retira As String = "0") As Form1
         Dim Frm = Abre(Nro, True, Retira)
         Frm.ProcuraPedidosPendentesZENVAFEN("", False)
-        Integracoes.Marca(Frm, Nro)
+        Plataformas.Linha(Frm, Nro, True)
         Return Frm
     End Function
 
@@ -106,7 +106,7 @@ Public Class ZenvafenTests
             Assert.Equal("E", Situacao(Nro))
             Assert.Equal("S", Programa.Valor("Select Expedido From Entrega Where NumeroPedidoDelivery=@p0", Nro))
             Assert.Contains(Chamadas(Nro), Function(C) C.StartsWith("GET /wsccm.php?token=zv" & Nro & "&funcao=updateStatus&pedido=" & Nro & "&valor=5 200"))
-            Integracoes.Marca(Frm, Nro)
+            Plataformas.Linha(Frm, Nro, True)
             Frm.Button8.PerformClick()
             Assert.Equal("F", Situacao(Nro))
             Assert.Contains(Chamadas(Nro), Function(C) C.StartsWith("GET /wsccm.php?token=zv" & Nro & "&funcao=updateStatus&pedido=" & Nro & "&valor=6 200"))
