@@ -1,9 +1,8 @@
-' Stand-in for Windows Management Instrumentation (WMI), which Mono does not have. It is compiled
-' into the program, so GetObject("winmgmts:...") (Module1.8.vb, EnderecoMac) gets this service
-' instead of a COM object. ExecQuery answers the one query the program sends, the network adapters
-' of Win32_NetworkAdapterConfiguration that are up, with this machine's real MAC addresses.
-Imports System.Net.NetworkInformation
-
+' Stand-in for Windows Management Instrumentation (WMI) through its "winmgmts:" moniker, which
+' Mono's GetObject cannot bind. It is compiled into the program, so GetObject("winmgmts:...")
+' (Module1.8.vb, EnderecoMac) gets this service instead of a COM object. ExecQuery answers the one
+' query the program sends, the adapters of Win32_NetworkAdapterConfiguration with IPEnabled, from
+' the System.Management stand-in (stubs/management), which reads this machine's interfaces.
 Public Module Wmi
 
     Public Function GetObject(Optional PathName As String = Nothing, Optional [Class] As String = Nothing) As Object
@@ -13,9 +12,9 @@ Public Module Wmi
 
     Public Class ServicoWmi
         Public Function ExecQuery(Consulta As String) As List(Of AdaptadorWmi)
-            Return (From N In NetworkInterface.GetAllNetworkInterfaces
-                    Where N.OperationalStatus = OperationalStatus.Up And N.GetPhysicalAddress.GetAddressBytes.Length = 6
-                    Select New AdaptadorWmi With {.MacAddress = String.Join(":", N.GetPhysicalAddress.GetAddressBytes.Select(Function(B) B.ToString("X2")))}).ToList
+            Return (From A In New System.Management.ManagementClass("Win32_NetworkAdapterConfiguration").GetInstances
+                    Where CBool(A("IPEnabled"))
+                    Select New AdaptadorWmi With {.MacAddress = CStr(A("MacAddress"))}).ToList
         End Function
     End Class
 

@@ -218,8 +218,9 @@ Public Class IFoodTests
         Assert.Contains(Frm.DataGridRequisicao.Rows.Cast(Of DataGridViewRow), Function(L) CStr(L.Cells(2).Value).StartsWith($"Loja - IdLoja: {Loja} Detalhes: {{""id"":""{Loja}"""))
     End Sub
 
-    ' D5: "Gerar UserCode Manual" asks for a user code, shows it, takes the authorisation code the
-    ' merchant approved in the portal, and writes code, verifier and tokens to Config.
+    ' D5: "Gerar UserCode Manual" asks for a user code, shows it, opens the chosen browser at the
+    ' verification address, takes the authorisation code the merchant approved in the portal, and
+    ' writes code, verifier and tokens to Config.
     <Fact>
     Public Sub D5_UserCodeAuthorisationWritesConfig()
         Dim Codigo = ""
@@ -235,9 +236,14 @@ Public Class IFoodTests
                                             End Sub)
                               Return True
                           End Function
+        Dim Navegador = IO.Path.Combine(IO.Path.GetTempPath, "browser-standin.log")
+        IO.File.Delete(Navegador)
+        XRGoogleChome = True
         Frm.ComboBox1.SelectedItem = "IFoodMerchant"
         Frm.Button16.PerformClick()
+        XRGoogleChome = False
         Assert.True(Programa.Viu("Operação Efetuada Com Sucesso"))
+        Assert.Equal("https://merchant-api.ifood.com.br/_stub/authorize?userCode=" & Programa.Mensagens.Last(Function(M) M.StartsWith("IFoodMerchant -  ")).Substring(17), IO.File.ReadAllText(Navegador).Trim)
         Assert.Equal(Codigo, Programa.Valor("Select CodigoAutorizacaoIFoodMerchant From Config"))
         Assert.Equal(Frm.XTokenIFoodMerchant.accessToken, Programa.Valor("Select AccessTokenIFoodMerchant From Config"))
         Assert.Contains(Plataformas.Chamadas(Host, "/oauth/userCode", True), Function(C) C.EndsWith("clientId=" & App & "&undefined="))

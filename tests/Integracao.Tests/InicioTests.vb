@@ -55,6 +55,36 @@ Public Class InicioTests
         End Try
     End Sub
 
+    ' This machine's adapters that are up, read from the kernel, as WMI writes their MACs.
+    Public Shared Function MacsDaMaquina() As List(Of String)
+        Return (From Pasta In Directory.GetDirectories("/sys/class/net")
+                Where File.ReadAllText(Path.Combine(Pasta, "operstate")).Trim = "up"
+                Select File.ReadAllText(Path.Combine(Pasta, "address")).Trim.ToUpper).ToList
+    End Function
+
+    ' EnderecoMac asks WMI through GetObject("winmgmts:"); the login looks the machine up by it.
+    <Fact>
+    Public Sub EnderecoMac_IsAMacOfThisMachine()
+        Assert.Contains(EnderecoMac(), MacsDaMaquina())
+    End Sub
+
+    ' On a local server GetMACAddressServidor takes the MAC from Win32_NetworkAdapterConfiguration
+    ' (System.Management), hyphenated; asked for the list, it gives each adapter's IP and MAC.
+    <Fact>
+    Public Sub GetMACAddressServidor_LocalServerGivesThisMachinesMac()
+        Dim Guardado As String = File.ReadAllText(Udl)
+        Try
+            File.WriteAllText(Udl, "Provider=SQLOLEDB.1;User ID=sa;Initial Catalog=x;Data Source=(local)")
+            Dim Lista As New List(Of EnderecoIP)
+            Dim Mac = GetMACAddressServidor("", True, Lista)
+            Assert.Contains(Mac.Replace("-", ":"), MacsDaMaquina())
+            Assert.Contains(Lista, Function(E) E.MacAddress.Replace(":", "-") = Mac And Net.IPAddress.TryParse(E.IP, Nothing))
+        Finally
+            File.WriteAllText(Udl, Guardado)
+            PegaServidorUdl()
+        End Try
+    End Sub
+
     Private Function Xdotool(Argumentos As String) As String
         Dim P = Process.Start(New ProcessStartInfo("xdotool", Argumentos) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim Saida = P.StandardOutput.ReadToEnd

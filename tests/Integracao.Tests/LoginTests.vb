@@ -32,6 +32,26 @@ Public Class LoginTests
         Assert.True(Programa.Viu("Senha Incorreta"))
     End Sub
 
+    ' The login window names the machine that Equipamento gives for this machine's MAC.
+    <Fact>
+    Public Sub MachineNumberComesFromEquipamentoByThisMachinesMac()
+        For Each Mac In InicioTests.MacsDaMaquina() : Programa.Executa("Insert Into Equipamento (Mac, NroMaquina) Values (@p0, '7')", Mac) : Next
+        Dim Guardado = VMaquina
+        Try
+            VMaquina = ""
+            Programa.ConfigDoInicio()
+            Using Frm As New FrmLogin
+                Frm.Show()
+                Programa.Espera(300)
+                Assert.Equal("Maquina » 7", Frm.Label8.Text)
+                Assert.Empty(Programa.Mensagens)
+            End Using
+        Finally
+            VMaquina = Guardado
+            Programa.Executa("Delete From Equipamento")
+        End Try
+    End Sub
+
     ' The seed licenses no integration (Config.SqlServer empty), so a ticked platform is refused.
     <Fact>
     Public Sub TickedPlatformIsRefusedByTheLicenceCheck()

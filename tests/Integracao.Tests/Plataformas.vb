@@ -14,7 +14,7 @@ Public Class Plataformas
     ' JToken.Parse lets a body be written with single quotes: 'a':'b'), or an object written as JSON.
     Public Shared Function Stub(Metodo As String, Url As String, Optional Corpo As Object = Nothing) As JToken
         Dim Pedido = CType(WebRequest.Create(Url), HttpWebRequest)
-        Pedido.Method = Metodo
+        Pedido.Method = Metodo : Pedido.KeepAlive = False
         If Corpo IsNot Nothing Then
             Dim Bytes = Encoding.UTF8.GetBytes(If(TypeOf Corpo Is String, CStr(Corpo), If(TypeOf Corpo Is JToken, DirectCast(Corpo, JToken).ToString(Formatting.None), JToken.FromObject(Corpo).ToString)))
             Pedido.ContentType = "application/json"
