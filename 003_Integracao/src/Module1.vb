@@ -158,7 +158,7 @@ Partial Module Module1
     Public DataInicial As String = ""
     Public DataConfig As String = ""
     Public VErroDesc As String = ""
-    Public VMaquina As String = "1"
+    Public VMaquina As String = ""
     Public RequisitarMacServidor As Boolean = True
     Public VLojaDeliveryMuchAberta As Boolean = False
     Public VLojaAiqFomeAberta As Boolean = False
