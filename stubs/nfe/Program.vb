@@ -82,9 +82,10 @@ Module Program
                If(encoded, "<soap:Body soap:encodingStyle=""http://schemas.xmlsoap.org/soap/encoding/"">", "<soap:Body>") & conteudo & "</soap:Body></soap:Envelope>"
     End Function
 
-    ' A SOAP 1.1 fault: the client raises SoapException with faultstring as its message.
+    ' A SOAP 1.1 fault: the client raises SoapException with faultstring as its message (without
+    ' detail the fault is read as one of a header, SoapHeaderException).
     Private Function Falha(encoded As Boolean, codigo As String, texto As String) As String
-        Return Envelope(encoded, $"<soap:Fault><faultcode>{codigo}</faultcode><faultstring>{SecurityElement.Escape(texto)}</faultstring></soap:Fault>")
+        Return Envelope(encoded, $"<soap:Fault><faultcode>{codigo}</faultcode><faultstring>{SecurityElement.Escape(texto)}</faultstring><detail/></soap:Fault>")
     End Function
 
     Private Sub Responde(ctx As HttpListenerContext, status As Integer, tipo As String, texto As String)
