@@ -47,6 +47,9 @@ hosts=(
   pedizap.stand-in
   pedizap2.stand-in
   oimenu.stand-in
+  # store 2204's MySQL mirror, on MariaDB (003_Integracao/db/mariadb.sh)
+  pedidos.example
+  db.example
 )
 
 here=$(cd "$(dirname "$0")" && pwd)
