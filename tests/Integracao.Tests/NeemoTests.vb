@@ -13,7 +13,7 @@ Public Class NeemoTests
     End Function
 
     ' Form1 with its own account token(s) on the stand-in, the order Id put in under the first.
-    Private Shared Function Abre(Id As String, Optional Automatica As Boolean = False, Optional Pagamento As String = "DINHEIRO", Optional Token2 As Boolean = False) As Form1
+    Friend Shared Function Abre(Id As String, Optional Automatica As Boolean = False, Optional Pagamento As String = "DINHEIRO", Optional Token2 As Boolean = False) As Form1
         Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""token"":""nm{Id}""}}")
         Plataformas.Stub("POST", Url & "/_stub/orders?token=nm" & Id, Pedido(Id, Pagamento))
         If Token2 Then Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""token"":""nm{Id}b""}}")
