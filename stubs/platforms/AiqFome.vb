@@ -188,12 +188,10 @@ Public Class AiqFome
     Private Function StubOrders(r As Req) As Resp
         Dim store = r.Query.GetValueOrDefault("store")
         If Not S.Accounts.Values.Any(Function(a) a.StoreId = store) Then Return Resp.Err(400, "?store= must name a registered store")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "id") Is Nothing Then json("id") = (700001 + S.Orders.Count).ToString()
             If Str(json, "created_at") Is Nothing Then json("created_at") = Date.Now.ToString("yyyy-MM-dd HH:mm:ss")
             S.Orders.RemoveAll(Function(x) Str(x.Json, "id") = Str(json, "id"))

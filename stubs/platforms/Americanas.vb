@@ -135,12 +135,10 @@ Public Class Americanas
     Private Function StubOrders(r As Req) As Resp
         Dim store = If(r.Query.GetValueOrDefault("store"), S.Open.Keys.FirstOrDefault())
         If store Is Nothing OrElse Not S.Open.ContainsKey(store) Then Return Resp.Err(400, "register the store first (POST /_stub/credentials)")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "id") Is Nothing Then json("id") = S.NextId.ToString()
             S.NextId += 1
             If Str(json, "status") Is Nothing Then json("status") = "R"

@@ -114,12 +114,10 @@ Public Class AnotaAi
     Private Function StubOrders(r As Req) As Resp
         Dim token = If(r.Query.GetValueOrDefault("token"), S.Tokens.FirstOrDefault())
         If token Is Nothing OrElse Not S.Tokens.Contains(token) Then Return Resp.Err(400, "register the store first (POST /_stub/credentials)")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "id") Is Nothing Then json("id") = Guid.NewGuid().ToString("N").Substring(0, 24)
             If Str(json, "check") Is Nothing Then json("check") = 0
             If Str(json, "createdAt") Is Nothing Then json("createdAt") = IsoNow()

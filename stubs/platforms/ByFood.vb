@@ -91,12 +91,10 @@ Public Class ByFood
     Private Function StubOrders(r As Req) As Resp
         Dim account = r.Query.GetValueOrDefault("account")
         If account Is Nothing OrElse Not Accounts.ContainsKey(account) Then Return Resp.Err(400, "?account= must name a registered account")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "id") Is Nothing Then json("id") = Guid.NewGuid().ToString()
             If Str(json, "reference") Is Nothing Then json("reference") = NextRef.ToString() : NextRef += 1
             If Str(json, "shortReference") Is Nothing Then json("shortReference") = Str(json, "reference").Substring(Str(json, "reference").Length - 4)

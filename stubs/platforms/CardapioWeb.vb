@@ -115,12 +115,10 @@ Public Class CardapioWeb
     Private Function StubOrders(r As Req) As Resp
         Dim key = If(r.Query.GetValueOrDefault("api_key"), S.Keys.FirstOrDefault())
         If key Is Nothing OrElse Not S.Keys.Contains(key) Then Return Resp.Err(400, "register the key first (POST /_stub/credentials)")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "id") Is Nothing Then json("id") = S.NextId
             S.NextId += 1
             If Str(json, "status") Is Nothing Then json("status") = "waiting_confirmation"

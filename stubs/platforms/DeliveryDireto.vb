@@ -132,12 +132,10 @@ Public Class DeliveryDireto
     Private Function StubOrders(r As Req) As Resp
         Dim id = If(r.Query.GetValueOrDefault("storeId"), S.Stores.Keys.FirstOrDefault())
         If id Is Nothing OrElse Not S.Stores.ContainsKey(id) Then Return Resp.Err(400, "register the store first (POST /_stub/credentials)")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "id") Is Nothing Then json("id") = (700001 + S.Orders.Count).ToString()
             If Str(json, "status") Is Nothing Then json("status") = "WAITING"
             If Str(json, "created") Is Nothing Then json("created") = Date.Now.ToString("yyyy-MM-dd HH:mm:ss")

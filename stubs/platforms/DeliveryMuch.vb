@@ -189,12 +189,10 @@ Public Class DeliveryMuch
     Private Function StubOrders(r As Req) As Resp
         Dim company = r.Query.GetValueOrDefault("company")
         If company Is Nothing OrElse Not Companies.ContainsKey(company) Then Return Resp.Err(400, "?company= must name a registered company")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "id") Is Nothing Then json("id") = NextId.ToString() : NextId += 1
             If Str(json, "code") Is Nothing Then json("code") = "DM" & Str(json, "id")
             If Str(json, "created_at") Is Nothing Then json("created_at") = IsoNow()

@@ -81,12 +81,10 @@ Public Class FoodCrowd
     End Function
 
     Private Function StubOrders(r As Req) As Resp
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "orderId") Is Nothing Then json("orderId") = (NextId).ToString() : NextId += 1
             If Str(json, "status") Is Nothing Then json("status") = "001"
             Orders.RemoveAll(Function(x) Str(x.Json, "orderId") = Str(json, "orderId"))

@@ -103,12 +103,10 @@ Public Class JimiRobo
     End Function
 
     Private Function StubOrders(r As Req) As Resp
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an item object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an item object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim p = CType(item.DeepClone(), JsonObject)
+        For Each p As JsonObject In lista
             If Str(p, "data") Is Nothing Then p("data") = Date.Now.ToString("yyyy-MM-dd")
             If Str(p, "hora") Is Nothing Then p("hora") = Date.Now.ToString("HH:mm:ss")
             S.Waiting.Add(p)

@@ -117,12 +117,10 @@ Public Class Melrelio
     End Function
 
     Private Function StubOrders(r As Req) As Resp
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "_id") Is Nothing Then json("_id") = NewSecret().Substring(0, 24)
             If Str(json, "sequential") Is Nothing Then json("sequential") = (1001 + S.Orders.Count).ToString()
             If Str(json, "network") Is Nothing Then json("network") = S.Users.Values.Select(Function(u) u.Network).FirstOrDefault()

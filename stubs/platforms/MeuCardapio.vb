@@ -132,12 +132,10 @@ Public Class MeuCardapio
     Private Function StubOrders(r As Req) As Resp
         Dim client = If(r.Query.GetValueOrDefault("client_id"), S.Clients.Keys.FirstOrDefault())
         If client Is Nothing OrElse Not S.Clients.ContainsKey(client) Then Return Resp.Err(400, "register the client first (POST /_stub/credentials)")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "codigo") Is Nothing Then json("codigo") = S.NextCodigo.ToString()
             S.NextCodigo = Math.Max(S.NextCodigo, CInt(Str(json, "codigo"))) + 1
             If Str(json, "status") Is Nothing Then json("status") = "novo"

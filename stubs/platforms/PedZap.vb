@@ -108,12 +108,10 @@ Public Class PedZap
     Private Function StubOrders(r As Req) As Resp
         Dim token = If(r.Query.GetValueOrDefault("token"), S.Tokens.FirstOrDefault())
         If token Is Nothing OrElse Not S.Tokens.Contains(token) Then Return Resp.Err(400, "register the store first (POST /_stub/credentials)")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "ped_id") Is Nothing Then json("ped_id") = S.NextId.ToString()
             S.NextId += 1
             If Str(json, "ped_status") Is Nothing Then json("ped_status") = "PEN"

@@ -110,12 +110,10 @@ Public Class PediZap
 
     Private Function StubOrders(r As Req) As Resp
         If Not S.Accounts.ContainsKey(r.Host) Then Return Resp.Err(400, "register this host's account first (POST /_stub/credentials)")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "id") Is Nothing Then json("id") = S.NextId.ToString()
             S.NextId += 1
             If Str(json, "status") Is Nothing Then json("status") = "2"

@@ -108,6 +108,14 @@ Module Program
         Return If(TypeOf body Is JsonArray, CType(body, JsonArray).ToList(), New List(Of JsonNode) From {body})
     End Function
 
+    ' Copies of the orders a tester puts in (the body's object, or each of its list); Nothing when
+    ' one of them is not an object.
+    Public Function Copias(r As Req) As List(Of JsonObject)
+        Dim items = Itens(r.Json())
+        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Nothing
+        Return items.Select(Function(x) CType(x.DeepClone(), JsonObject)).ToList()
+    End Function
+
     ' A member as text, whether the JSON holds it as a string or a number; Nothing when absent.
     Public Function Str(node As JsonNode, key As String) As String
         Dim o = TryCast(node, JsonObject)

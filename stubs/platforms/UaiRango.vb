@@ -153,12 +153,10 @@ Public Class UaiRango
     Private Function StubOrders(r As Req) As Resp
         Dim estab = r.Query.GetValueOrDefault("estabelecimento")
         If estab Is Nothing OrElse Not Estabs.Any(Function(e) e.Id = estab) Then Return Resp.Err(400, "?estabelecimento= must name a registered establishment")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "cod_pedido") Is Nothing Then json("cod_pedido") = NextCod.ToString() : NextCod += 1
             json("id_estabelecimento") = estab
             json("status") = New JsonObject From {{"status", "pendente"}}

@@ -113,12 +113,10 @@ Public Class UberEats
     Private Function StubOrders(r As Req) As Resp
         Dim store = r.Query.GetValueOrDefault("store")
         If store Is Nothing Then Return Resp.Err(400, "?store= is required")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "id") Is Nothing Then json("id") = Guid.NewGuid().ToString()
             If Str(json, "placed_at") Is Nothing Then json("placed_at") = IsoNow()
             json("current_state") = "CREATED"

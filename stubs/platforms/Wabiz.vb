@@ -129,12 +129,10 @@ Public Class Wabiz
     Private Function StubOrders(r As Req) As Resp
         Dim account = If(r.Query.GetValueOrDefault("account"), S.Accounts.Keys.FirstOrDefault())
         If account Is Nothing OrElse Not S.Accounts.ContainsKey(account) Then Return Resp.Err(400, "register the account first (POST /_stub/credentials)")
-        Dim body = r.Json()
-        Dim items = Itens(body)
-        If items.Any(Function(x) TypeOf x IsNot JsonObject) Then Return Resp.Err(400, "body must be an order object or a list of them")
+        Dim lista = Copias(r)
+        If lista Is Nothing Then Return Resp.Err(400, "body must be an order object or a list of them")
         Dim result As New JsonArray
-        For Each item As JsonObject In items
-            Dim json = CType(item.DeepClone(), JsonObject)
+        For Each json As JsonObject In lista
             If Str(json, "orderNumber") Is Nothing Then json("orderNumber") = 100001 + S.Orders.Count
             If Str(json, "internalKey") Is Nothing Then json("internalKey") = Guid.NewGuid().ToString()
             If Str(json, "status") Is Nothing Then json("status") = "1"

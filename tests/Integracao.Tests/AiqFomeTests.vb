@@ -109,10 +109,7 @@ Public Class AiqFomeTests
         Dim Principal = Prepara("N", A)
         Programa.AceitarPedido = False
         Principal.ProcuraPedidosPendentesAiqFome("")
-        Principal.ComboBox1.Text = "AiqFome"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Application.StartupPath & "/AiqFome/Ped" & A & ".Json"
-        Principal.Button9.PerformClick()
+        Bancada.ImportaArquivo(Principal, "AiqFome", Application.StartupPath & "/AiqFome/Ped" & A & ".Json")
 
         Assert.Equal("S", CStr(Programa.Valor("Select IntegracaoManual From Entrega Where Plataforma='AiqFome' And NumeroPedidoDelivery=@p0", A)))
         Principal.Dispose()

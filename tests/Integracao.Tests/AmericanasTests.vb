@@ -51,10 +51,7 @@ Public Class AmericanasTests
         Dim Principal = Prepara("N", Pedido(A))
         Programa.AceitarPedido = False
         Principal.ProcuraPedidosPendentesAmericanas("")
-        Principal.ComboBox1.Text = "Americanas"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Application.StartupPath & "/Americanas/" & A & ".Json"
-        Principal.Button9.PerformClick()
+        Bancada.ImportaArquivo(Principal, "Americanas", Application.StartupPath & "/Americanas/" & A & ".Json")
 
         Assert.Equal("S", CStr(Programa.Valor("Select IntegracaoManual From Entrega Where Plataforma='Americanas' And NumeroPedidoDelivery=@p0", A)))
         Principal.Dispose()

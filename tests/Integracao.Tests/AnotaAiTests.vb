@@ -82,10 +82,7 @@ Public Class AnotaAiTests
         Dim Principal = Prepara("N", Pedido(D))
         Programa.AceitarPedido = False
         Principal.ProcuraPedidosPendentesAnotaAi("")
-        Principal.ComboBox1.Text = "AnotaAi"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Application.StartupPath & "/AnotaAi/" & D & ".Json"
-        Principal.Button9.PerformClick()
+        Bancada.ImportaArquivo(Principal, "AnotaAi", Application.StartupPath & "/AnotaAi/" & D & ".Json")
 
         Assert.Equal("S", CStr(Programa.Valor("Select IntegracaoManual From Entrega Where Plataforma='AnotaAi' And NumeroPedidoDelivery=@p0", D)))
         Principal.Dispose()

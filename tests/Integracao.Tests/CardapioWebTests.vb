@@ -51,10 +51,7 @@ Public Class CardapioWebTests
         Dim Principal = Prepara("N", A)
         Programa.AceitarPedido = False
         Principal.ProcuraPedidosPendentesCardapioWeb("")
-        Principal.ComboBox1.Text = "CardapioWeb"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Application.StartupPath & "/CardapioWeb/" & A & ".Json"
-        Principal.Button9.PerformClick()
+        Bancada.ImportaArquivo(Principal, "CardapioWeb", Application.StartupPath & "/CardapioWeb/" & A & ".Json")
 
         Assert.Equal("S", CStr(Programa.Valor("Select IntegracaoManual From Entrega Where Plataforma='CardapioWeb' And NumeroPedidoDelivery=@p0", A)))
         Principal.Dispose()

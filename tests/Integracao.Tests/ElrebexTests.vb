@@ -63,10 +63,7 @@ Public Class ElrebexTests
         For Each F In Pasta.GetFiles("Ped*.XML") : F.Delete() : Next
         Dim Principal = Prepara("N", A)
         Dim Arquivo = Pasta.GetFiles("Ped*.XML").Single.FullName
-        Principal.ComboBox1.Text = "ELREBEX"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Arquivo
-        Principal.Button9.PerformClick()
+        Bancada.ImportaArquivo(Principal, "ELREBEX", Arquivo)
 
         Assert.Equal("S", CStr(Programa.Valor("Select IntegracaoManual From Entrega Where Plataforma='ELREBEX' And NumeroPedidoDelivery=@p0", A)))
         Principal.Dispose()

@@ -50,10 +50,7 @@ Public Class GloriaFoodTests
         Plataformas.Stub("POST", Base & "/_stub/orders", Pedido(A, "accepted"))
         Programa.AceitarPedido = False
         Principal.ProcuraPedidosPendentesGloriaFood("")
-        Principal.ComboBox1.Text = "GloriaFood"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Application.StartupPath & "/GloriaFood/" & A & ".Json"
-        Principal.Button9.PerformClick()
+        Bancada.ImportaArquivo(Principal, "GloriaFood", Application.StartupPath & "/GloriaFood/" & A & ".Json")
 
         Assert.Equal("S", CStr(Programa.Valor("Select IntegracaoManual From Entrega Where Plataforma='GloriaFood' And NumeroPedidoDelivery=@p0", A)))
         Principal.Dispose()

@@ -85,11 +85,9 @@ Public Class GoomerTests
         Dim Principal = Prepara("N", Pedido(D, "delivery"))
         Programa.AceitarPedido = False
         Principal.ProcuraPedidosPendentesGoomer("")
-        Principal.ComboBox1.Text = "Goomer"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Application.StartupPath & "/Goomer/Ped_Delivery_" & D & ".Json"
-        IO.File.WriteAllText(Programa.Arquivo, IO.File.ReadAllText(Programa.Arquivo).Replace(vbLf, vbCrLf))
-        Principal.Button9.PerformClick()
+        Dim Arquivo = Application.StartupPath & "/Goomer/Ped_Delivery_" & D & ".Json"
+        IO.File.WriteAllText(Arquivo, IO.File.ReadAllText(Arquivo).Replace(vbLf, vbCrLf))
+        Bancada.ImportaArquivo(Principal, "Goomer", Arquivo)
 
         Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From Entrega Where Plataforma='Goomer' And NumeroPedidoDelivery=@p0", D)))
         Principal.Dispose()

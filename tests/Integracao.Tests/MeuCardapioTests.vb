@@ -77,10 +77,7 @@ Public Class MeuCardapioTests
         Dim Principal = Prepara("N", Pedido(D))
         Programa.AceitarPedido = False
         Principal.ProcuraPedidosPendentesMeuCardapio("")
-        Principal.ComboBox1.Text = "Meu Cardapio"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Application.StartupPath & "/MeuCardapio/" & D & ".Json"
-        Principal.Button9.PerformClick()
+        Bancada.ImportaArquivo(Principal, "Meu Cardapio", Application.StartupPath & "/MeuCardapio/" & D & ".Json")
 
         Assert.Equal("S", CStr(Programa.Valor("Select IntegracaoManual From Entrega Where Plataforma='Meu Cardapio' And NumeroPedidoDelivery=@p0", D)))
         Principal.Dispose()

@@ -69,10 +69,7 @@ Public Class PedZapTests
         Dim Principal = Prepara("N", A)
         Programa.AceitarPedido = False
         Principal.ProcuraPedidosPendentesPedZap("")
-        Principal.ComboBox1.Text = "PedZap"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Application.StartupPath & "/PedZap/" & A & ".Json"
-        Principal.Button9.PerformClick()
+        Bancada.ImportaArquivo(Principal, "PedZap", Application.StartupPath & "/PedZap/" & A & ".Json")
 
         Assert.Equal("S", CStr(Programa.Valor("Select IntegracaoManual From Entrega Where Plataforma='PedZap' And NumeroPedidoDelivery=@p0", A)))
         Principal.Dispose()

@@ -82,10 +82,7 @@ Public Class PediZapTests
         Dim Principal = Prepara("N", A)
         Programa.AceitarPedido = False
         Principal.ProcuraPedidosPendentesPediZap("")
-        Principal.ComboBox1.Text = "PediZap"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Application.StartupPath & "/PediZap/" & A & ".Json"
-        Principal.Button9.PerformClick()
+        Bancada.ImportaArquivo(Principal, "PediZap", Application.StartupPath & "/PediZap/" & A & ".Json")
 
         Assert.Equal("S", CStr(Programa.Valor("Select IntegracaoManual From Entrega Where Plataforma='PediZap' And NumeroPedidoDelivery=@p0", A)))
         Principal.Dispose()

@@ -79,10 +79,7 @@ Public Class RappiTests
         Dim Principal = Prepara("N", True, A)
         Programa.AceitarPedido = False
         Principal.ProcuraPedidosPendentesRappi("")
-        Principal.ComboBox1.Text = "Rappi"
-        Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
-        Programa.Arquivo = Application.StartupPath & "/Rappi/" & A & ".Json"
-        Principal.Button9.PerformClick()
+        Bancada.ImportaArquivo(Principal, "Rappi", Application.StartupPath & "/Rappi/" & A & ".Json")
 
         Assert.Equal("S", CStr(Programa.Valor("Select IntegracaoManual From Entrega Where Plataforma='Rappi' And NumeroPedidoDelivery=@p0", A)))
         Principal.Dispose()
