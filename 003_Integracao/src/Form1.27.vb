@@ -516,7 +516,7 @@ ProcessaStatus:
                                                                             End If
 
                                                                             ListaIds.Add(r)
-                                                                            DataGridView1.Rows.Add(False, "IFoodMerchant", "Integrada", LProd, "OK", " ", " ", "OK", xentrega.Mesa, Now.ToShortDateString & " " & Now.ToLongTimeString, order.id, " ", r.orderId, False, "T", ArqJson)
+                                                                            DataGridView1.Rows.Add(False, "IFoodMerchant", "Integrada", 0, "OK", " ", " ", "OK", xentrega.Mesa, Now.ToShortDateString & " " & Now.ToLongTimeString, order.id, " ", r.orderId, False, "T", ArqJson)
                                                                             DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                                             Me.Refresh()
                                                                             ExibeEntrega(DataGridView1.CurrentRow.Index)

@@ -144,15 +144,19 @@ Public Class IFoodTests
         Assert.Equal(If(Cancela, "C", "D"), Situacao(Id))
     End Sub
 
-    ' B1: an indoor TABLE order goes to the table's tab (Termin1), with kitchen printing.
+    ' B1: an indoor TABLE order goes to the table's tab (Termin1), with kitchen printing; its
+    ' later events are read and a delivery order after it is imported.
     <Fact>
     Public Sub B1_TableOrderGoesToTermin1()
         Programa.Executa("Insert Into Cartao(Cartao,Situac,Sequencia,Codloja) Select @p0,'L',1,2300 Where Not Exists (Select 1 From Cartao Where Cartao=@p0)", ColocaEspaco("87", 4))
         Dim Id = Novo()
-        Importa(Pedido(Id, , """orderType"":""INDOOR"",""indoor"":{""mode"":""TABLE"",""table"":""87"",""deliveryDateTime"":""" & Date.UtcNow.ToString("s") & "Z""}"), Id)
-        Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Termin1 Where IdLanctoAppIntegracao=@p0 And Prod=1 And Tipo='C'", Id)))
+        Importa(Pedido(Id, , """orderType"":""INDOOR"",""indoor"":{""mode"":""TABLE"",""table"":""87"",""deliveryDateTime"":""" & Date.UtcNow.ToString("s") & "Z""}").Replace("""quantity"":2", """quantity"":3"), Id)
+        Assert.Equal(3, CInt(Programa.Valor("Select Count(*) From Termin1 Where IdLanctoAppIntegracao=@p0 And Prod=1 And Tipo='C'", Id)))
         Assert.Equal("T", Programa.Valor("Select TipoLcto From IFood Where IdDelivery=@p0 And App='H'", Id))
         Assert.True(Chamou($"/orders/{Id}/confirm"))
+        Dim Seguinte = Importa()
+        Assert.Equal(0, NaoLidos(Id))
+        Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Seguinte)))
     End Sub
 
     ' C13: a dispute (HSD) opens FrmNegociacao; accept, reject and the alternative answer the
