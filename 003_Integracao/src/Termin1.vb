@@ -802,7 +802,7 @@ Public Class Termin1
                 cmd.Parameters.Clear()
                 With cmd.Parameters
                     .Add("@IdLanctoAppIntegracao", SqlDbType.Char).Value = (mCstr(IdLanctoAppIntegracao))
-                    .Add("@Cartao", SqlDbType.Char).Value = (ColocaZero(mCstr(Mesa), 4)) 'garantir que seja sempre 4 digitos
+                    .Add("@Cartao", SqlDbType.Char).Value = (ColocaEspaco(mCstr(Mesa), 4)) '4 posicoes, como o Cartao grava
                     .Add("@Mesa", SqlDbType.Int).Value = (mCint(Mesa, 0))
                 End With
                 Using dr As SqlDataReader = cmd.ExecuteReader

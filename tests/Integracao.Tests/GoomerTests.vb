@@ -4,7 +4,7 @@
 Public Class GoomerTests
 
     Private Const Base As String = "https://api-integration.goomer.app"
-    Private Const Mesa As Integer = 9102
+    Private Const Mesa As Integer = 92
     Private Const Comanda As Integer = 9103
 
     Private Shared Function Pedido(Id As String, Operacao As String) As Object
