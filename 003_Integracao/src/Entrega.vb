@@ -982,7 +982,7 @@ Public Class Entrega
     ''' with no transaction, so each takes effect as soon as it executes. Returns True only when the
     ''' Entrega row was updated. It returns False when no number was given or no row matched.
     ''' </summary>
-    Function CancelaEntrega(Motivo As String, XNumeroPedidoDelivery As String, NumeroEntrega As Long, ByRef Numero As Long, IFood As Boolean, ZENVAFEN As Boolean, Neemo As Boolean, Melrelio As Boolean, Wabiz As Boolean, DeliveryDireto As Boolean, Valvonex As Boolean, UberEats As Boolean, UaiRango As Boolean, DeliveryMuch As Boolean, PediZap As Boolean, AnotaAi As Boolean, Optional Rappi As Boolean = False, Optional ELREBEX As Boolean = False, Optional PedZap As Boolean = False, Optional AiqFome As Boolean = False, Optional PedeAgora As Boolean = False, Optional ByFood As Boolean = False, Optional GloriaFood As Boolean = False, Optional MeuCardapio As Boolean = False, Optional Goomer As Boolean = False, Optional Americanas As Boolean = False) As Boolean
+    Function CancelaEntrega(Motivo As String, XNumeroPedidoDelivery As String, NumeroEntrega As Long, ByRef Numero As Long, IFood As Boolean, ZENVAFEN As Boolean, Neemo As Boolean, Melrelio As Boolean, Wabiz As Boolean, DeliveryDireto As Boolean, Valvonex As Boolean, UberEats As Boolean, UaiRango As Boolean, DeliveryMuch As Boolean, PediZap As Boolean, AnotaAi As Boolean, Optional Rappi As Boolean = False, Optional ELREBEX As Boolean = False, Optional PedZap As Boolean = False, Optional AiqFome As Boolean = False, Optional PedeAgora As Boolean = False, Optional ByFood As Boolean = False, Optional GloriaFood As Boolean = False, Optional MeuCardapio As Boolean = False, Optional Goomer As Boolean = False, Optional Americanas As Boolean = False, Optional CardapioWeb As Boolean = False) As Boolean
         Dim XNumero As Long = 0
         Dim IdEntrega As Long = 0
         Dim CMD As New SqlClient.SqlCommand
@@ -1054,11 +1054,14 @@ Public Class Entrega
                 XDel = "J"
                 XDeliveryNome = "Meu Cardapio"
             ElseIf Americanas = True Then
-                XDel = "S"
+                XDel = "Y"
                 XDeliveryNome = "Americanas"
             ElseIf Goomer = True Then
                 XDel = "V"
                 XDeliveryNome = "Goomer"
+            ElseIf CardapioWeb = True Then
+                XDel = "0"
+                XDeliveryNome = "Cardapio Web"
             End If
             ' A platform order number takes precedence over NumeroEntrega. With no platform flag
             ' set, XDel stays empty, and a search by platform number then filters on Delivery =

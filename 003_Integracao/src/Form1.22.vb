@@ -219,7 +219,7 @@ Partial Public Class Form1
                                             ' The delivery is inserted before the platform is told
                                             ' anything. A failed insert therefore leaves the order
                                             ' unconfirmed there.
-                                            IdEntrega = xEntrega.InsereEntrega(xEntrega, NumEntrega, TIntensEntrega, False, False, False, False, False, Nothing, False, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, True, False, False)
+                                            IdEntrega = xEntrega.InsereEntrega(xEntrega, NumEntrega, TIntensEntrega, False, False, False, False, False, Nothing, False, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False, True)
 
                                             If NumEntrega > 0 Then
 

@@ -858,7 +858,7 @@ Partial Public Class Form1
                         If CancelarRegEntrega Then
                             Dim IdPedidoDelivery As Long = mCint(DataGridView1.Rows(Indice).Cells(8).Value.ToString().Trim(), 0)
                             Dim Fr As New Entrega
-                            Fr.CancelaEntrega("", "", IdPedidoDelivery, 0, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, True)
+                            Fr.CancelaEntrega("", "", IdPedidoDelivery, 0, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, True)
                         End If
                         MRetorno = True
                     End If

@@ -57,7 +57,7 @@ Public Class CardapioWebTests
         Principal.Dispose()
     End Sub
 
-    ' C2: "Cancelar" sends cancel with its reason.
+    ' C2: "Cancelar" sends cancel with its reason and cancels the delivery in the point of sale.
     <Fact>
     Public Sub Cancel_SendsCancel()
         Dim A = Plataformas.Novo
@@ -70,7 +70,7 @@ Public Class CardapioWebTests
 
         Assert.Equal("canceled", Status)
         Assert.Equal("C", CStr(Programa.Valor("Select Situacao From IFood Where App='1' And IdDelivery=@p0", A)))
-        Assert.Equal("C", CStr(Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0", A)))
+        Assert.Equal("5", CStr(Programa.Valor("Select Fase From Entrega Where NumeroPedidoDelivery=@p0 And Baixa='C'", A)))
         Principal.Dispose()
     End Sub
 
