@@ -87,11 +87,11 @@ Partial Public Class Form1
                                 ' An empty street means counter pickup. A null street throws here.
                                 novaEntrega.RETIRARBALCAO = IIf(Pedido.deliveryAddressStreet.Length > 0, "N", "S")
                                 novaEntrega.SitCancela = ""
-                                novaEntrega.SUBTOTAL = CDbl(mCdec(Pedido.OrderTotalItens))
-                                novaEntrega.TARIFA = CDbl(mCdec(Pedido.OrderTotalFrete))
+                                novaEntrega.SUBTOTAL = CDbl(mCdec(Pedido.OrderTotalItens.Replace(",", "").Replace(".", ",")))
+                                novaEntrega.TARIFA = CDbl(mCdec(Pedido.OrderTotalFrete.Replace(",", "").Replace(".", ",")))
                                 novaEntrega.TIPO = "0"
                                 novaEntrega.DESCONTO = 0
-                                novaEntrega.TOTAL = Pedido.OrderTotal
+                                novaEntrega.TOTAL = mCdec(Pedido.OrderTotal.Replace(",", "").Replace(".", ","))
                                 novaEntrega.TROCO = 0
                                 novaEntrega.NumeroPedidoDelivery = Pedido.orderId
 
@@ -105,7 +105,7 @@ Partial Public Class Form1
                                     ' Appends the total right-aligned in 8 characters. For
                                     ' example, 45.5 formatted as "45,50" gives "   45,50". A total
                                     ' wider than 8 characters loses its leftmost digits.
-                                    novaEntrega.FORMA = Forma & Strings.Right(Space(6) & Trim(FormatNumber(mCdec(Pedido.OrderTotal), 2)), 8)
+                                    novaEntrega.FORMA = Forma & Strings.Right(Space(6) & Trim(FormatNumber(mCdec(Pedido.OrderTotal.Replace(",", "").Replace(".", ",")), 2)), 8)
                                     novaEntrega.FORMACARTAO = pagou
 
                                 End If
@@ -172,8 +172,8 @@ Partial Public Class Form1
                                                 ' items leave gaps.
                                                 MovEN.idvinculo = x
                                                 MovEN.NUMERO = indagru
-                                                MovEN.VALOR = FormatNumber(mCdec(item.Preco_Unitario).ToString.Replace(".", ","), 2)
-                                                MovEN.VALORREAL = FormatNumber(mCdec(item.Preco_Unitario).ToString.Replace(".", ","), 2)
+                                                MovEN.VALOR = FormatNumber(mCdec(item.Preco_Unitario.Replace(",", "").Replace(".", ",")).ToString.Replace(".", ","), 2)
+                                                MovEN.VALORREAL = FormatNumber(mCdec(item.Preco_Unitario.Replace(",", "").Replace(".", ",")).ToString.Replace(".", ","), 2)
                                                 MovEN.PRODUTO = produtoIfood.CODIGO
                                                 MovEN.QUANT = FormatNumber(mCdec(item.Quantidade).ToString.Replace(".", ","), 2)
                                                 MovEN.Aplicacao = "I"

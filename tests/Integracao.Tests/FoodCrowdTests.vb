@@ -6,7 +6,7 @@ Public Class FoodCrowdTests
     Private Const Host = "https://apimktprod.foodcrowd.com.br"
 
     Private Function Pedido(Pagamento As String) As String
-        Return Newtonsoft.Json.Linq.JObject.Parse("{'OrderDate':'" & Now.ToString("dd/MM/yyyy HH:mm") & "','OrderEmail':'ana@exemplo.com','OrderTotalItens':'25,90','OrderTotal':'30,90','OrderTotalFrete':'5,00'," &
+        Return Newtonsoft.Json.Linq.JObject.Parse("{'OrderDate':'" & Now.ToString("dd/MM/yyyy HH:mm") & "','OrderEmail':'ana@exemplo.com','OrderTotalItens':'25.90','OrderTotal':'30.90','OrderTotalFrete':'5.00'," &
             "'Customer':{'id':'FC" & Now.Ticks & "','name':'Ana Prado','adressStreet':'Rua A','addressNumber':'10','addressCity':'Sao Paulo','addressState':'SP','phonesPhoneDDD':'11','phonesPhoneNumber':'999990000'}," &
             "'ItensDoPedido':[{'NomeProduto':'X-BURGUER','Preco_Unitario':'25.90','Quantidade':'1','sellerSKU':'1'}],'deliveryName':'Ana Prado','deliveryAddressStreet':'Rua A'," &
             "'deliveryAddressNumber':'10','deliveryAddressCounty':'Centro','deliveryAddressCity':'Sao Paulo','deliveryPhoneDDD':'11','deliveryPhoneNumber':'999990000','paymentTypeId':'" & Pagamento & "','status':'001'}").ToString
@@ -18,8 +18,9 @@ Public Class FoodCrowdTests
         Return ApiPlataforma.Principal(8, "8")
     End Function
 
-    ' An order with payment 22 is integrated (customer, Entrega, IFood 'T') and confirmed; one with
-    ' another payment is cancelled on the platform with its reason.
+    ' An order with payment 22 is integrated (customer, Entrega and Moventra with the amounts the
+    ' platform writes with a decimal point, IFood 'T') and confirmed; one with another payment is
+    ' cancelled on the platform with its reason.
     <Fact>
     Public Sub OrderListIntegratesAndConfirmsOrCancelsTheIneligible()
         Dim Ids = Plataformas.Stub("POST", Host & "/_stub/orders", JToken.Parse("[" & Pedido("22") & "," & Pedido("7") & "]")).Select(Function(P) P("orderId").ToString).ToArray
@@ -28,6 +29,7 @@ Public Class FoodCrowdTests
 
         Dim Cliente = Programa.Valor("Select Cliente From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='O'", Ids(0))
         Assert.Equal("Ana Prado", Programa.Valor("Select Nome From Clientes Where Codigo=@p0", Cliente))
+        Assert.Equal("30.9 25.9 5 25.9", String.Join(" ", {"Total", "Subtotal", "Tarifa", "(Select Valor From Moventra Where Id_Entrega=IdEntrega)"}.Select(Function(C) CDbl(Programa.Valor("Select " & C & " From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='O'", Ids(0))).ToString(Globalization.CultureInfo.InvariantCulture))))
         Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='O'", Ids(0)))
         Assert.Single(Plataformas.Registros("apimktprod.foodcrowd.com.br", "/order/confirm/" & Ids(0), "PUT"))
         Assert.Contains("Status Incorreto", Plataformas.Registros("apimktprod.foodcrowd.com.br", "/order/cancel/" & Ids(1), "PUT").Single()("body").ToString)
