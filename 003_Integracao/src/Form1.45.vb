@@ -38,7 +38,7 @@ Partial Public Class Form1
                             If ((DataGridView1.Rows(n).Cells(1).Value = "Delivery Much") And (DataGridView1.Rows(n).Cells(10).Value.ToString.Length > 0)) Then
                                 ' Only Delivery Much rows are posted, and only when the stored
                                 ' delivery is found and has Situacao "L".
-                                Dim Entrega As New IFood : Entrega = BuscaEntrega(DataGridView1.Rows(n).Cells(10).Value)
+                                Dim Entrega As New IFood : Entrega = BuscaEntrega(DataGridView1.Rows(n).Cells(3).Value)
                                 If Not (Entrega Is Nothing) Then
                                     'Efetivar
                                     If Entrega.Situacao = "L" Then
@@ -91,7 +91,7 @@ Partial Public Class Form1
                                                                             Dim EfetivacaoPedido As New RestRequest(Method.POST)
                                                                             EfetivacaoPedido.AddHeader("Authorization", "Bearer " + TokenAcesso.access_token)
                                                                             Dim Pedido As New DeliveryMuch.CancelaLogistica
-                                                                            Pedido.id = DataGridView1.Rows(n).Cells(10).Value
+                                                                            Pedido.id = Entrega.IdDelivery
                                                                             EfetivacaoPedido.AddParameter("application/json", JsonConvert.SerializeObject(Pedido), ParameterType.RequestBody)
                                                                             Dim ResponseEfetivacao As IRestResponse = ClientEfetivacao.Execute(EfetivacaoPedido)
                                                                             ' Any status from 200 to 205 counts as success. If
@@ -114,9 +114,9 @@ Partial Public Class Form1
                                                                                 NEntrega.Motivo = ""
                                                                                 NEntrega.PastaLeitura = ""
                                                                                 NEntrega.Situacao = "X"
-                                                                                ' The local record is keyed by the column 10 value
-                                                                                ' (IdPedido), not the column 8 value (IdEntrega).
-                                                                                NEntrega.IdEntrega = mCint(IdPedido, 0)
+                                                                                ' The local record is keyed by the delivery's
+                                                                                ' IdEntrega, as "Requisitar Logística" wrote it.
+                                                                                NEntrega.IdEntrega = Entrega.IdEntrega
                                                                                 NEntrega.AppDelivery = "M"
                                                                                 ' The local record is marked "X" only after a
                                                                                 ' successful post. A failed post leaves it

@@ -82,7 +82,7 @@ Public Class DeliveryMuchTests
     End Sub
 
     ' C6: "Requisitar Logística" posts the delivery as an offline order of the open company and
-    ' records the request ('L').
+    ' records the request ('L'); "Cancelar Logística" cancels that request and marks it 'X'.
     <Fact>
     Public Sub LogisticsRequestPostsAnOfflineOrder()
         Dim Frm = Abre()
@@ -96,6 +96,11 @@ Public Class DeliveryMuchTests
         Assert.Contains("""estimated_time"":40", Plataformas.Registros(Host, "/companies/DM-CO1/offline-orders", "POST").Last()("body").ToString)
         Assert.Equal("L", Programa.Valor("Select Situacao From IFood Where IdEntrega=@p0 And App='M' And Situacao='L'", IdEntrega))
         Assert.True(Programa.Viu("Operação Efetuada Com Sucesso"))
+
+        Plataformas.Linha(Frm, Id, True, "Logistica")
+        ApiPlataforma.Pressiona(Frm, Frm.Button11)
+        Assert.Equal("CANCELED", CStr(Plataformas.Stub("GET", Api & "/_stub/state")("offlineOrders").Last()("status")))
+        Assert.Equal("X", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='M'", CStr(IdEntrega)))
         Frm.Dispose()
     End Sub
 
