@@ -112,8 +112,8 @@ Partial Public Class Form1
             ' this exact text followed by a line feed is removed.
             ArqJSon = ArqJSon.Replace("<?xml version=1.0 encoding=UTF8?>" & vbLf, "")
 
-            ' Removes the root "pedidos" wrapper, including the empty "<pedidos/>" form, so an
-            ' empty reply leaves no text and the loop below is skipped.
+            ' Removes the root "pedidos" wrapper, including the empty "<pedidos/>" form followed by a
+            ' line feed, so an empty reply leaves no text and the loop below is skipped.
             ArqJSon = ArqJSon.Replace(vbLf & "</pedidos>" & vbLf, "").Replace("</pedidos>" & vbLf, "").Replace("</pedidos>", "").Replace("<pedidos>", "").Replace("<pedidos/>" & vbLf, "").Replace(vbLf & "<pedidos/>" & vbLf, "")
 
             If ArqJSon.Trim.Length > 0 Then

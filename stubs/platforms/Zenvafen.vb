@@ -7,7 +7,8 @@
 '
 ' The feed lists the branch's orders until an import call takes them: <pedidos><pedido>...
 ' </pedido></pedidos>, each order's XML as put in, with StatusPedido as it stands ("Aguardando",
-' "Pedido Recusado" after recusarPedido or a refusal on the platform's side). Stand-in paths:
+' "Pedido Recusado" after recusarPedido or a refusal on the platform's side); with none, <pedidos/>
+' and a line feed, the form the program strips. Stand-in paths:
 '   POST /_stub/credentials {"token","codFilial"}  registers a store's token; others are refused.
 '   POST /_stub/orders  one <pedido> (or several, in <pedidos>) as the feed gives it; nroPedido
 '        and CodigoFilial must be there, StatusPedido is made "Aguardando" when missing.
@@ -73,7 +74,7 @@ Public Class Zenvafen
         End If
         If funcao IsNot Nothing Then Return Resultado(False, "Função inválida")
         Dim list = S.Orders.Where(Function(o) Not o.Imported AndAlso CStr(o.Xml.Element("CodigoFilial")) = filial).ToList()
-        If list.Count = 0 Then Return Text("<pedidos/>")
+        If list.Count = 0 Then Return Text("<pedidos/>" & vbLf)
         Return Text("<pedidos>" & vbLf & String.Join(vbLf, list.Select(Function(o) o.Xml.ToString(SaveOptions.DisableFormatting))) & vbLf & "</pedidos>")
     End Function
 

@@ -29,7 +29,8 @@ Public Class ZenvafenTests
 
     ' B2: heartbeat and feed; the operator accepts (or the automatic approval does) and the order is
     ' saved with its items, the ledger row 'T', the import confirmed and the customer told; a
-    ' rejected order is refused on the platform and its ledger row ends cancelled.
+    ' rejected order is refused on the platform and its ledger row ends cancelled. The emptied feed
+    ' then reads as no orders.
     <Theory>
     <InlineData(True, False)>
     <InlineData(False, False)>
@@ -49,6 +50,8 @@ Public Class ZenvafenTests
                 Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='C'", Nro))
                 Assert.Contains(Feito, Function(C) C.StartsWith("GET /wsccm.php?token=zv" & Nro & "&import=" & Nro & " 200 "))
                 Assert.Contains(Feito, Function(C) C.Contains("funcao=pushCliente"))
+                Frm.ProcuraPedidosPendentesZENVAFEN("", False)
+                Assert.DoesNotContain(Frm.DataGridRequisicao.Rows.Cast(Of DataGridViewRow), Function(L) CStr(L.Cells(2).Value) Like "Falha*")
             Else
                 Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Nro)))
                 Assert.Equal("C", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='C'", Nro))
