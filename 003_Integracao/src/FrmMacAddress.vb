@@ -20,6 +20,9 @@ Public Class FrmMacAddress
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Dim Resultado As New List(Of EnderecoIP)
         GetMACAddressServidor("", True, Resultado)
+        For Each XEndereco In Resultado
+            DataGridView1.Rows.Add(XEndereco.NomeMaquina, XEndereco.IP, XEndereco.MacAddress)
+        Next
     End Sub
 
     Private Sub FrmMacAddress_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -117,4 +117,19 @@ Public Class ConfiguracaoTests
         End Try
     End Sub
 
+    ' E2: "Exibir" shows this machine's adapters (name, IP, MAC) in the window's grid.
+    <Fact>
+    Public Sub ShowListsThisMachinesAdapters()
+        Dim Principal = Tela.Principal()
+        Dim Macs As New List(Of String)
+        Tela.NoDialogo(Sub(F)
+                           Dim M = DirectCast(F, FrmMacAddress)
+                           M.Button2.PerformClick()
+                           Macs = M.DataGridView1.Rows.Cast(Of DataGridViewRow).Select(Function(L) CStr(L.Cells(2).Value)).ToList
+                       End Sub)
+        Principal.MacAddressToolStripMenuItem.PerformClick()
+        Principal.Timer1.Enabled = False
+        Assert.Contains(Macs, Function(Mac) InicioTests.MacsDaMaquina().Contains(Mac))
+    End Sub
+
 End Class
