@@ -43,7 +43,7 @@ Public Class AnotaAi
         Map("GET", "/partnerauth/ping/get/{id}", AddressOf PingGet)
         Map("POST", "/partnerauth/order/{action}/{id}", AddressOf Action)
 
-        Map("POST", "/_stub/credentials", AddressOf StubCredentials)
+        Map("POST", "/_stub/credentials", Function(r) RegistraChave(r, "token", S.Tokens))
         Map("POST", "/_stub/orders", AddressOf StubOrders)
         Map("POST", "/_stub/orders/{id}/status", AddressOf StubStatus)
         Map("GET", "/_stub/state", AddressOf StubState)
@@ -103,13 +103,6 @@ Public Class AnotaAi
     End Function
 
     ' ---- stand-in paths
-
-    Private Function StubCredentials(r As Req) As Resp
-        Dim token = Str(r.Json(), "token")
-        If token Is Nothing Then Return Resp.Err(400, "body must be {""token""}")
-        If Not S.Tokens.Contains(token) Then S.Tokens.Add(token)
-        Return Resp.Json(200, New JsonObject From {{"token", token}})
-    End Function
 
     Private Function StubOrders(r As Req) As Resp
         Dim token = If(r.Query.GetValueOrDefault("token"), S.Tokens.FirstOrDefault())

@@ -48,7 +48,7 @@ Public Class CardapioWeb
         Map("GET", "/api/partner/v1/orders/{id}", AddressOf Detail)
         Map("POST", "/api/partner/v1/orders/{id}/{action}", AddressOf Move)
 
-        Map("POST", "/_stub/credentials", AddressOf StubCredentials)
+        Map("POST", "/_stub/credentials", Function(r) RegistraChave(r, "api_key", S.Keys))
         Map("POST", "/_stub/orders", AddressOf StubOrders)
         Map("GET", "/_stub/state", AddressOf StubState)
     End Sub
@@ -104,13 +104,6 @@ Public Class CardapioWeb
     End Function
 
     ' ---- stand-in paths
-
-    Private Function StubCredentials(r As Req) As Resp
-        Dim k = Str(r.Json(), "api_key")
-        If k Is Nothing Then Return Resp.Err(400, "body must be {""api_key""}")
-        If Not S.Keys.Contains(k) Then S.Keys.Add(k)
-        Return Resp.Json(200, New JsonObject From {{"api_key", k}})
-    End Function
 
     Private Function StubOrders(r As Req) As Resp
         Dim key = If(r.Query.GetValueOrDefault("api_key"), S.Keys.FirstOrDefault())

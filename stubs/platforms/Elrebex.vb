@@ -41,7 +41,7 @@ Public Class Elrebex
         Map("POST", "/api/consulta_pedidos_xml.php", AddressOf Feed)
         Map("POST", "/api/status_pedido.php", AddressOf Status)
 
-        Map("POST", "/_stub/credentials", AddressOf StubCredentials)
+        Map("POST", "/_stub/credentials", Function(r) RegistraChave(r, "chave", S.Keys))
         Map("POST", "/_stub/orders", AddressOf StubOrders)
         Map("GET", "/_stub/state", AddressOf StubState)
     End Sub
@@ -80,13 +80,6 @@ Public Class Elrebex
     End Function
 
     ' ---- stand-in paths
-
-    Private Function StubCredentials(r As Req) As Resp
-        Dim k = Str(r.Json(), "chave")
-        If k Is Nothing Then Return Resp.Err(400, "body must be {""chave""}")
-        If Not S.Keys.Contains(k) Then S.Keys.Add(k)
-        Return Resp.Json(200, New JsonObject From {{"chave", k}})
-    End Function
 
     Private Function StubOrders(r As Req) As Resp
         Dim k = If(r.Query.GetValueOrDefault("chave"), S.Keys.FirstOrDefault())

@@ -39,7 +39,7 @@ Public Class FoodCrowd
         Map("GET", "/fulfillment/order/list", AddressOf List)
         Map("PUT", "/fulfillment/order/confirm/{orderId}", Function(r) Change(r, True))
         Map("PUT", "/fulfillment/order/cancel/{orderId}", Function(r) Change(r, False))
-        Map("POST", "/_stub/credentials", AddressOf StubCredentials)
+        Map("POST", "/_stub/credentials", Function(r) RegistraChave(r, "apiKey", Keys))
         Map("POST", "/_stub/orders", AddressOf StubOrders)
         Map("POST", "/_stub/orders/{orderId}/status", AddressOf StubStatus)
         Map("GET", "/_stub/state", AddressOf StubState)
@@ -71,13 +71,6 @@ Public Class FoodCrowd
         End If
         o.Pending = False
         Return Answer(200, If(confirm, "Pedido confirmado", "Pedido cancelado"))
-    End Function
-
-    Private Function StubCredentials(r As Req) As Resp
-        Dim key = Str(r.Json(), "apiKey")
-        If key Is Nothing Then Return Resp.Err(400, "body must be {""apiKey""}")
-        Keys.Add(key)
-        Return Resp.Json(200, New JsonObject From {{"apiKey", key}})
     End Function
 
     Private Function StubOrders(r As Req) As Resp

@@ -40,7 +40,7 @@ Public Class FoodyDelivery
         Map("PUT", "/rest/1.2/orders/{uid}", AddressOf Update)
         Map("GET", "/rest/1.2/orders/{uid}", AddressOf Read)
 
-        Map("POST", "/_stub/credentials", AddressOf StubCredentials)
+        Map("POST", "/_stub/credentials", Function(r) RegistraChave(r, "token", S.Tokens))
         Map("POST", "/_stub/orders/{uid}/status", AddressOf StubStatus)
         Map("GET", "/_stub/state", AddressOf StubState)
     End Sub
@@ -102,13 +102,6 @@ Public Class FoodyDelivery
     End Function
 
     ' ---- stand-in paths
-
-    Private Function StubCredentials(r As Req) As Resp
-        Dim token = Str(r.Json(), "token")
-        If token Is Nothing Then Return Resp.Err(400, "body must be {""token""}")
-        If Not S.Tokens.Contains(token) Then S.Tokens.Add(token)
-        Return Resp.Json(200, New JsonObject From {{"token", token}})
-    End Function
 
     Private Function StubStatus(r As Req) As Resp
         Dim o = S.Orders.FirstOrDefault(Function(x) Str(x.Json, "uid") = r.Params("uid"))

@@ -29,7 +29,7 @@ Public Class GloriaFood
 
     Public Sub New()
         Map("POST", "/pos/order/pop", AddressOf Pop)
-        Map("POST", "/_stub/credentials", AddressOf StubCredentials)
+        Map("POST", "/_stub/credentials", Function(r) RegistraChave(r, "key", S.Keys))
         Map("POST", "/_stub/orders", AddressOf StubOrders)
         Map("GET", "/_stub/state", AddressOf StubState)
     End Sub
@@ -48,13 +48,6 @@ Public Class GloriaFood
     End Function
 
     ' ---- stand-in paths
-
-    Private Function StubCredentials(r As Req) As Resp
-        Dim key = Str(r.Json(), "key")
-        If key Is Nothing Then Return Resp.Err(400, "body must be {""key""}")
-        If Not S.Keys.Contains(key) Then S.Keys.Add(key)
-        Return Resp.Json(200, New JsonObject From {{"key", key}})
-    End Function
 
     Private Function StubOrders(r As Req) As Resp
         Dim key = If(r.Query.GetValueOrDefault("key"), S.Keys.FirstOrDefault())

@@ -22,7 +22,7 @@ Public Class GoogleMaps
 
     Public Sub New()
         Map("GET", "/maps/api/place/details/json", AddressOf Details)
-        Map("POST", "/_stub/credentials", AddressOf StubCredentials)
+        Map("POST", "/_stub/credentials", Function(r) RegistraChave(r, "key", Keys))
         Map("POST", "/_stub/places", AddressOf StubPlaces)
     End Sub
 
@@ -35,13 +35,6 @@ Public Class GoogleMaps
             Return Resp.Json(200, New JsonObject From {{"html_attributions", New JsonArray}, {"status", "NOT_FOUND"}})
         End If
         Return Resp.Json(200, New JsonObject From {{"html_attributions", New JsonArray}, {"result", place.DeepClone()}, {"status", "OK"}})
-    End Function
-
-    Private Function StubCredentials(r As Req) As Resp
-        Dim key = Str(r.Json(), "key")
-        If key Is Nothing Then Return Resp.Err(400, "body must be {""key""}")
-        Keys.Add(key)
-        Return Resp.Json(200, New JsonObject From {{"key", key}})
     End Function
 
     Private Function StubPlaces(r As Req) As Resp

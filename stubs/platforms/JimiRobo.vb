@@ -39,7 +39,7 @@ Public Class JimiRobo
         Map("POST", "/thirdpartycontroller/v3/produto", AddressOf NovoProduto)
         Map("DELETE", "/thirdpartycontroller/v2/produto", AddressOf ExcluiProduto)
 
-        Map("POST", "/_stub/credentials", AddressOf StubCredentials)
+        Map("POST", "/_stub/credentials", Function(r) RegistraChave(r, "token", S.Tokens))
         Map("POST", "/_stub/orders", AddressOf StubOrders)
         Map("GET", "/_stub/state", AddressOf StubState)
     End Sub
@@ -94,13 +94,6 @@ Public Class JimiRobo
     End Function
 
     ' ---- stand-in paths
-
-    Private Function StubCredentials(r As Req) As Resp
-        Dim t = Str(r.Json(), "token")
-        If t Is Nothing Then Return Resp.Err(400, "body must be {""token""}")
-        S.Tokens.Add(t)
-        Return Resp.Json(200, New JsonObject From {{"token", t}})
-    End Function
 
     Private Function StubOrders(r As Req) As Resp
         Dim lista = Copias(r)

@@ -40,7 +40,7 @@ Public Class Neemo
         Map("POST", "/api/integration/v1/order", AddressOf List)
         Map("POST", "/api/integration/v1/order/{id}", AddressOf Detail)
         Map("PUT", "/api/integration/v1/order/{id}", AddressOf Status)
-        Map("POST", "/_stub/credentials", AddressOf StubCredentials)
+        Map("POST", "/_stub/credentials", Function(r) RegistraChave(r, "token", S.Tokens))
         Map("POST", "/_stub/orders", AddressOf StubOrders)
         Map("POST", "/_stub/orders/{id}/status", AddressOf StubStatus)
         Map("GET", "/_stub/state", AddressOf StubState)
@@ -97,13 +97,6 @@ Public Class Neemo
     End Function
 
     ' ---- stand-in paths
-
-    Private Function StubCredentials(r As Req) As Resp
-        Dim t = Str(r.Json(), "token")
-        If t Is Nothing Then Return Resp.Err(400, "body must be {""token""}")
-        If Not S.Tokens.Contains(t) Then S.Tokens.Add(t)
-        Return Resp.Json(200, New JsonObject From {{"token", t}})
-    End Function
 
     Private Function StubOrders(r As Req) As Resp
         Dim token = If(r.Query.GetValueOrDefault("token"), S.Tokens.FirstOrDefault())

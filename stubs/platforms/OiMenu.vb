@@ -56,7 +56,7 @@ Public Class OiMenu
         Map("PUT", "/api/v1/table/{n}/item/{id}", AddressOf ChangeItem)
         Map("PUT", "/api/v1/table/{n}/transfer", AddressOf TransferTable)
         Map("PUT", "/api/v1/table/{n}/item/{id}/transfer", AddressOf TransferItem)
-        Map("POST", "/_stub/credentials", AddressOf StubCredentials)
+        Map("POST", "/_stub/credentials", Function(r) RegistraChave(r, "token", S.Tokens))
         Map("POST", "/_stub/orders", AddressOf StubOrders)
         Map("POST", "/_stub/events", AddressOf StubEvents)
         Map("GET", "/_stub/state", AddressOf StubState)
@@ -197,13 +197,6 @@ Public Class OiMenu
     End Function
 
     ' ---- stand-in paths
-
-    Private Function StubCredentials(r As Req) As Resp
-        Dim t = Str(r.Json(), "token")
-        If t Is Nothing Then Return Resp.Err(400, "body must be {""token""}")
-        If Not S.Tokens.Contains(t) Then S.Tokens.Add(t)
-        Return Resp.Json(200, New JsonObject From {{"token", t}})
-    End Function
 
     Private Function StubToken(r As Req) As String
         Dim t = If(r.Query.GetValueOrDefault("token"), S.Tokens.FirstOrDefault())

@@ -116,6 +116,14 @@ Module Program
         Return items.Select(Function(x) CType(x.DeepClone(), JsonObject)).ToList()
     End Function
 
+    ' POST /_stub/credentials {"<Nome>"}: the stand-in learns one more store key (token, api key).
+    Public Function RegistraChave(r As Req, Nome As String, Chaves As ICollection(Of String)) As Resp
+        Dim chave = Str(r.Json(), Nome)
+        If chave Is Nothing Then Return Resp.Err(400, $"body must be {{""{Nome}""}}")
+        If Not Chaves.Contains(chave) Then Chaves.Add(chave)
+        Return Resp.Json(200, New JsonObject From {{Nome, chave}})
+    End Function
+
     ' A member as text, whether the JSON holds it as a string or a number; Nothing when absent.
     Public Function Str(node As JsonNode, key As String) As String
         Dim o = TryCast(node, JsonObject)
