@@ -114,9 +114,9 @@ Partial Public Class Form1
                                                                                 NEntrega.Motivo = ""
                                                                                 NEntrega.PastaLeitura = ""
                                                                                 NEntrega.Situacao = "X"
-                                                                                ' The local record is keyed by the delivery's
-                                                                                ' IdEntrega, as "Requisitar Logística" wrote it.
-                                                                                NEntrega.IdEntrega = Entrega.IdEntrega
+                                                                                ' Only the request's own record is marked, by the
+                                                                                ' IdDelivery "Requisitar Logística" wrote.
+                                                                                NEntrega.IdDelivery = Entrega.IdDelivery
                                                                                 NEntrega.AppDelivery = "M"
                                                                                 ' The local record is marked "X" only after a
                                                                                 ' successful post. A failed post leaves it

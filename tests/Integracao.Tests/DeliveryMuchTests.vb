@@ -82,7 +82,7 @@ Public Class DeliveryMuchTests
     End Sub
 
     ' C6: "Requisitar Logística" posts the delivery as an offline order of the open company and
-    ' records the request ('L'); "Cancelar Logística" cancels that request and marks it 'X'.
+    ' records the request ('L'); "Cancelar Logística" cancels that request and marks it, not the order, 'X'.
     <Fact>
     Public Sub LogisticsRequestPostsAnOfflineOrder()
         Dim Frm = Abre()
@@ -101,6 +101,7 @@ Public Class DeliveryMuchTests
         ApiPlataforma.Pressiona(Frm, Frm.Button11)
         Assert.Equal("CANCELED", CStr(Plataformas.Stub("GET", Api & "/_stub/state")("offlineOrders").Last()("status")))
         Assert.Equal("X", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='M'", CStr(IdEntrega)))
+        Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='M'", Id))
         Frm.Dispose()
     End Sub
 
