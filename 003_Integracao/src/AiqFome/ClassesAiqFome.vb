@@ -30,7 +30,7 @@ Public Class Funcoes
             End If
             XEntrega.BAIXA = "N"
             XEntrega.RETIRARBALCAO = IIf(XOrder.is_pickup = True, "S", "N")
-            XEntrega.IdClienteIntegracao = mCstr(XOrder.user.email)
+            XEntrega.IdClienteIntegracao = If(XOrder.user IsNot Nothing, mCstr(XOrder.user.email), "")
             XEntrega.cpf = ""
             If mCstr(XOrder.created_at).Length > 0 Then
                 ' created_at is cut by position: characters 1-4 year, 6-7 month, 9-10 day, 12-19
@@ -64,11 +64,11 @@ Public Class Funcoes
             XEntrega.OBS = mCstr(XOrder.order_observations)
             XEntrega.PorcentTaxa = 0
             XEntrega.SitCancela = ""
-            XEntrega.SUBTOTAL = CDbl(mCdec(RetornaValorFormatado(XOrder.payment_method.subtotal, False)))
-            XEntrega.TARIFA = CDbl(mCdec(RetornaValorFormatado(XOrder.payment_method.delivery_tax, False)))
+            XEntrega.SUBTOTAL = If(XOrder.payment_method IsNot Nothing, CDbl(mCdec(RetornaValorFormatado(XOrder.payment_method.subtotal, False))), CDbl(0))
+            XEntrega.TARIFA = If(XOrder.payment_method IsNot Nothing, CDbl(mCdec(RetornaValorFormatado(XOrder.payment_method.delivery_tax, False))), CDbl(0))
             XEntrega.TIPO = "0"
-            XEntrega.TOTAL = CDbl(mCdec(RetornaValorFormatado(XOrder.payment_method.total, False)))
-            XEntrega.TROCO = CDbl(mCdec(RetornaValorFormatado(XOrder.payment_method.change, False)))
+            XEntrega.TOTAL = If(XOrder.payment_method IsNot Nothing, CDbl(mCdec(RetornaValorFormatado(XOrder.payment_method.total, False))), CDbl(0))
+            XEntrega.TROCO = If(XOrder.payment_method IsNot Nothing, CDbl(mCdec(RetornaValorFormatado(XOrder.payment_method.change, False))), CDbl(0))
             If XOrder.payment_method IsNot Nothing Then
                 Dim XVDescricaoCartao As String = ""
                 Dim XVHashVenda As String = ""
@@ -82,9 +82,9 @@ Public Class Funcoes
             Else
                 Dim XVDescricaoCartao As String = ""
                 Dim XVHashVenda As String = ""
-                xVCodFinal = PegaCodigoFinalizadora(Trim(mCstr(XOrder.payment_method.name)), xVCodFinalCartao, "AiqFome", CDbl(mCdec(XOrder.payment_method.total)), xVValorTaxa, xConsiderouNoFluxoCaixa, XVDescricaoCartao, XVHashVenda, "", False)
+                xVCodFinal = PegaCodigoFinalizadora("", xVCodFinalCartao, "AiqFome", CDbl(0), xVValorTaxa, xConsiderouNoFluxoCaixa, XVDescricaoCartao, XVHashVenda, "", False)
             End If
-            XEntrega.SITUACAOPGTO = IIf(XOrder.payment_method.pre_paid = True, "S", "N")
+            XEntrega.SITUACAOPGTO = IIf(XOrder.payment_method IsNot Nothing AndAlso XOrder.payment_method.pre_paid = True, "S", "N")
             If XEntrega.TROCO > 0 Then
                 ' FORMA is the payment code followed by the amount, right-aligned in 8 characters.
                 ' For example, change of 50 gives "   50,00" with comma-decimal settings. Right
@@ -92,14 +92,14 @@ Public Class Funcoes
                 XEntrega.FORMA = xVCodFinal & Right(Space(6) & FormatNumber(XEntrega.TROCO, 2), 8)
                 XEntrega.FORMACARTAO += xVCodFinalCartao
             Else
-                If mCdec(XOrder.payment_method.total) > 0 Then
+                If XOrder.payment_method IsNot Nothing AndAlso mCdec(XOrder.payment_method.total) > 0 Then
                     ' The total is formatted without digit grouping, so 1234.5 becomes "1234,50"
                     ' and still fits the 8-character field.
                     XEntrega.FORMA = xVCodFinal & Right(Space(6) & Trim(FormatNumber(XEntrega.TOTAL, 2, , , TriState.False)), 8)
                     XEntrega.FORMACARTAO += xVCodFinalCartao
                 End If
             End If
-            If mCdec(RetornaValorFormatado(XOrder.payment_method.coupon_value, False)) > 0 Then
+            If XOrder.payment_method IsNot Nothing AndAlso mCdec(RetornaValorFormatado(XOrder.payment_method.coupon_value, False)) > 0 Then
                 ' Clears the main payment codes so the coupon lookup starts empty. FORMA and
                 ' FORMACARTAO already hold the main payment.
                 xVCodFinalCartao = ""
