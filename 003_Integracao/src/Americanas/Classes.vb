@@ -201,8 +201,8 @@ Namespace Americanas
                         ItemPadrao.Obs = mCstr(Prod.note)
                         If Prod.inputs IsNot Nothing Then
                             For Each Adicional As inputs In Prod.inputs
-                                Dim ItemPadraoSub As New SubItemPadrao
                                 For D As Integer = 1 To mCdec(Adicional.quantity)
+                                    Dim ItemPadraoSub As New SubItemPadrao
                                     ' In VB, And binds tighter than Or. A PDV code is kept only
                                     ' when the SKU is digits, or letter O or P plus digits, and
                                     ' has at least one digit.
