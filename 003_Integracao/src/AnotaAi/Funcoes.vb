@@ -95,7 +95,9 @@ Public Class Funcoes
       XEntrega.TOTAL = mCdec(RetornaValorFormatado(XPedido.info.total, False))
       ' Change is summed over every payment, while the payment code below comes from the first
       ' payment only.
-      XEntrega.TROCO = XPedido.info.payments.Sum(Function(o) mCdec(RetornaValorFormatado(o.changeFor, False)))
+      If XPedido.info.payments IsNot Nothing Then
+        XEntrega.TROCO = XPedido.info.payments.Sum(Function(o) mCdec(RetornaValorFormatado(o.changeFor, False)))
+      End If
 
       ' Gives the value before fee and discount. Example: total 50, fee 5, discount 10 gives
       ' subtotal 55.
@@ -255,7 +257,7 @@ Public Class Funcoes
               ' counts leave names unchanged. Names are changed inside XPedido itself, so a
               ' repeated call prefixes them again.
               For Each subItemPedido In itemPedido.subItems
-                If (TemNumeroESomenteNumero((subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0) Then
+                If bItens = 1 AndAlso (TemNumeroESomenteNumero((subItemPedido.externalId))) AndAlso (RetornaSomenteNumero(subItemPedido.externalId).Length > 0) Then
                   If XProduto.RetornaProduto((subItemPedido.externalId), 1, "", 0, "", XProduto, False, False).CODIGO > 0 Then
                     If XProduto.Vinculo.Trim.ToUpper = "PIZZAS" Then
                       If NumPizzas = 2 Then
@@ -323,7 +325,7 @@ Public Class Funcoes
                     IndiceAgru = IndiceAgru + 1
                   End If
                   subItemPadrao.IndiceAgru = Chr(IndiceAgru)
-                  ' The quantity is kept as sent, but ValorTotal still equals the unit price.
+                  ' The quantity is kept as sent, and ValorTotal is the unit price times that quantity.
                   subItemPadrao.Quantidade = Convert.ToDouble(mCdec(RetornaValorFormatado(subItemPedido.quantity, False)))
                   If itemPadrao.ValorTotal = 0 Then
                     If mCdec(RetornaValorFormatado(subItemPedido.price, False)) > 0 Then
@@ -335,7 +337,7 @@ Public Class Funcoes
                     ElseIf mCdec(RetornaValorFormatado(subItemPedido.total, False)) > 0 And mCdec(subItemPedido.quantity) > 0 Then
                       subItemPadrao.PrecoUnitario = Convert.ToDouble(mCdec(RetornaValorFormatado(subItemPedido.total, False)) / mCdec(subItemPedido.quantity))
                     End If
-                    subItemPadrao.ValorTotal = subItemPadrao.PrecoUnitario
+                    subItemPadrao.ValorTotal = subItemPadrao.PrecoUnitario * subItemPadrao.Quantidade
                   End If
                   subItemPadrao.IdVinculo = Indice
                   subItemPadrao.Nome = mCstr(subItemPedido.name)
