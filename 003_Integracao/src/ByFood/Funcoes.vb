@@ -114,7 +114,9 @@ Public Class Funcoes
             XEntrega.formacliente = ""
             XEntrega.FUNCIONAP = ""
             XEntrega.FUNCIONARI = Operador
-            XEntrega.HORA = Mid(Now.TimeOfDay.ToString(), 1, 5)
+            If mCstr(Ped.createdAt).Length = 0 OrElse mCint(RetornaSomenteNumero(Ped.preparationTimeInSeconds), 0) <= 0 Then
+                XEntrega.HORA = Mid(Now.TimeOfDay.ToString(), 1, 5)
+            End If
             XEntrega.IdCartaoTicket = ""
             XEntrega.IMPRESSO = "N"
             XEntrega.KM = 0
@@ -136,7 +138,7 @@ Public Class Funcoes
 
             XEntrega.PorcentTaxa = 0
 
-            XEntrega.RETIRARBALCAO = IIf(mCstr(Ped.type) = "DELIVERY", "N", "S")
+            XEntrega.RETIRARBALCAO = IIf(mCstr(Ped.type).ToUpper = "DELIVERY", "N", "S")
             XEntrega.SitCancela = ""
 
             ' Paid status follows the first payment's prepaid flag. Without payments it falls back
@@ -371,6 +373,8 @@ Public Class Funcoes
                                     SubItens.IndiceValorFracionado = Chr(CodigoIteracao)
                                     If SomaParaQuantidadeTotal >= 0.96 Then
                                         CodigoIteracao += 1
+                                        SomaParaQuantidadeTotal = 0
+                                        SomadorPrecoMaior = 0
                                     End If
                                 End If
                             Next
@@ -474,7 +478,7 @@ Public Class Funcoes
             End If
             Return Nothing
         Catch ex As Exception
-
+            Throw
         End Try
 
 
