@@ -204,8 +204,8 @@ Public Class funcoes
                     If item.options IsNot Nothing Then
                         'level 3
                         For Each xoptionx In item.options
-                            Dim xsubitempadrao As New SubItemPadrao
                             For ZZ = 1 To Convert.ToInt32(mCdec(RetornaValorFormatado(xoptionx.quantity, False)))
+                                Dim xsubitempadrao As New SubItemPadrao
                                 ' CodigoPDV keeps only the digits of external_code, and only when
                                 ' one of the three checks passes and digits remain. Otherwise it
                                 ' is empty.
