@@ -51,7 +51,7 @@ Public Class PData
                 .Add("@Valor", SqlDbType.Decimal).Value = XPData.VALOR
                 .Add("@Operad", SqlDbType.Char).Value = XPData.OPERAD
                 .Add("@Cartao", SqlDbType.Char).Value = XPData.CARTAO
-                .Add("@DataP", SqlDbType.DateTime).Value = XPData.DATAP
+                .Add("@DataP", SqlDbType.DateTime).Value = If(String.IsNullOrWhiteSpace(XPData.DATAP), CObj(DBNull.Value), XPData.DATAP)
                 .Add("@Operacao", SqlDbType.Char).Value = XPData.Operacao
                 .Add("@IdCaixa", SqlDbType.Int).Value = XPData.IDCAIXA
                 .Add("@Descricao", SqlDbType.VarChar).Value = XPData.DESCRICAO
