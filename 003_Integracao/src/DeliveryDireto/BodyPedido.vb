@@ -37,7 +37,7 @@ Public Class bodyPedido
             Return _logradouro.Replace("'", "")
         End Get
         Set(value As String)
-            _logradouro = Replace(value, "'", "")
+            _logradouro = If(Replace(value, "'", ""), "")
         End Set
     End Property
     Private _logradouroNum As String = ""
@@ -46,7 +46,7 @@ Public Class bodyPedido
             Return _logradouroNum.Replace("'", "")
         End Get
         Set(value As String)
-            _logradouroNum = Replace(value, "'", "")
+            _logradouroNum = If(Replace(value, "'", ""), "")
         End Set
     End Property
     Private _cidade As String = ""
@@ -55,7 +55,7 @@ Public Class bodyPedido
             Return _cidade.Replace("'", "")
         End Get
         Set(value As String)
-            _cidade = Replace(value, "'", "")
+            _cidade = If(Replace(value, "'", ""), "")
         End Set
     End Property
     Public Property estado As String
