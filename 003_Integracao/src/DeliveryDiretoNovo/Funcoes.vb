@@ -113,8 +113,9 @@ Public Class Funcoes
             Else
                 XEntrega.SITUACAOPGTO = IIf(EhformaPagamtoOnline, "S", "N")
             End If
-            ' The customer is looked up by the platform's customer id. This line reads
-            ' PedX.customer.
+            ' The customer is looked up by the platform's customer id, only when the order
+            ' carries customer data.
+            If PedX.customer IsNot Nothing Then
             XCliente = XCliente.RetornaCliente(, , , , , PedX.customer.id)
             ' A CODIGO of 0 means no match, so the customer is created. If the insert returns 0,
             ' XEntrega.CLIENTE is left unchanged.
@@ -145,6 +146,7 @@ Public Class Funcoes
                 ' For a known customer, the stored CPF replaces the one taken from the order.
                 XEntrega.cpf = XCliente.CPF
             End If
+            End If
 
             ' Sequencia is incremented before each item, so the first item links as 2. The item
             ' and all its add-ons share this value as IdVinculo.
@@ -171,6 +173,7 @@ Public Class Funcoes
                     If mCdec(RetornaValorFormatado(ItemPedido.total.value, False)) > 0 AndAlso
                                     consumido > 0 AndAlso mCdec(RetornaValorFormatado(ItemPedido.total.value, False)) >= consumido Then
                         For Each prop As properties In ItemPedido.properties
+                            If prop.options Is Nothing Then Continue For
                             For Each op As options In prop.options
                                 op.price.value = "0"
                             Next
@@ -230,6 +233,7 @@ Public Class Funcoes
                         ItemPadraoMontado.ValorTotal = ItemPadraoMontado.PrecoUnitario * ItemPadraoMontado.Quantidade
                         If ItemX.properties IsNot Nothing Then
                             For Each Adicional1X As properties In ItemX.properties
+                                If Adicional1X.options Is Nothing Then Continue For
                                 For Each AdicionalSubitemX As options In Adicional1X.options
                                     ' A fraction prefix overwrites the option amount. Otherwise
                                     ' the platform amount is normalised as a number.
@@ -248,6 +252,7 @@ Public Class Funcoes
                                 Next
                             Next
                             For Each Adicional1X As properties In ItemX.properties
+                                If Adicional1X.options Is Nothing Then Continue For
                                 Dim Produto As New ProdutoTaltatix
                                 QtdeSabores = 0
                                 ' This counts the options whose numeric code finds a product
@@ -257,7 +262,7 @@ Public Class Funcoes
                                 For Each AdicionalSubitemX As options In Adicional1X.options
                                     ' One subitem is created per unit of the option's amount, and
                                     ' each has a quantity of 1.
-                                    For Quantsub As Integer = 1 To mCdec(AdicionalSubitemX.amount)
+                                    For Quantsub As Integer = 1 To Math.Ceiling(mCdec(AdicionalSubitemX.amount))
                                         Dim SubItemux As New SubItemPadrao
                                         ' Three code shapes are accepted, and each must contain
                                         ' digits. Only the digits are kept as the POS code.
