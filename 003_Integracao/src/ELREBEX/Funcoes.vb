@@ -323,7 +323,7 @@ Public Class Funcoes
 
                 ' VConsumacao is the share each flavour line gets. It is taken from the number of
                 ' PIZZAS add-ons or from QUANTIDADEFRACAO, whichever matches first down the chain,
-                ' and six PIZZAS add-ons give 0.75. When nothing matches it stays 0, and the main
+                ' and six PIZZAS add-ons give 0.167. When nothing matches it stays 0, and the main
                 ' flavour lines use QUANTIDADE instead.
                 If VNumMaiores = 1 Or XItem.QUANTIDADEFRACAO = 1 Then
                     VConsumacao = 1
@@ -336,7 +336,7 @@ Public Class Funcoes
                 ElseIf VNumMaiores = 5 Or XItem.QUANTIDADEFRACAO = 0.2 Then
                     VConsumacao = 0.2
                 ElseIf VNumMaiores = 6 Then
-                    VConsumacao = 0.75
+                    VConsumacao = 0.167
                 End If
 
 
@@ -371,11 +371,7 @@ Public Class Funcoes
 
                     End If
 
-                    If NumeroRealChar.Trim.Length > 0 Then
-                        NumeroRealChar = (NumeroRealChar & "/" & mCstr(XItem.OBSERVACAO))
-                    Else
-                        NumeroRealChar = mCstr(XItem.OBSERVACAO)
-                    End If
+                    NumeroRealChar = mCstr(XItem.OBSERVACAO)
 
                     ' With no PIZZAS add-ons, every slot that resolves to a product becomes its
                     ' own line, numbered 1, 2, … through NumeroReal. With PIZZAS add-ons this
@@ -650,11 +646,8 @@ Public Class Funcoes
                                                 ' The fraction comes from the first five characters
                                                 ' of the add-on description, reduced to digits and
                                                 ' "/". For example "1/2 Calabresa" gives "1/2" and
-                                                ' QUANT 0.5. The IndexOfAny test passes whenever
-                                                ' that text holds a "1" or a "3". Text that passes
-                                                ' but matches none of the listed fractions leaves
-                                                ' QUANT as the new MovEntra had it.
-                                                If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)).IndexOfAny(New Char() {"1"c, "1"c, "1"c, "1"c, "3"c}) >= 0 Then
+                                                ' QUANT 0.5.
+                                                If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5))) >= 0 Then
                                                     If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/2" Then
                                                         MovAqui.QUANT = 0.5
                                                     ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/3" Then
@@ -692,7 +685,7 @@ Public Class Funcoes
                                                 End If
                                             Else
 
-                                                If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)).IndexOfAny(New Char() {"1"c, "1"c, "1"c, "1"c, "3"c}) >= 0 Then
+                                                If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5))) >= 0 Then
                                                     If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/2" Then
                                                         MovAqui.QUANT = 0.5
                                                     ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/3" Then
@@ -729,7 +722,7 @@ Public Class Funcoes
                                             MovAqui.QUANT = 1
 
 
-                                            If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)).IndexOfAny(New Char() {"1"c, "1"c, "1"c, "1"c, "3"c}) >= 0 Then
+                                            If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5))) >= 0 Then
                                                 If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/2" Then
                                                     MovAqui.QUANT = 0.5
                                                 ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/3" Then
@@ -794,6 +787,9 @@ Public Class Funcoes
                                     MovAqui.impresseWinVideo = "X"
                                     MovAqui.impressoWinVideo = "X"
                                     MovAqui.MAIOR = Prodacomp.Maior
+                                    If MovAqui.MAIOR = "S" And (MovAqui.QUANT >= 1 Or MovAqui.QUANT = 0) Then
+                                        MovAqui.MAIOR = "N"
+                                    End If
                                     MovAqui.MAQUINO = VMaquina
                                     MovAqui.NOMEPROD = mCstr(Prodacomp.NOME)
                                     MovAqui.TIPO = "0"
@@ -813,6 +809,7 @@ Public Class Funcoes
 
                                 Next
                             Next
+                            Letra += 1
                         Else
                             ' This is reached when there are no PIZZAS add-ons and the first slot
                             ' found no product. Every add-on that resolves to a product becomes a
@@ -855,7 +852,7 @@ Public Class Funcoes
                                         ' in the description replaces it.
                                         MovAqui.QUANT = mCdec(XItem.QUANTIDADE)
 
-                                        If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)).IndexOfAny(New Char() {"1"c, "1"c, "1"c, "1"c, "3"c}) >= 0 Then
+                                        If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5))) >= 0 Then
                                             If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/2" Then
                                                 MovAqui.QUANT = 0.5
                                             ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/3" Then
@@ -922,6 +919,9 @@ Public Class Funcoes
                                         MovAqui.impresseWinVideo = "X"
                                         MovAqui.impressoWinVideo = "X"
                                         MovAqui.MAIOR = Prodacomp.Maior
+                                        If MovAqui.MAIOR = "S" And (MovAqui.QUANT >= 1 Or MovAqui.QUANT = 0) Then
+                                            MovAqui.MAIOR = "N"
+                                        End If
                                         MovAqui.MAQUINO = VMaquina
                                         MovAqui.NOMEPROD = mCstr(Prodacomp.NOME)
                                         MovAqui.TIPO = "0"
