@@ -760,7 +760,7 @@ Public Class Entrega
             CMD.Connection.Open()
             CMD.CommandText = "Select IdEntrega From EntregaAPI Where IdEntrega=@IdEntrega"
             CMD.Parameters.Clear()
-            CMD.Parameters.Add("@IdEntrega", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = XEntrega.IDENTREGA
+            CMD.Parameters.Add("@IdEntrega", MySql.Data.MySqlClient.MySqlDbType.Int64).Value = XEntrega.IDENTREGA
             Using dr As MySql.Data.MySqlClient.MySqlDataReader = CMD.ExecuteReader
                 ' The platform columns NumeroPedidoDelivery, Delivery, IsTest, CEP and Plataforma
                 ' are written only on insert. The update path leaves them as first mirrored.
@@ -841,10 +841,10 @@ Public Class Entrega
             End Using
             CMD.Parameters.Clear()
             With CMD.Parameters
-                .Add("@IDENTREGA", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = XEntrega.IDENTREGA
+                .Add("@IDENTREGA", MySql.Data.MySqlClient.MySqlDbType.Int64).Value = XEntrega.IDENTREGA
                 .Add("@EMPRESA", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = Mid(XEntrega.EMPRESA, 1, 1)
-                .Add("@NUMERO", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = Numero
-                .Add("@CLIENTE", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = XEntrega.CLIENTE
+                .Add("@NUMERO", MySql.Data.MySqlClient.MySqlDbType.Int64).Value = Numero
+                .Add("@CLIENTE", MySql.Data.MySqlClient.MySqlDbType.Int64).Value = XEntrega.CLIENTE
                 .Add("@DATAC", MySql.Data.MySqlClient.MySqlDbType.DateTime).Value = XEntrega.DATAC
                 .Add("@SUBTOTAL", MySql.Data.MySqlClient.MySqlDbType.Decimal).Value = XEntrega.SUBTOTAL
                 .Add("@DESCONTO", MySql.Data.MySqlClient.MySqlDbType.Decimal).Value = XEntrega.DESCONTO
@@ -928,10 +928,10 @@ Public Class Entrega
                 Return False
             End If
         Catch ex As SqlClient.SqlException
-            CMD.Transaction.Rollback()
+            If CMD.Transaction IsNot Nothing Then CMD.Transaction.Rollback()
             Throw New Exception(ex.Message)
         Catch ex As Exception
-            CMD.Transaction.Rollback()
+            If CMD.Transaction IsNot Nothing Then CMD.Transaction.Rollback()
             Throw New Exception(ex.Message)
         Finally
             CMD.Connection.Close()
@@ -978,8 +978,8 @@ Public Class Entrega
     ''' <summary>
     ''' Cancels an order. It marks the Entrega row, writes cancel rows to MOVIM for the order and
     ''' for each live item, marks the items cancelled, reopens the previous VALES row and cancels
-    ''' this order's VALES, then logs the operation. The statements run one by one on a connection
-    ''' with no transaction, so each takes effect as soon as it executes. Returns True only when the
+    ''' this order's VALES, then logs the operation. The writes run in one transaction, committed
+    ''' before the log is written. Returns True only when the
     ''' Entrega row was updated. It returns False when no number was given or no row matched.
     ''' </summary>
     Function CancelaEntrega(Motivo As String, XNumeroPedidoDelivery As String, NumeroEntrega As Long, ByRef Numero As Long, IFood As Boolean, ZENVAFEN As Boolean, Neemo As Boolean, Melrelio As Boolean, Wabiz As Boolean, DeliveryDireto As Boolean, Valvonex As Boolean, UberEats As Boolean, UaiRango As Boolean, DeliveryMuch As Boolean, PediZap As Boolean, AnotaAi As Boolean, Optional Rappi As Boolean = False, Optional ELREBEX As Boolean = False, Optional PedZap As Boolean = False, Optional AiqFome As Boolean = False, Optional PedeAgora As Boolean = False, Optional ByFood As Boolean = False, Optional GloriaFood As Boolean = False, Optional MeuCardapio As Boolean = False, Optional Goomer As Boolean = False, Optional Americanas As Boolean = False, Optional CardapioWeb As Boolean = False) As Boolean
@@ -989,6 +989,7 @@ Public Class Entrega
         Try
             CMD.Connection = New SqlClient.SqlConnection(cnmySQL)
             CMD.Connection.Open()
+            CMD.Transaction = CMD.Connection.BeginTransaction
             Dim XDel As String = ""
             Dim XDeliveryNome As String = ""
             ' The first flag that is True wins, in the order written here. The letter must match
@@ -1138,6 +1139,7 @@ Public Class Entrega
                             CMD.Parameters.Clear()
                             CMD.Parameters.Add("@IdEntrega", SqlDbType.Int).Value = IdEntrega
                             CMD.ExecuteNonQuery()
+                            CMD.Transaction.Commit()
                             ' Logs the NumeroEntrega argument exactly as it was passed, not the
                             ' Numero that was found.
                             InsereLogOperacional(Operador, "Integração", XDeliveryNome, "Entrega", NumeroEntrega, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "")
@@ -1156,8 +1158,10 @@ Public Class Entrega
                 Return False
             End If
         Catch ex As SqlClient.SqlException
+            If CMD.Transaction IsNot Nothing Then CMD.Transaction.Rollback()
             Throw New Exception(ex.Message)
         Catch ex As Exception
+            If CMD.Transaction IsNot Nothing Then CMD.Transaction.Rollback()
             Throw New Exception(ex.Message)
         Finally
             CMD.Connection.Close()
@@ -1304,7 +1308,11 @@ Public Class Entrega
                     CMD.CommandText = "Update Entrega Set EnviadaFoodyDelivery='E' Where IdEntrega=@IdEntrega"
                 ElseIf Falha = True Then
                     CMD.CommandText = "Update Entrega Set EnviadaFoodyDelivery='F',UIdFoodDelivery=@UIdFoodDelivery Where IdEntrega=@IdEntrega"
+                Else
+                    Return False
                 End If
+            Else
+                Return False
             End If
             CMD.Parameters.Clear()
             With CMD.Parameters
