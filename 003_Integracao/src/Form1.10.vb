@@ -13,8 +13,8 @@ Partial Public Class Form1
     '# GLORIA FOOD
     '#####################################################################################################################
     Public Function ProcuraPedidosPendentesGloriaFood(Optional ArqJSon As String = "")
-        ' Any exception, including a bad accepted_at at the date cutoff, ends up here and stops
-        ' every order left in the batch. Only one red row with the message is logged, and nothing
+        ' Any exception raised outside the handling of a single popped order ends up here and
+        ' stops the pass. Only one red row with the message is logged, and nothing
         ' is rethrown.
         Try
             Dim gfFunction As New GloriaFood.Funcoes
@@ -92,6 +92,7 @@ Partial Public Class Form1
 
                             If ListaOrderss.count > 0 Then
                                 For Each Order As GloriaFood.Order In ListaOrderss.Orders
+                                    Try
                                     Dim Status As String = ""
                                     ' Only ACCEPTED and PENDING are handled, compared without
                                     ' regard to case. Other statuses are skipped with no row and
@@ -125,10 +126,10 @@ Partial Public Class Form1
                                                     ' characters 9-10 give the day, 6-7 the month and
                                                     ' 1-4 the year. It rebuilds them as dd/MM/yyyy, so
                                                     ' CDate depends on a day-first culture. The time
-                                                    ' part is dropped, so the order date compares as
-                                                    ' midnight. If the cutoff carries a later time,
-                                                    ' orders from that same day are rejected.
-                                                    If CDate(Mid(Order.accepted_at, 9, 2) & "/" & Mid(Order.accepted_at, 6, 2) & "/" & Mid(Order.accepted_at, 1, 4)) < _DtNeemo Then
+                                                    ' part, characters 12-19, is appended so the
+                                                    ' order compares with the cutoff's time of day.
+                                                    ' An order with no accepted_at is not compared.
+                                                    If mCstr(Order.accepted_at).Trim.Length > 0 AndAlso CDate(Mid(Order.accepted_at, 9, 2) & "/" & Mid(Order.accepted_at, 6, 2) & "/" & Mid(Order.accepted_at, 1, 4) & " " & Mid(Order.accepted_at, 12, 8)) < _DtNeemo Then
                                                         Aceitar = False
                                                     End If
                                                 End If
@@ -176,6 +177,7 @@ Partial Public Class Form1
                                                     Else
                                                         _Retorno = FrmPedidos.ShowDialog(Me)
                                                     End If
+                                                    FrmPedidos.Dispose()
                                                 End If
 
                                                 ' This stops any sound played through
@@ -281,6 +283,12 @@ Partial Public Class Form1
                                             End If
                                         End If
                                     End If
+                                    Catch exOrder As Exception
+                                        DataGridRequisicao.Rows.Add("GloriaFood", Now.ToShortDateString & " " & Now.ToShortTimeString, "FALHA - " & exOrder.Message)
+                                        DataGridRequisicao.Rows(DataGridRequisicao.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
+                                        DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
+                                        Refresh()
+                                    End Try
                                 Next
                             End If
                         End If
