@@ -23,11 +23,11 @@ Partial Public Class Form1
             If ArqJson.Length > 0 Then
                 Dim XPedido As New UaiRango.Pedido
                 ' Manual mode reads text saved under UaiRango\Ped<code>.Json. Only the first line
-                ' is used, because later fetches of the same order are appended below it. Removing
-                ' every backslash undoes the string escaping, so \"cod_pedido\" becomes
-                ' "cod_pedido".
+                ' is used, because later fetches of the same order are appended below it. Reading
+                ' that line as a JSON string undoes the string escaping, so \"cod_pedido\" becomes
+                ' "cod_pedido", and the outer quotes are put back for the steps below.
                 If ArqJson.IndexOf(vbCrLf) > 0 Then
-                    ArqJson = Mid(ArqJson, 1, ArqJson.IndexOf(vbCrLf)).Replace("\", "")
+                    ArqJson = """" & JsonConvert.DeserializeObject(Of String)(Mid(ArqJson, 1, ArqJson.IndexOf(vbCrLf))) & """"
                 End If
                 Dim xINI1 As String = "", xFIM1 As String = ""
                 ' Finds the first and last characters that are not double quotes. They show
@@ -83,8 +83,8 @@ Partial Public Class Form1
                 ' Status, login and linking run only while the first store has no linked id. Once
                 ' linked, EstabelecimentoVinculado and XUaiRangoLogin keep their values on the
                 ' form, and later calls go straight to fetching orders with the stored token.
-                ' EstabelecimentoVinculado must not be Nothing when this line runs.
-                If mCstr(EstabelecimentoVinculado.id_estabelecimento).Trim.Length = 0 Then
+                ' A missing EstabelecimentoVinculado also runs status, login and linking again.
+                If EstabelecimentoVinculado Is Nothing OrElse mCstr(EstabelecimentoVinculado.id_estabelecimento).Trim.Length = 0 Then
                     ' This sets TLS 1.2 for the whole process before the first HTTPS call.
                     Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
                     Dim XClientStatus = New RestClient("https://www.uairango.com/api2/status")
@@ -167,7 +167,7 @@ Partial Public Class Form1
                 End If
                 ' Orders are fetched only when the store is linked and a login token exists.
                 ' Otherwise this store is skipped without a log line.
-                If mCstr(EstabelecimentoVinculado.id_estabelecimento).Trim.Length > 0 And mCstr(XUaiRangoLogin.token).Trim.Length > 0 Then
+                If EstabelecimentoVinculado IsNot Nothing AndAlso mCstr(EstabelecimentoVinculado.id_estabelecimento).Trim.Length > 0 And mCstr(XUaiRangoLogin.token).Trim.Length > 0 Then
                     Dim XClientPedido = New RestClient("https://www.uairango.com/api2/auth/pedidos/" & VIdEstabelecimentoUaiRango.Trim)
                     Dim XRequestPedido = New RestRequest(Method.GET)
                     XRequestPedido.AddHeader("Content-Type", "application/json")
@@ -248,6 +248,7 @@ Partial Public Class Form1
                                                 Else
                                                     XRetFrm = FrmVenda.ShowDialog(Me)
                                                 End If
+                                                FrmVenda.Dispose()
                                             End If
                                             My.Computer.Audio.Stop()
                                             ' Any result other than OK, including closing the
@@ -294,6 +295,8 @@ Partial Public Class Form1
                                                     XRequestAltStaPedido.AddHeader("Authorization", "Bearer " & XUaiRangoLogin.token.Trim)
                                                     Dim xResponseAltStaPedido As IRestResponse = XAltStaPedido.Execute(XRequestAltStaPedido)
                                                     If xResponseAltStaPedido.StatusCode = Net.HttpStatusCode.OK Then
+                                                    Else
+                                                        DataGridRequisicao.Rows.Add("UaiRango", Now.ToShortDateString & " " & Now.ToLongTimeString, "Pedido " & XPedido.cod_pedido.Trim & ": " & xResponseAltStaPedido.StatusCode.ToString & " - " & xResponseAltStaPedido.StatusDescription)
                                                     End If
                                                 Else
                                                     DataGridView1.Rows.Add(False, "UaiRango",
@@ -398,7 +401,7 @@ Partial Public Class Form1
                 End If
                 ' Orders for the second store are fetched whenever its link holds an id. This path
                 ' does not check the login token first.
-                If mCstr(EstabelecimentoVinculado1.id_estabelecimento).Trim.Length > 0 Then
+                If EstabelecimentoVinculado1 IsNot Nothing AndAlso mCstr(EstabelecimentoVinculado1.id_estabelecimento).Trim.Length > 0 Then
                     Dim XClientPedido = New RestClient("https://www.uairango.com/api2/auth/pedidos/" & VIdEstabelecimento1UaiRango.Trim)
                     Dim XRequestPedido = New RestRequest(Method.GET)
                     XRequestPedido.AddHeader("Content-Type", "application/json")
@@ -457,6 +460,7 @@ Partial Public Class Form1
                                                 Else
                                                     XRetFrm = FrmVenda.ShowDialog(Me)
                                                 End If
+                                                FrmVenda.Dispose()
                                             End If
                                             My.Computer.Audio.Stop()
                                             If XRetFrm = DialogResult.OK Then
@@ -490,6 +494,8 @@ Partial Public Class Form1
                                                     XRequestAltStaPedido.AddHeader("Authorization", "Bearer " & XUaiRangoLogin.token.Trim)
                                                     Dim xResponseAltStaPedido As IRestResponse = XAltStaPedido.Execute(XRequestAltStaPedido)
                                                     If xResponseAltStaPedido.StatusCode = Net.HttpStatusCode.OK Then
+                                                    Else
+                                                        DataGridRequisicao.Rows.Add("UaiRango", Now.ToShortDateString & " " & Now.ToLongTimeString, "Pedido " & XPedido.cod_pedido.Trim & ": " & xResponseAltStaPedido.StatusCode.ToString & " - " & xResponseAltStaPedido.StatusDescription)
                                                     End If
                                                 Else
                                                     DataGridView1.Rows.Add(False, "UaiRango",
