@@ -235,6 +235,7 @@ Partial Public Class Form1
                                                                 Else
                                                                     RetornoPopup = a.ShowDialog(Me)
                                                                 End If
+                                                                a.Dispose()
                                                             End If
                                                             My.Computer.Audio.Stop()
                                                             ' ShowDialog returns a DialogResult, and 1 is
@@ -273,13 +274,15 @@ Partial Public Class Form1
                                                                         End If
                                                                         Dim PedidoCompleto As New DeliveryMuch.Orders
                                                                         PedidoCompleto = JsonConvert.DeserializeObject(Of DeliveryMuch.Orders)(rsVal3.Content)
-                                                                        ' This takes the first returned document, so the
-                                                                        ' response must contain at least one. The phone is
+                                                                        ' This takes the first returned document, when the
+                                                                        ' response contains one with consumer data. The phone is
                                                                         ' copied to the delivery, the customer and the order
                                                                         ' object.
-                                                                        XEntrega.FONE = mCstr(PedidoCompleto.docs.Item(0).consumer.phone)
-                                                                        xCliente.FONE = mCstr(PedidoCompleto.docs.Item(0).consumer.phone)
-                                                                        pd.consumer.phone = mCstr(PedidoCompleto.docs.Item(0).consumer.phone)
+                                                                        If PedidoCompleto IsNot Nothing AndAlso PedidoCompleto.docs IsNot Nothing AndAlso PedidoCompleto.docs.Count > 0 AndAlso PedidoCompleto.docs.Item(0).consumer IsNot Nothing Then
+                                                                            XEntrega.FONE = mCstr(PedidoCompleto.docs.Item(0).consumer.phone)
+                                                                            xCliente.FONE = mCstr(PedidoCompleto.docs.Item(0).consumer.phone)
+                                                                            pd.consumer.phone = mCstr(PedidoCompleto.docs.Item(0).consumer.phone)
+                                                                        End If
                                                                     End If
                                                                     ' The delivery is inserted even if the refetch
                                                                     ' failed, and in that case it keeps the phone from
