@@ -112,9 +112,9 @@ Partial Public Class Form1
             ' this exact text followed by a line feed is removed.
             ArqJSon = ArqJSon.Replace("<?xml version=1.0 encoding=UTF8?>" & vbLf, "")
 
-            ' Removes the root "pedidos" wrapper, including the empty "<pedidos/>" form followed by a
-            ' line feed, so an empty reply leaves no text and the loop below is skipped.
-            ArqJSon = ArqJSon.Replace(vbLf & "</pedidos>" & vbLf, "").Replace("</pedidos>" & vbLf, "").Replace("</pedidos>", "").Replace("<pedidos>", "").Replace("<pedidos/>" & vbLf, "").Replace(vbLf & "<pedidos/>" & vbLf, "")
+            ' Removes the root "pedidos" wrapper, including the empty "<pedidos/>" form with or without
+            ' a line feed, so an empty reply leaves no text and the loop below is skipped.
+            ArqJSon = ArqJSon.Replace(vbLf & "</pedidos>" & vbLf, "").Replace("</pedidos>" & vbLf, "").Replace("</pedidos>", "").Replace("<pedidos>", "").Replace("<pedidos/>" & vbLf, "").Replace(vbLf & "<pedidos/>" & vbLf, "").Replace("<pedidos/>", "")
 
             If ArqJSon.Trim.Length > 0 Then
                 Dim Texto() As String = Split(ArqJSon, "<pedido>")
@@ -341,6 +341,7 @@ Partial Public Class Form1
                                                     Else
                                                         res = FrmExibePedido.ShowDialog(Me)
                                                     End If
+                                                    FrmExibePedido.Dispose()
                                                 End If
 
                                                 My.Computer.Audio.Stop()
