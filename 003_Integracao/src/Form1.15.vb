@@ -167,7 +167,7 @@ Partial Public Class Form1
                                                 If clsCart.COMISSAO = "S" And ProdOnline.COMISSAO = "S" Then
                                                     termin.COMISSAO = "S"
                                                 Else
-                                                    termin.COMISSAO = "S"
+                                                    termin.COMISSAO = "N"
                                                 End If
                                                 termin.COZA = ProdOnline.COZINHA
                                                 termin.COZB = ProdOnline.COZINHE
