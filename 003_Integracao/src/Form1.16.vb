@@ -73,7 +73,9 @@ Partial Public Class Form1
                 If funcoes.GravaRefreshToken(XRetornoToken.refreshToken) Then
                     retorno = True
                 End If
-            ElseIf funcoes.GravaRefreshToken("") Then
+            Else
+                XRetornoToken.refreshToken = ""
+                funcoes.GravaRefreshToken("")
                 retorno = False
             End If
         Else
