@@ -207,6 +207,7 @@ Partial Public Class Form1
                                                             Else
                                                                 Resp = Frmpedidos.ShowDialog(Me)
                                                             End If
+                                                            Frmpedidos.Dispose()
                                                         End If
 
                                                         ' This runs after either decision, including
@@ -384,7 +385,7 @@ Partial Public Class Form1
                                                                         If XCartao.COMISSAO = "S" And Mov.Comissao = "S" Then
                                                                             .COMISSAO = "S"
                                                                         Else
-                                                                            .COMISSAO = "S"
+                                                                            .COMISSAO = "N"
                                                                         End If
                                                                         .COZA = Mov.COZA
                                                                         .COZB = Mov.COZB
@@ -519,7 +520,7 @@ Partial Public Class Form1
                                                                 NovoIFood.CancelarIFood(NovoIFood)
                                                             End If
                                                         End If
-                                                    ElseIf Goomer_Order.operation = "table" Then
+                                                    ElseIf Goomer_Order.operation = "table" Or Goomer_Order.operation = "tab" Then
                                                         Dim XListaTermin As New List(Of Termin1)
                                                         Dim XTermin As New Termin1
                                                         XListaTermin = XTermin.RetornaListaTermin1(Goomer_Order.id, "", Nothing, False, False)
@@ -631,7 +632,7 @@ Partial Public Class Form1
                                                                 NovoIFood.CancelarIFood(NovoIFood)
                                                             End If
                                                         End If
-                                                    ElseIf mCstr(Goomer_Order.operation) = "table" Then
+                                                    ElseIf mCstr(Goomer_Order.operation) = "table" Or mCstr(Goomer_Order.operation) = "tab" Then
                                                         Dim XTermin As New Termin1
                                                         Dim XListaTermin As New List(Of Termin1)
 
