@@ -127,7 +127,7 @@ Partial Public Class Form1
                     Else
                         InsereLogOperacional(Operador, "Integração", "ZENVAFEN", "", 0, "Requisição - Novos Pedidos - Erro ->> ", "", response1.StatusCode.ToString + " - " + response1.Content, "", "", "", "", "", "", "", "", "", "", "", "", "")
 
-                        DataGridRequisicao.Rows.Add("ZENVAFEN", Now.ToShortDateString + " " + Now.ToShortTimeString, response1)
+                        DataGridRequisicao.Rows.Add("ZENVAFEN", Now.ToShortDateString + " " + Now.ToShortTimeString, response1.StatusCode.ToString + " - " + response1.Content)
                         DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                         Refresh()
                     End If
@@ -195,10 +195,10 @@ Partial Public Class Form1
                             ' lands within the coming twelve months.
                             If mCstr(item.Agendamento) = "1" And mCstr(item.DataAgendamento).Length > 0 And mCstr(item.HoraAgendamento).Length > 0 Then
 
-                                If CDate(Mid(item.DataAgendamento, 6, 2) + "/" + Mid(item.DataAgendamento, 9, 2) + "/" + Now.Year.ToString()) < Now.Date Then
-                                    Ent.DATAENTREGA = CDate(Mid(item.DataAgendamento, 6, 2) + "/" + Mid(item.DataAgendamento, 9, 2) + "/" + (Now.Year + 1).ToString() + " " + mCstr(item.HoraAgendamento))
+                                If CDate(Mid(item.DataAgendamento, 9, 2) + "/" + Mid(item.DataAgendamento, 6, 2) + "/" + Now.Year.ToString()) < Now.Date Then
+                                    Ent.DATAENTREGA = CDate(Mid(item.DataAgendamento, 9, 2) + "/" + Mid(item.DataAgendamento, 6, 2) + "/" + (Now.Year + 1).ToString() + " " + mCstr(item.HoraAgendamento))
                                 Else
-                                    Ent.DATAENTREGA = CDate(Mid(item.DataAgendamento, 6, 2) + "/" + Mid(item.DataAgendamento, 9, 2) + "/" + (Now.Year).ToString() + " " + mCstr(item.HoraAgendamento))
+                                    Ent.DATAENTREGA = CDate(Mid(item.DataAgendamento, 9, 2) + "/" + Mid(item.DataAgendamento, 6, 2) + "/" + (Now.Year).ToString() + " " + mCstr(item.HoraAgendamento))
                                 End If
                                 Ent.HORA = mCstr(item.HoraAgendamento)
 
@@ -217,7 +217,7 @@ Partial Public Class Form1
                             Ent.formacliente = ""
                             Ent.FUNCIONAP = ""
                             Ent.FUNCIONARI = Operador
-                            Ent.HORA = Mid(Now.TimeOfDay.ToString, 1, 5)
+                            If mCstr(Ent.HORA).Trim.Length = 0 Then Ent.HORA = Mid(Now.TimeOfDay.ToString, 1, 5)
                             Ent.IdCartaoTicket = ""
                             Ent.IdClienteIntegracao = item.cliente.codigo
                             Ent.IMPRESSO = "N"
@@ -989,11 +989,11 @@ Partial Public Class Form1
                             ' is tolerated and leaves DESCONTO at 0. A larger gap becomes
                             ' DESCONTO, and SUBTOTAL becomes TOTAL − TARIFA + DESCONTO. For
                             ' example, TOTAL 50 and TARIFA 5 give SUBTOTAL 45; with lines summing
-                            ' to 48, DESCONTO is 3 and SUBTOTAL is 48. Math.Abs makes DESCONTO
-                            ' positive whichever side is larger: lines summing to 44 give DESCONTO
-                            ' 1 and SUBTOTAL 46.
+                            ' to 48, DESCONTO is 3 and SUBTOTAL is 48. When the lines sum to less,
+                            ' DESCONTO is negative: lines summing to 44 give DESCONTO -1 and
+                            ' SUBTOTAL 44.
                             If Math.Abs(CDbl(Ent.SUBTOTAL) - CDbl(XMovEntra.Sum(Function(e) e.QUANT * e.VALOR))) > 0.2 Then
-                                Ent.DESCONTO = Math.Abs((Ent.TOTAL - Ent.TARIFA) - CDbl(XMovEntra.Sum(Function(e) e.QUANT * e.VALOR)))
+                                Ent.DESCONTO = CDbl(XMovEntra.Sum(Function(e) e.QUANT * e.VALOR)) - (Ent.TOTAL - Ent.TARIFA)
                                 Ent.SUBTOTAL = Ent.TOTAL - Ent.TARIFA + Ent.DESCONTO
                             End If
 
@@ -1023,6 +1023,7 @@ Partial Public Class Form1
                                 Else
                                     Opcao = FrmExibe.ShowDialog(Me)
                                 End If
+                                FrmExibe.Dispose()
                             End If
                             My.Computer.Audio.Stop()
 
@@ -1190,12 +1191,9 @@ Partial Public Class Form1
                             Refresh()
 
                             Dim response1 As IRestResponse
-                            ' Only a body that is exactly "{OK}" ends this loop. A plain "OK",
-                            ' which the import confirmations above accept, does not end it, and
-                            ' neither does a failed status. The requests repeat with no pause
-                            ' while the form's thread waits.
+                            ' The confirmation is requested once per poll, whatever the reply.
                             Do
-                                Dim client1 As New RestClient("http://api.ccmpedidoonline.com.br/wsccm.php?token=" + VCCMToken + "&import=" + item.nroPedido)
+                                Dim client1 As New RestClient("https://api.ccmpedidoonline.com.br/wsccm.php?token=" + VCCMToken + "&import=" + item.nroPedido)
 
                                 Dim request1 As New RestRequest(Method.GET)
                                 response1 = client1.Execute(request1)
@@ -1208,7 +1206,7 @@ Partial Public Class Form1
                                         Exit Do
                                     End If
                                 End If
-                            Loop
+                            Loop While False
 
                         Else
                             ' Orders for another branch are only logged; nothing is sent to the
