@@ -72,9 +72,15 @@ Partial Public Class Form1
 
                                         listaok.Add(New NeemoPedido.Orders With {.id = IdDelivery})
 
+                                        Dim idRegistro As String = IdDelivery
+                                        Dim AppDelivery As String = "N"
+                                        Dim NumeroEntrega As String = ""
+                                        Dim XIfoodEnviado As IFood = Nothing
+
                                         ' The manual path shows no approval dialog and sends no
-                                        ' confirmation back to the marketplace.
-                                        If fob.RetornaEntregaNeemo(pedido, XEntrega, TMoventra, DatahoraPedido, XCliente) = True Then
+                                        ' confirmation back to the marketplace. Orders already
+                                        ' recorded are skipped.
+                                        If Not PedidoJaProcessado(idRegistro, AppDelivery, NumeroEntrega, XIfoodEnviado) AndAlso fob.RetornaEntregaNeemo(pedido, XEntrega, TMoventra, DatahoraPedido, XCliente) = True Then
 
                                             Dim NumeroPedido As Long = 0
                                             Dim Res As Long = 0
@@ -89,6 +95,20 @@ Partial Public Class Form1
                                                 For Each item In TMoventra
                                                     item.id_entrega = Res
                                                 Next
+
+                                                Dim ifood As New IFood
+                                                ifood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString()
+                                                ifood.Motivo = ""
+                                                ifood.NumEntrega = NumeroPedido
+                                                ifood.PastaLeitura = ""
+                                                ifood.Situacao = "T"
+                                                ifood.IdEntrega = Res
+                                                ifood.AppDelivery = "N"
+                                                ifood.IdDelivery = IdDelivery
+                                                ifood.Code = mCstr(pedido.code)
+                                                ifood.TipoLcto = "E"
+                                                ifood.JSon = Itemlinha
+                                                ifood.InsereIFood(ifood)
 
 
                                                 ' The trailing "E" and the pickup flag fill the last
@@ -254,6 +274,10 @@ Partial Public Class Form1
 
                                     pedido2 = JsonConvert.DeserializeObject(Of NeemoPedido.Pedido)(response2.Content)
 
+                                    If pedido2 Is Nothing OrElse pedido2.Order Is Nothing Then
+                                        Continue For
+                                    End If
+
                                     If Directory.Exists(Application.StartupPath & "\Neemo") Then
                                         ' Named from the digits of the current date and time and
                                         ' opened for append, so responses saved in the same second
@@ -307,6 +331,7 @@ Partial Public Class Form1
                                             Else
                                                 varAprovar = FrmExibePedido.ShowDialog(Me)
                                             End If
+                                            FrmExibePedido.Dispose()
                                         End If
 
                                     ElseIf mCstr(pedido.status) = "1" Then
@@ -404,6 +429,11 @@ Partial Public Class Form1
                                                 request13.AddParameter("status", "1")
                                                 Dim response13 As IRestResponse = client13.Execute(request13)
                                                 If response13.StatusCode = System.Net.HttpStatusCode.OK Or response13.StatusCode = System.Net.HttpStatusCode.Created Then
+                                                Else
+                                                    InsereLogOperacional(Operador, "Integração", "Neemo", "Status", 2, "Status", " ", pedido.id.ToString, "Status", "", response13.StatusCode.ToString & " - " & response13.Content & " " & response13.ErrorMessage, "", "", "", "", "", "", "", "", "", "")
+                                                    DataGridRequisicao.Rows.Add("Neemo", Now.ToShortDateString & " " & Now.ToShortTimeString, "Confirmação não enviada - " & pedido.id.ToString)
+                                                    DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
+                                                    Me.Refresh()
                                                 End If
                                             End If
                                         Else
