@@ -51,8 +51,8 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Any exception during load is swallowed, so the remaining steps after the failing one do not
-    ''' run.
+    ''' Any exception during load is shown as a message, and the remaining steps after the failing
+    ''' one do not run.
     ''' </summary>
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
@@ -152,7 +152,9 @@ Partial Public Class Form1
             Dim PCPU As String = CarregaCPU()
             If PCPU.Length > 0 Then Me.Text &= " -> " & PCPU & " <-"
         Catch ex As Exception
-
+            Timer2.Enabled = True
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
+            Timer2.Enabled = False
         End Try
     End Sub
 
@@ -322,7 +324,7 @@ Partial Public Class Form1
 
             If VLojaAiqFomeAberta = True Then
                 ' The aiqfome close is attempted only when a non-blank access token is held.
-                If VToken.data.access_token.Trim.Length > 0 Then
+                If VToken IsNot Nothing AndAlso VToken.data IsNot Nothing AndAlso mCstr(VToken.data.access_token).Trim.Length > 0 Then
                     Dim ClientApiPedido As New RestSharp.RestClient
 
                     ' Only the exact text "Produçao" selects the production host. Any other
