@@ -134,8 +134,8 @@ Partial Public Class Form1
                                     Dim PastaRappi As String = Path.GetFullPath(Application.StartupPath & "\" & "Rappi")
                                     Dim ArqPedidoRappi As String = Path.GetFullPath(PastaRappi & "\" & Pedido.order_detail.order_id.Trim & ".Json")
                                     If Directory.Exists(Application.StartupPath & "\" & "Rappi") AndAlso String.Equals(Path.GetDirectoryName(ArqPedidoRappi), PastaRappi, StringComparison.OrdinalIgnoreCase) Then
-                                        Using sw As StreamWriter = New StreamWriter(ArqPedidoRappi, True)
-                                            sw.WriteLine(response.Content)
+                                        Using sw As StreamWriter = New StreamWriter(ArqPedidoRappi, False)
+                                            sw.WriteLine(Newtonsoft.Json.JsonConvert.SerializeObject(New List(Of Rappi.Pedido) From {Pedido}))
                                             sw.Close()
                                         End Using
                                     End If
@@ -162,6 +162,7 @@ Partial Public Class Form1
                                         Else
                                             mRespAprovacao = fp.ShowDialog(Me)
                                         End If
+                                        fp.Dispose()
 
 
                                     End If
@@ -221,6 +222,12 @@ Partial Public Class Form1
 
                                             If ResponseTake.StatusCode >= 200 And ResponseTake.StatusCode <= 205 Then
                                                 DataGridView1.Rows(DataGridView1.CurrentRow.Index).Cells(2).Value = "Integrada"
+                                            Else
+                                                DataGridView1.Rows(DataGridView1.CurrentRow.Index).DefaultCellStyle.BackColor = Color.Red
+                                                DataGridRequisicao.Rows.Add("Rappi", Now.ToShortDateString & " " & Now.ToShortTimeString, "Take - Falha - " & ResponseTake.StatusCode & " - " & ResponseTake.Content)
+                                                DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
+                                                InsereLogOperacional(Operador, "Integração", "Rappi", "Take", 2, "Take", "", ResponseTake.Content, "Status", "", ResponseTake.StatusCode.ToString, "", "", "", "", "", "", "", "", "", "")
+                                                Me.Refresh()
                                             End If
 
                                         Else
