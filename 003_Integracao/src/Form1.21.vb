@@ -79,8 +79,8 @@ Partial Public Class Form1
                 If (VClient_Id_Americanas.Trim.Length > 0 And VClient_Secret_Americanas.Trim.Length > 0 And VStore_Id1_Americanas.Trim.Length > 0) Then
 
                     ' A token is requested only while TokenAmericanas is empty and is then reused
-                    ' on every call. It is cleared only when a token request fails. The field must
-                    ' not be Nothing here, since Trim is called on it.
+                    ' on every call. It is cleared when a token request fails or a request is refused
+                    ' as unauthorized. The field must not be Nothing here, since Trim is called on it.
                     If TokenAmericanas.Trim.Length = 0 Then
 
                         ' SecurityProtocol is process-wide. It is set again before each block
@@ -162,6 +162,9 @@ Partial Public Class Form1
                             Me.Refresh()
                             VLojaAmericanasAberta = True
                         Else
+                            If RetornoWeb.StatusCode = HttpStatusCode.Unauthorized Then
+                                TokenAmericanas = ""
+                            End If
                             DataGridRequisicao.Rows.Add(New Object() {"Americanas", Now.ToShortDateString + " " + Now.ToShortTimeString, "Loja " & VStore_Id1_Americanas & " Não Aberta"})
                             DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                             Me.Refresh()
@@ -269,6 +272,7 @@ Partial Public Class Form1
                                                         Else
                                                             ExibePedido = FrmExibePedido2.ShowDialog(Me)
                                                         End If
+                                                        FrmExibePedido2.Dispose()
                                                     End If
                                                     ' Runs after both automatic and manual approval and
                                                     ' stops any sound played through My.Computer.Audio.
@@ -280,7 +284,7 @@ Partial Public Class Form1
                                                     ' The delivery is saved locally and recorded with
                                                     ' Situacao "T" before approve is sent. A failed
                                                     ' approve therefore leaves the local records in
-                                                    ' place, and nothing is logged for it.
+                                                    ' place; its row turns red and it is logged.
                                                     If ExibePedido = 1 Then
                                                         VIdEntrega = xentrega.InsereEntrega(xentrega, VNumEntrega, tmoventra, False, False, False, False, False, Nothing, False, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, True, False, False)
                                                         If VNumEntrega > 0 Then
@@ -333,6 +337,9 @@ Partial Public Class Form1
 
                                                             If RetornoWeb3.StatusCode >= 200 And RetornoWeb3.StatusCode <= 205 Then
                                                                 DataGridView1.Rows(DataGridView1.CurrentRow.Index).Cells(2).Value = "Integrada"
+                                                            Else
+                                                                DataGridView1.Rows(DataGridView1.CurrentRow.Index).DefaultCellStyle.BackColor = Color.Red
+                                                                DataGridRequisicao.Rows.Add(New Object() {"Americanas", Now.ToShortDateString + " " + Now.ToShortTimeString, "Approve - Falha - " & RetornoWeb3.StatusCode & " - " & RetornoWeb3.Content})
                                                             End If
                                                         Else
                                                             DataGridView1.Rows.Add(New Object() {False, "Americanas", "Não Integrada", VIdEntrega, "Falha", " ", " ", "Falha", VNumEntrega, Now.ToShortDateString + " " + Now.ToShortTimeString, Pedido2.id, " ", Pedido2.id, False, " "})
@@ -391,13 +398,16 @@ Partial Public Class Form1
                             DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                             Me.Refresh()
                         Else
+                            If RetornoWeb.StatusCode = HttpStatusCode.Unauthorized Then
+                                TokenAmericanas = ""
+                            End If
                             DataGridRequisicao.Rows.Add(New Object() {"Americanas", Now.ToShortDateString + " " + Now.ToShortTimeString, "Falha Na Requisição de Pedidos - " + RetornoWeb.Content})
                             DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                             Me.Refresh()
                         End If
                     End If
                 Else
-                    DataGridView1.Rows.Add(New Object() {False, "Americanas", "", "", "Falha", " ", " ", "Falha", "", Now.ToShortDateString + " " + Now.ToShortTimeString, "", "Informações Insuficientes na Configuração Americanas", False, " "})
+                    DataGridView1.Rows.Add(New Object() {False, "Americanas", "", "", "Falha", " ", " ", "Falha", "", Now.ToShortDateString + " " + Now.ToShortTimeString, "", "Informações Insuficientes na Configuração Americanas", " ", False, " "})
                     DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                     DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                     Me.Refresh()
