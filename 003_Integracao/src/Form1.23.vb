@@ -151,7 +151,8 @@ Partial Public Class Form1
                                         Dim DtaHoraInicio As Date = Nothing
                                         Dim FiltroCanal As String = ""
                                         If mCstr(PedidoAnotaAi.info.salesChannel).ToUpper <> "ANOTAAI" Then
-                                            FiltroCanal = mCstr(Pdidos)
+                                            ProcessaPedido = False
+                                            FiltroCanal = " Canal de Venda é " & mCstr(PedidoAnotaAi.info.salesChannel) & ". "
                                         End If
                                         If RetPed = True Then
                                             ProcessaPedido = False
@@ -167,7 +168,7 @@ Partial Public Class Form1
                                                 ' CDate. Only the date part is compared, not the
                                                 ' time.
                                                 DtaHoraPedidoAnotaAi = CDate(Mid(PedidoAnotaAi.info.createdAt, 9, 2) & "/" & Mid(PedidoAnotaAi.info.createdAt, 6, 2) & "/" & Mid(PedidoAnotaAi.info.createdAt, 1, 4))
-                                                If Year(DtaHoraPedidoAnotaAi) = Year(DtaHoraInicio) And DateDiff(DateInterval.DayOfYear, DtaHoraPedidoAnotaAi, DtaHoraInicio) <> 0 Then
+                                                If Year(DtaHoraPedidoAnotaAi) = Year(DtaHoraInicio) And DateDiff(DateInterval.DayOfYear, DtaHoraPedidoAnotaAi, DtaHoraInicio) > 0 Then
                                                     ProcessaPedido = False
                                                 End If
                                             End If
@@ -232,6 +233,7 @@ Partial Public Class Form1
                                                 Else
                                                     Aprovacao = Frm.ShowDialog(Me)
                                                 End If
+                                                Frm.Dispose()
                                             End If
 
                                             ' Stop runs on both the automatic and the dialog path,
@@ -299,6 +301,9 @@ Partial Public Class Form1
 
                                                         If Responserota3.StatusCode >= 200 And Responserota3.StatusCode <= 205 Then
                                                             DataGridView1.Rows(DataGridView1.CurrentRow.Index).Cells(2).Value = "Integrada"
+                                                        Else
+                                                            DataGridView1.Rows(DataGridView1.CurrentRow.Index).DefaultCellStyle.BackColor = Color.Red
+                                                            DataGridRequisicao.Rows.Add("AnotaAi", Now.ToShortDateString & " " & Now.ToShortTimeString, "Accept - Falha - " & Responserota3.StatusCode & " - " & Responserota3.Content)
                                                         End If
                                                     Else
                                                         DataGridView1.Rows.Add(False, "AnotaAi", "Não Integrada", IdEntrega, "Falha", " ", " ", "Falha", NumEntrega, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pdidos._id, " ", Pdidos._id, False, " ")
@@ -334,7 +339,7 @@ Partial Public Class Form1
                                                             If ClassCartao.COMISSAO = "S" And Mvent.Comissao = "S" Then
                                                                 xTermin1.COMISSAO = "S"
                                                             Else
-                                                                xTermin1.COMISSAO = "S"
+                                                                xTermin1.COMISSAO = "N"
                                                             End If
 
                                                             xTermin1.COZA = Mvent.COZA
@@ -392,7 +397,9 @@ Partial Public Class Form1
                                                     Dim Responserota3 As IRestResponse = ClientRota3.Execute(Requestrota3)
 
                                                     If Responserota3.StatusCode >= 200 And Responserota3.StatusCode <= 205 Then
-                                                        DataGridView1.Rows(DataGridView1.CurrentRow.Index).Cells(2).Value = "Integrada"
+                                                        DataGridView1.Rows.Add(False, "AnotaAi", "Integrada", 0, "OK", " ", " ", "OK", 0, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pdidos._id, " ", Pdidos._id, False, " ")
+                                                        DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
+                                                        Refresh()
                                                     End If
                                                 End If
                                             Else
