@@ -136,6 +136,7 @@ Partial Public Class Form1
                                                 Else
                                                     Confirma = FrmExiste02.ShowDialog(Me)
                                                 End If
+                                                FrmExiste02.Dispose()
                                             End If
                                             ' Runs on every path, whether the order is approved or
                                             ' rejected.
@@ -174,6 +175,13 @@ Partial Public Class Form1
                                                     request3.AddParameter("application/json", JsonConvert.SerializeObject(xBody), ParameterType.RequestBody)
                                                     Dim responsex As IRestResponse = clientx.Execute(request3)
                                                     If responsex.StatusCode = Net.HttpStatusCode.OK Then
+                                                    Else
+                                                        DataGridRequisicao.Rows.Add("PedZap", Now.ToShortDateString & " " & Now.ToLongTimeString, "Pedido " & Pedido.ped_id & ": " & responsex.StatusCode.ToString & " - " & responsex.StatusDescription)
+                                                        DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
+                                                        DataGridRequisicao.CurrentRow.Cells(0).Style.ForeColor = Color.Red
+                                                        DataGridRequisicao.CurrentRow.Cells(1).Style.ForeColor = Color.Red
+                                                        DataGridRequisicao.CurrentRow.Cells(2).Style.ForeColor = Color.Red
+                                                        Me.Refresh()
                                                     End If
                                                 Else
                                                     ' On a failed insert no status is posted and no
