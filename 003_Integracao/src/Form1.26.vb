@@ -73,7 +73,7 @@ Partial Public Class Form1
                     If Pedi1 Or Pedi2 Then
                         ' The loop makes two passes only when both accounts are complete;
                         ' otherwise it makes one.
-                        For J As Integer = 1 To IIf(Pedi1 And Pedi2, 2, 1)
+                        For J As Integer = IIf(Pedi1, 1, 2) To IIf(Pedi2, 2, 1)
                             ' The first request lists new orders (status 2) and the second lists
                             ' cancelled ones (status 3), so for each account new orders are
                             ' handled before cancellations.
@@ -126,6 +126,23 @@ Partial Public Class Form1
                                                     ' status is neither "2" nor "3" is passed over.
                                                     Select Case situ
                                                         Case "2"
+                                                            ' An order already recorded here is confirmed again and not inserted
+                                                            ' a second time.
+                                                            If PedidoExistente(Ped.id, "Z") = True Then
+                                                                Dim Cliente3 As New RestClient
+                                                                Dim request3 As New RestRequest(Method.PUT)
+                                                                If J = 1 And Pedi1 Then
+                                                                    Cliente3 = New RestClient(VURLPediZap & "/api/pedido/" & Ped.id.Trim)
+                                                                    request3.AddHeader("Authorization", VTokenPediZap)
+                                                                ElseIf J = 2 And Pedi2 Then
+                                                                    Cliente3 = New RestClient(VURLPediZap1 & "/api/pedido/" & Ped.id.Trim)
+                                                                    request3.AddHeader("Authorization", VTokenPediZap1)
+                                                                End If
+                                                                request3.AddHeader("Accept", "text/json")
+                                                                request3.AddHeader("Content-Type", "application/x-www-form-urlencoded")
+                                                                request3.AddParameter("status", "4")
+                                                                Cliente3.Execute(request3)
+                                                            Else
                                                             Dim Client1 As New RestClient
                                                             Dim request1 As New RestRequest(Method.GET)
                                                             If J = 1 And Pedi1 Then
@@ -214,6 +231,7 @@ Partial Public Class Form1
                                                                         Else
                                                                             Resultado = Frm.ShowDialog(Me)
                                                                         End If
+                                                                        Frm.Dispose()
 
                                                                     End If
                                                                     ' This runs after both automatic and manual
@@ -272,7 +290,7 @@ Partial Public Class Form1
                                                                             End If
 
                                                                             request2.AddHeader("Accept", "text/json")
-                                                                            request2.AddHeader("Content-Type", "x-www-form-urlencoded")
+                                                                            request2.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                                                                             ' Status 4 confirms the order, and it is sent only
                                                                             ' after the delivery exists locally.
                                                                             request2.AddParameter("status", "4")
@@ -302,7 +320,7 @@ Partial Public Class Form1
                                                                             request2.AddHeader("Authorization", VTokenPediZap1)
                                                                         End If
                                                                         request2.AddHeader("Accept", "text/json")
-                                                                        request2.AddHeader("Content-Type", "x-www-form-urlencoded")
+                                                                        request2.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                                                                         ' Status 3 reports the order as not accepted.
                                                                         request2.AddParameter("status", "3")
                                                                         Dim Resp2 As IRestResponse = Cliente2.Execute(request2)
@@ -329,6 +347,7 @@ Partial Public Class Form1
 
                                                                     End If
                                                                 End If
+                                                            End If
                                                             End If
                                                         Case "3"   '3 Significa pedido cancelado pela plataforma
                                                             'Se já existir o pedido aqui sistema, então vamos excluir a entrega (se não foi feito antes, será cancelado na rotina)
@@ -392,8 +411,8 @@ Partial Public Class Form1
                                     End If
 
                                 Else
-                                    InsereLogOperacional(Operador, "Integração", "PediZap", "Falha - Comunicação Não Estabelecida Com a PediZap" & VURLPediZap & "/api/pedido?data=" & Now.ToShortDateString & "&status=" & IIf(I = 1, "2", "3"), 2, "Eventos", "", Resp.Content, "Status", "", Resp.StatusCode.ToString, "", "", "", "", "", "", "", "", "", "")
-                                    DataGridRequisicao.Rows.Add("PediZap - " & "Falha - Comunicação Não Estabelecida Com a PediZap" & VURLPediZap & "/api/pedido?data=" & Now.ToShortDateString & "&status=" & IIf(I = 1, "2", "3"), Now.ToShortDateString & " " & Now.ToLongTimeString, Resp.Content)
+                                    InsereLogOperacional(Operador, "Integração", "PediZap", "Falha - Comunicação Não Estabelecida Com a PediZap" & IIf(J = 1 And Pedi1, VURLPediZap, VURLPediZap1) & "/api/pedido?data=" & Now.ToShortDateString & "&status=" & IIf(I = 1, "2", "3"), 2, "Eventos", "", Resp.Content, "Status", "", Resp.StatusCode.ToString, "", "", "", "", "", "", "", "", "", "")
+                                    DataGridRequisicao.Rows.Add("PediZap - " & "Falha - Comunicação Não Estabelecida Com a PediZap" & IIf(J = 1 And Pedi1, VURLPediZap, VURLPediZap1) & "/api/pedido?data=" & Now.ToShortDateString & "&status=" & IIf(I = 1, "2", "3"), Now.ToShortDateString & " " & Now.ToLongTimeString, Resp.Content)
                                     DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                                     Me.Refresh()
                                     Exit Function
