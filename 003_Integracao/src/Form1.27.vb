@@ -96,12 +96,16 @@ Partial Public Class Form1
                     Dim LRetorno As String = ""
                     Dim RetornaToken As Boolean = False
                     If mCstr(XTokenIFoodMerchant.accessToken).Trim.Length > 0 AndAlso mCstr(XTokenIFoodMerchant.refreshToken).Trim.Length > 0 Then
-                        If mCdateTime(XTokenIFoodMerchant.DataExpiracao) > Now.AddMinutes(10) Then
+                        If mCdateTime(XTokenIFoodMerchant.DataExpiracao) > Now.AddMinutes(10) AndAlso Not Refreshtoken Then
                             GoTo VerificaStatus
                         End If
                     End If
-                    If e.RetornaTokenIFoodMerchant(XTokenIFoodMerchant, Refreshtoken, LRetorno) Then
+                    ' After a 401 the cached token counts as expired, so it is renewed with the
+                    ' refresh token.
+                    If Refreshtoken Then XTokenIFoodMerchant.DataExpiracao = Now
+                    If e.RetornaTokenIFoodMerchant(XTokenIFoodMerchant, False, LRetorno) Then
                         RetornaToken = True
+                        Refreshtoken = False
                     End If
                     GoTo ProcessaStatus
 
@@ -296,7 +300,7 @@ ProcessaStatus:
                                     merchants.Add(New IFoodMerchantAPI.Merchant With {.id = VIdLoja4IFoodMerchant})
                                 End If
                                 Dim response As IRestResponse = client.Execute(request)
-                                If response.StatusCode >= 200 And response.StatusCode <= 205 And response.Content.Trim.Length > 0 Then
+                                If response.StatusCode >= 200 And response.StatusCode <= 205 Then
                                     Dim xT As List(Of IFoodMerchantAPI.Events) = JsonConvert.DeserializeObject(Of List(Of IFoodMerchantAPI.Events))(response.Content)
                                     If xT IsNot Nothing AndAlso xT.Count > 0 Then
                                         If Not System.IO.Directory.Exists(Application.StartupPath & "\IFoodMerchant\Evento") Then
@@ -322,7 +326,7 @@ ProcessaStatus:
                                         LinhaEvest = LinhaEvest & "Nenhum Evento Retornado"
                                     End If
                                     Dim ListaIds As New List(Of IFoodMerchantAPI.Events)
-                                    For Each r In xT
+                                    For Each r In If(xT, New List(Of IFoodMerchantAPI.Events))
                                         If r.metadata IsNot Nothing Then
                                             InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Polling v1.0-  " & QT.ToString.Trim & " Loja(s)", 2, "Eventos", "", LinhaEvest, "Status", "", "Evento: " & mCstr(r.code) & "-" & mCstr(r.fullCode) & " - CreatedAt: " & mCstr(r.createdAt) & " - IdEvento: " & mCstr(r.id) & " - IdMerchant: " & mCstr(r.merchantId) & " - OrderId: " & mCstr(r.orderId) & " - MetaData: - ClientId: " & mCstr(r.metadata.CLIENT_ID) & " - Details: " & mCstr(r.metadata.details) & " - Origem: " & mCstr(r.metadata.ORIGIN) & " - Cancel_Code: " & mCstr(r.metadata.CANCEL_CODE) & " - Reason_Code: " & mCstr(r.metadata.reason_code) & " - CANCEL_Reason: " & mCstr(r.metadata.CANCEL_reason), "", "", "", "", "", "", "", "", "", mCstr(r.orderId))
                                         Else
@@ -442,6 +446,7 @@ ProcessaStatus:
 
                                                                         rcode = FormExibirPedido.ShowDialog(Me)
                                                                     End If
+                                                                    FormExibirPedido.Dispose()
 
                                                                 End If
                                                                 My.Computer.Audio.Stop()
@@ -465,7 +470,7 @@ ProcessaStatus:
                                                                                 If cartao.COMISSAO = "S" And pro.Comissao = "S" Then
                                                                                     lancamentos.COMISSAO = "S"
                                                                                 Else
-                                                                                    lancamentos.COMISSAO = "S"
+                                                                                    lancamentos.COMISSAO = "N"
                                                                                 End If
                                                                                 lancamentos.COZA = pro.COZA
                                                                                 lancamentos.COZB = pro.COZB
@@ -742,7 +747,7 @@ ProcessaStatus:
                                                             End If
                                                             If System.IO.Directory.Exists(Application.StartupPath & "\IFoodMerchant\Negociacao") Then
                                                                 Using sw As IO.StreamWriter = New IO.StreamWriter(Application.StartupPath & "\IFoodMerchant\Negociacao" & "\HSD_" & Now.ToShortDateString.Trim().Replace("/", "") & Now.ToLongTimeString.Trim().Replace(":", "") & ".Json", True)
-                                                                    sw.WriteLine(JsonConvert.SerializeObject(r) & JsonConvert.SerializeObject(client1))
+                                                                    sw.WriteLine(JsonConvert.SerializeObject(r) & response2.Content)
                                                                     sw.Close()
                                                                 End Using
                                                             End If
@@ -773,7 +778,7 @@ ProcessaStatus:
                                                             End If
                                                             If System.IO.Directory.Exists(Application.StartupPath & "\IFoodMerchant\Negociacao") Then
                                                                 Using sw As IO.StreamWriter = New IO.StreamWriter(Application.StartupPath & "\IFoodMerchant\Negociacao" & "\HSD_" & Now.ToShortDateString.Trim().Replace("/", "") & Now.ToLongTimeString.Trim().Replace(":", "") & ".Json", True)
-                                                                    sw.WriteLine(JsonConvert.SerializeObject(r) & JsonConvert.SerializeObject(client1))
+                                                                    sw.WriteLine(JsonConvert.SerializeObject(r) & response2.Content)
                                                                     sw.Close()
                                                                 End Using
                                                             End If
@@ -806,7 +811,7 @@ ProcessaStatus:
                                                             End If
                                                             If System.IO.Directory.Exists(Application.StartupPath & "\IFoodMerchant\Negociacao") Then
                                                                 Using sw As IO.StreamWriter = New IO.StreamWriter(Application.StartupPath & "\IFoodMerchant\Negociacao" & "\HSD_" & Now.ToShortDateString.Trim().Replace("/", "") & Now.ToLongTimeString.Trim().Replace(":", "") & ".Json", True)
-                                                                    sw.WriteLine(JsonConvert.SerializeObject(r) & JsonConvert.SerializeObject(client1))
+                                                                    sw.WriteLine(JsonConvert.SerializeObject(r) & response2.Content)
                                                                     sw.Close()
                                                                 End Using
                                                             End If
@@ -1139,6 +1144,7 @@ ProcessaStatus:
 
                                                                     rcod = FormExibirPedido.ShowDialog(Me)
                                                                 End If
+                                                                FormExibirPedido.Dispose()
                                                             End If
 
                                                             If rcod = 1 Then
@@ -1315,8 +1321,6 @@ ProcessaStatus:
                     End If
                     If LRetorno = "Executar - Gerar UserCode" Then
                         Refreshtoken = True
-                    Else
-                        Refreshtoken = False
                     End If
                 End If
             End If
