@@ -255,10 +255,11 @@ GeraAtualizaTokenAdminVEZ2:
                                             If mCstr(Orders.id).Trim.Length > 0 And (mCstr(Orders.status).Trim.ToUpper = "WAITING" Or mCstr(Orders.status).Trim.ToUpper = "WARNING" Or mCstr(Orders.status).Trim.ToUpper = "HIDDEN") Then
                                                 Dim PedidoProcessado As IFood = Nothing
                                                 ' The IFood record that marks an order as handled is
-                                                ' written only after the platform accepts the
-                                                ' APPROVED status. An order whose recording or
-                                                ' confirmation fails therefore gets no such record
-                                                ' in this run.
+                                                ' written for a table order once its lines are
+                                                ' recorded, whether or not the platform accepts the
+                                                ' APPROVED status, and for a delivery only after the
+                                                ' platform accepts it. A delivery whose confirmation
+                                                ' fails is still found here through its Entrega row.
                                                 If PedidoJaProcessado(mCstr(Orders.id).Trim, "D", "", PedidoProcessado) = False Then
                                                     ' This letter is stored as AppDelivery on the IFood
                                                     ' record, and the same letter is passed to
@@ -322,7 +323,7 @@ GeraAtualizaTokenAdminVEZ2:
                                                                     If mCartao.COMISSAO = "S" And Itens.Comissao = "S" Then
                                                                         Termin1.COMISSAO = "S"
                                                                     Else
-                                                                        Termin1.COMISSAO = "S"
+                                                                        Termin1.COMISSAO = "N"
                                                                     End If
                                                                     Termin1.COZA = Itens.COZA
                                                                     Termin1.COZB = Itens.COZB
@@ -409,25 +410,24 @@ GeraAtualizaTokenAdminVEZ2:
                                                                 ' 0, NumEntrega set to the table number and TipoLcto
                                                                 ' "T". This is how it differs from the "E" records
                                                                 ' written for deliveries.
-                                                                If ConfirmaResponse.StatusCode >= 200 And ConfirmaResponse.StatusCode <= 205 Then
-                                                                    Dim DeFood As New IFood
-                                                                    DeFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
-                                                                    DeFood.Motivo = ""
-                                                                    DeFood.NumEntrega = mEntrega.Mesa
-                                                                    DeFood.PastaLeitura = ""
-                                                                    DeFood.Situacao = "T"
-                                                                    DeFood.IdEntrega = 0
-                                                                    DeFood.AppDelivery = TipoEntrega
-                                                                    DeFood.Code = Orders.id.Trim
-                                                                    DeFood.IdDelivery = Orders.id.Trim
-                                                                    DeFood.IdPedidoIFood = Orders.id.Trim
-                                                                    DeFood.TipoLcto = "T"
-                                                                    DeFood.JSon = ArqJson
-                                                                    DeFood.InsereIFood(DeFood)
-                                                                Else
+                                                                Dim DeFood As New IFood
+                                                                DeFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
+                                                                DeFood.Motivo = ""
+                                                                DeFood.NumEntrega = mEntrega.Mesa
+                                                                DeFood.PastaLeitura = ""
+                                                                DeFood.Situacao = "T"
+                                                                DeFood.IdEntrega = 0
+                                                                DeFood.AppDelivery = TipoEntrega
+                                                                DeFood.Code = Orders.id.Trim
+                                                                DeFood.IdDelivery = Orders.id.Trim
+                                                                DeFood.IdPedidoIFood = Orders.id.Trim
+                                                                DeFood.TipoLcto = "T"
+                                                                DeFood.JSon = ArqJson
+                                                                DeFood.InsereIFood(DeFood)
+                                                                If Not (ConfirmaResponse.StatusCode >= 200 And ConfirmaResponse.StatusCode <= 205) Then
                                                                     ' When the platform rejects the status update, the
-                                                                    ' failure is only logged and no IFood record is
-                                                                    ' written.
+                                                                    ' failure is logged and the IFood record above
+                                                                    ' is kept.
                                                                     InsereLogOperacional(Operador, "Integração", "Delivery Direto", "Status", 2, "Status", "", ConfirmaResponse.StatusCode.ToString & " - " & ConfirmaResponse.Content, "Status", "", "Falha Na Confirmação do Pedido - https://deliverydireto.com.br/admin-api/v1/orders/" & Orders.id & "/status", "", "", "", "", "", "", "", "", "", "Falha Na Confirmação do Pedido - https://deliverydireto.com.br/admin-api/v1/orders/" & Orders.id & "/status")
                                                                     DataGridRequisicao.Rows.Add("Delivery Direto", Now.ToShortDateString & " " & Now.ToShortTimeString, "Falha Na Confirmação do Pedido - https://deliverydireto.com.br/admin-api/v1/orders/" & Orders.id & "/status    - Status = " & ConfirmaResponse.StatusCode.ToString & "-" & ConfirmaResponse.StatusDescription & " - " & ConfirmaResponse.Content)
                                                                     DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
