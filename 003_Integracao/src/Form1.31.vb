@@ -136,6 +136,7 @@ Partial Public Class Form1
                             Next
                         Else
                             NumPedidos = NumPedidos & "Nenhum Pedido Retornado"
+                            TPedidosByFood = New List(Of ByFood.Pedido)
                         End If
 
                         ' NumPedidos still equals "OK - " when the list came back empty. It then
@@ -233,6 +234,7 @@ Partial Public Class Form1
                                     Else
                                         vResp = fExibePedido.ShowDialog(Me)
                                     End If
+                                    fExibePedido.Dispose()
                                 End If
 
                                 ' The sound is stopped on every path, whether the order was
@@ -363,7 +365,7 @@ Partial Public Class Form1
                                                         If (xCartao.COMISSAO = "S") And (xMovEntra.Comissao = "S") Then
                                                             xTermin.COMISSAO = "S"
                                                         Else
-                                                            xTermin.COMISSAO = "S"
+                                                            xTermin.COMISSAO = "N"
                                                         End If
                                                         xTermin.COZA = xMovEntra.COZA
                                                         xTermin.COZB = xMovEntra.COZB
