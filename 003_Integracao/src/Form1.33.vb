@@ -265,10 +265,13 @@ Partial Public Class Form1
                 ExibeEntrega(DataGridView1.CurrentRow.Index)
             End If
         Catch ex As Exception
+            Timer2.Enabled = True
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
+            Timer2.Enabled = False
         Finally
-            ' Closing here runs on success and after an exception alike. The Catch swallows any
-            ' exception, so the rows added before the failure stay in the grid and the caller gets
-            ' no error.
+            ' Closing here runs on success and after an exception alike. The Catch shows the
+            ' exception to the user; the rows added before the failure stay in the grid and the
+            ' caller gets no error.
             TCom.Connection.Close()
         End Try
 
