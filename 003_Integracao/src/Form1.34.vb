@@ -99,19 +99,19 @@ Partial Public Class Form1
             Else
                 ' Hours must be 0 to 23, and minutes and seconds 0 to 59. Each part is checked on
                 ' its own, so one entry can raise up to three messages.
-                If CInt(Mid(HoraNeemo.Text, 1, 2)) < 0 Or CInt(Mid(HoraNeemo.Text, 1, 2)) > 23 Then
+                If Not IsNumeric(Mid(HoraNeemo.Text, 1, 2)) OrElse CInt(Mid(HoraNeemo.Text, 1, 2)) < 0 OrElse CInt(Mid(HoraNeemo.Text, 1, 2)) > 23 Then
                     Timer2.Enabled = True
                     MsgBox("Horario Incorreta")
                     HoraNeemo.Focus()
                     Timer2.Enabled = False
                 End If
-                If CInt(Mid(HoraNeemo.Text, 4, 2)) < 0 Or CInt(Mid(HoraNeemo.Text, 4, 2)) > 59 Then
+                If Not IsNumeric(Mid(HoraNeemo.Text, 4, 2)) OrElse CInt(Mid(HoraNeemo.Text, 4, 2)) < 0 OrElse CInt(Mid(HoraNeemo.Text, 4, 2)) > 59 Then
                     Timer2.Enabled = True
                     MsgBox("Horario Incorreta")
                     HoraNeemo.Focus()
                     Timer2.Enabled = False
                 End If
-                If CInt(Mid(HoraNeemo.Text, 7, 2)) < 0 Or CInt(Mid(HoraNeemo.Text, 7, 2)) > 59 Then
+                If Not IsNumeric(Mid(HoraNeemo.Text, 7, 2)) OrElse CInt(Mid(HoraNeemo.Text, 7, 2)) < 0 OrElse CInt(Mid(HoraNeemo.Text, 7, 2)) > 59 Then
                     Timer2.Enabled = True
                     MsgBox("Horario Incorreta")
                     HoraNeemo.Focus()
@@ -179,6 +179,7 @@ Partial Public Class Form1
             TxSubTotal.Text = ""
             TxDesconto.Text = ""
             TxTarifa.Text = ""
+            TxTaxaBigEntrega.Text = ""
             TxTotal.Text = ""
             TxFoneEntrega.Text = ""
             TxReference.Text = ""
@@ -403,6 +404,8 @@ Partial Public Class Form1
                             End If
                             Reader.Close()
                         End Using
+                        Cmd.Connection.Dispose()
+                        Cmd.Dispose()
                         ' A stored ValorTroco takes precedence. Otherwise change is TROCO minus
                         ' TOTAL, shown only when positive. For example, TROCO 50,00 and TOTAL
                         ' 42,30 give 7,70. If neither applies, no change row is added.
