@@ -97,7 +97,7 @@ Partial Public Class Form1
                         ' the stored Wabiz login.
                         Request.Resource = "token"
                         Request.AddHeader("Accept", "application/json")
-                        Request.AddHeader("Content-Type", "x-www-form-urlencoded")
+                        Request.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                         Request.AddParameter("grant_type", "password")
                         Request.AddParameter("username", VEmailLoginWabiz)
                         Request.AddParameter("password", VSenhaLoginWabiz)
