@@ -22,11 +22,11 @@ Partial Public Class Form1
     ''' writes to DataGridView1. Every HTTP call is synchronous and blocks the form while it waits.
     ''' </summary>
     Public Function ExpedirEntrega(ByVal Indice As Integer, ByVal NomeDelivery As String, ByVal OrigemChamadaDaFuncao As String, ByVal CodigoEntregador As Integer, ByVal ZIdEntrega As Integer, Optional ByVal XIFoodSituacao As String = "") As Boolean
+        ' Sair starts False. It becomes True only in a branch whose request was accepted, or
+        ' in the branches that skip the request. A NomeDelivery that matches no branch returns
+        ' False.
+        Dim Sair As Boolean = False
         Try
-            ' Sair starts False. It becomes True only in a branch whose request was accepted, or
-            ' in the branches that skip the request. A NomeDelivery that matches no branch returns
-            ' False.
-            Dim Sair As Boolean = False
             If NomeDelivery = "IFoodMerchant" Then
                 ' For store code 2014 no request is sent. The order is only saved locally with
                 ' AppDelivery "I" and Sair is True, so the Button7 step below still runs.
@@ -155,7 +155,7 @@ Partial Public Class Form1
                         Dim Requestr As New RestRequest(Method.POST)
                         Requestr.Resource = "token"
                         Requestr.AddHeader("Accept", "application/json")
-                        Requestr.AddHeader("Content-Type", "x-www-form-urlencoded")
+                        Requestr.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                         Requestr.AddParameter("grant_type", "password")
                         Requestr.AddParameter("username", VEmailLoginWabiz)
                         Requestr.AddParameter("password", VSenhaLoginWabiz)
@@ -213,7 +213,7 @@ Partial Public Class Form1
                 Dim IFoodZENVAFEN As New IFood
                 IFoodZENVAFEN = IFoodZENVAFEN.RetornaIFood("", DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim(), "C", "", "")
                 If Not IFoodZENVAFEN Is Nothing Then
-                    Dim Cliente As New RestClient("http://api.ccmpedidoonline.com.br/wsccm.php?token=" + VCCMToken + "&funcao=updateStatus&pedido=" + DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim + "&valor=5")
+                    Dim Cliente As New RestClient("https://api.ccmpedidoonline.com.br/wsccm.php?token=" + VCCMToken + "&funcao=updateStatus&pedido=" + DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim + "&valor=5")
                     Dim Requesta As New RestRequest(Method.GET)
                     Dim responsea As IRestResponse = Cliente.Execute(Requesta)
                     If responsea.StatusCode >= 200 And responsea.StatusCode <= 205 Then
@@ -238,7 +238,7 @@ Partial Public Class Form1
                             Sair = True
                             ' The customer notice is sent after the local save. Its result does
                             ' not change Sair.
-                            Dim Clientea1 As New RestClient("http://api.ccmpedidoonline.com.br/wsccm.php?token=" + VCCMToken + "&funcao=pushCliente&msgPush=Pedido Pronto e Enviado - Bon Apetit&titulo=Pedido Pronto e Enviado - " + DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim + "&codCliente=" + IFoodZENVAFEN.PastaLeitura)
+                            Dim Clientea1 As New RestClient("https://api.ccmpedidoonline.com.br/wsccm.php?token=" + VCCMToken + "&funcao=pushCliente&msgPush=Pedido Pronto e Enviado - Bon Apetit&titulo=Pedido Pronto e Enviado - " + DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim + "&codCliente=" + IFoodZENVAFEN.PastaLeitura)
                             Dim Requestd As New RestRequest(Method.GET)
                             Dim responsef As IRestResponse = Clientea1.Execute(Requestd)
                             If responsef.StatusCode >= 200 And responsef.StatusCode <= 205 Then
@@ -798,9 +798,8 @@ Partial Public Class Form1
             ElseIf NomeDelivery = "AiqFome" Then
                 ' Cell 5 picks the token for this row: "Token" uses VToken, "Token1" uses VToken1.
                 ' Both Ifs are tested, but the cell holds one value, so at most one request is
-                ' sent. VToken.data and VToken1.data must not be Nothing, because And reads the
-                ' token even when the cell does not match.
-                If VToken.data.access_token.Length > 0 And DataGridView1.Rows(Indice).Cells(5).Value.ToString.Trim = "Token" Then
+                ' sent. A missing token or token data skips that account's request.
+                If VToken IsNot Nothing AndAlso VToken.data IsNot Nothing AndAlso mCstr(VToken.data.access_token).Length > 0 AndAlso DataGridView1.Rows(Indice).Cells(5).Value.ToString.Trim = "Token" Then
                     Dim Cliente As New RestClient
                     If ComboBox2.Text = "Produçao" Then
                         Cliente = New RestClient("https://purple-box.aiqfome.com/alfredo/orders/mark-as-ready")
@@ -842,7 +841,7 @@ Partial Public Class Form1
                         Sair = True
                     End If
                 End If
-                If VToken1.data.access_token.Length > 0 And DataGridView1.Rows(Indice).Cells(5).Value.ToString.Trim = "Token1" Then
+                If VToken1 IsNot Nothing AndAlso VToken1.data IsNot Nothing AndAlso mCstr(VToken1.data.access_token).Length > 0 AndAlso DataGridView1.Rows(Indice).Cells(5).Value.ToString.Trim = "Token1" Then
                     Dim Cliente As New RestClient
                     If ComboBox2.Text = "Produçao" Then
                         Cliente = New RestClient("https://purple-box.aiqfome.com/alfredo/orders/mark-as-ready")
@@ -1124,13 +1123,12 @@ Partial Public Class Form1
                 End If
 
             End If
-            ' Sair is the only result. The empty Catch makes any exception fall through to the end
-            ' of the function, which returns False, the Boolean default. This happens even when
-            ' the platform already accepted the status and the row already shows "Expedida". The
-            ' caller cannot tell a thrown error from a refused request.
+            ' Sair is the only result. After an exception the function returns Sair as it stood,
+            ' so an order the platform already accepted still returns True.
             Return Sair
         Catch ex As Exception
         End Try
+        Return Sair
     End Function
 
 
