@@ -16,12 +16,13 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Returns False for any platform name not listed below. Any exception thrown in here, such as
-    ''' an out-of-range Indice or an empty cell 10, ends in the empty Catch, so the function also
-    ''' returns False then.
+    ''' an out-of-range Indice or an empty cell 10, ends in the Catch, which shows the error
+    ''' message. The function then returns exito as it stood, so an order the platform already
+    ''' marked finished still returns True.
     ''' </summary>
     Public Function FinalizarEntrega(ByVal Indice As Integer, ByVal NomeDelivery As String) As Boolean
+        Dim exito As Boolean = False
         Try
-            Dim exito As Boolean = False
             Dim i As Integer = 0
 
             ' These platforms report success without sending any request. The grid row and the
@@ -87,7 +88,7 @@ Partial Public Class Form1
                         request.Resource = "token"
 
                         request.AddHeader("Accept", "application/json")
-                        request.AddHeader("Content-Type", "x-www-form-urlencoded")
+                        request.AddHeader("Content-Type", "application/x-www-form-urlencoded")
 
                         ' A fresh access token is requested with the password grant on every call.
                         ' Nothing here keeps it for the next order.
@@ -153,7 +154,7 @@ Partial Public Class Form1
                 If XIFood IsNot Nothing Then
 
                     ' Token, order id and value are put straight into the query string.
-                    Dim client = New RestSharp.RestClient("http://api.ccmpedidoonline.com.br/wsccm.php?token=" & VCCMToken & "&funcao=updateStatus&pedido=" & DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim & "&valor=6")
+                    Dim client = New RestSharp.RestClient("https://api.ccmpedidoonline.com.br/wsccm.php?token=" & VCCMToken & "&funcao=updateStatus&pedido=" & DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim & "&valor=6")
                     Dim request = New RestRequest(Method.GET)
 
                     Dim response As IRestResponse = client.Execute(request)
@@ -178,7 +179,7 @@ Partial Public Class Form1
                             ' The push notice to the customer goes out only after the order has
                             ' been marked finished. Its status changes neither exito nor the local
                             ' record.
-                            Dim clientP = New RestSharp.RestClient("http://api.ccmpedidoonline.com.br/wsccm.php?token=" & VCCMToken & "&funcao=pushCliente&msgPush=Pedido Pronto e Enviado - Bon Apetit&titulo=Pedido Pronto e Enviado - " & DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim & "&codCliente=" & XIFood.PastaLeitura)
+                            Dim clientP = New RestSharp.RestClient("https://api.ccmpedidoonline.com.br/wsccm.php?token=" & VCCMToken & "&funcao=pushCliente&msgPush=Pedido Pronto e Enviado - Bon Apetit&titulo=Pedido Pronto e Enviado - " & DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim & "&codCliente=" & XIFood.PastaLeitura)
                             Dim requestP = New RestRequest(Method.GET)
                             Dim responseP As IRestResponse = clientP.Execute(requestP)
                             If CInt(responseP.StatusCode) >= 200 And CInt(responseP.StatusCode) <= 205 Then
@@ -488,11 +489,15 @@ Partial Public Class Form1
                 End If
 
             End If
-            ' Only the platform branches that set exito to True return True. Exit Function and the
-            ' empty Catch leave the Boolean at its default, False.
+            ' Only the platform branches that set exito to True return True. Exit Function leaves
+            ' the Boolean at its default, False. After an exception exito is returned as it stood.
             Return exito
         Catch ex As Exception
+            Timer2.Enabled = True
+            MsgBox("FinalizarEntrega (" & NomeDelivery & "): " & ex.Message, vbCritical + vbOKOnly)
+            Timer2.Enabled = False
         End Try
+        Return exito
     End Function
 
 #End Region
