@@ -65,7 +65,7 @@ Partial Public Class Form1
             XSql.Connection = New SqlConnection(cnmySQL)
             XSql.Connection.Open()
             XSql.ExecuteNonQuery()
-            VPrazoMinutosEntregaAposExpedicaoIntegracao = CInt(TxTempoEntrega.Text)
+            VPrazoMinutosEntregaAposExpedicaoIntegracao = mCint(RetornaSomenteNumero(TxTempoEntrega.Text), 0)
         Catch ex As Exception
             Timer2.Enabled = True
             MsgBox(ex.Message)
@@ -148,11 +148,11 @@ Partial Public Class Form1
                                 XIFood.InsereIFood(XIFood)
                             Else
                                 XReturno = False
-                                XMensagem = "IFoodMerchant - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Requisição Pronto Para Retirar Falhou" & vbCrLf
+                                XMensagem &= "IFoodMerchant - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Requisição Pronto Para Retirar Falhou" & vbCrLf
                             End If
                         Else
                             XReturno = False
-                            XMensagem = "IFoodMerchant - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " Não Encontrada" & vbCrLf
+                            XMensagem &= "IFoodMerchant - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " Não Encontrada" & vbCrLf
                         End If
                     ElseIf DataGridView1.Rows(XCont2).Cells(1).Value = "Delivery Much" And DataGridView1.Rows(XCont2).Cells(2).Value = "Integrada" And DataGridView1.Rows(XCont2).Cells(10).Value.ToString().Length > 0 Then
                         Dim Xentrega As New Entrega
@@ -254,30 +254,35 @@ Partial Public Class Form1
                                                                 XIFood.InsereIFood(XIFood)
                                                             Else
                                                                 XReturno = False
+                                                                XMensagem &= "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Requisição Pedido Offline Falhou" & vbCrLf
                                                             End If
                                                         End If
                                                     End If
                                                 End If
                                             End If
+                                            If UserCom Is Nothing OrElse UserCom.user Is Nothing OrElse UserCom.user.companies Is Nothing OrElse UserCom.user.companies.Count = 0 Then
+                                                XReturno = False
+                                                XMensagem &= "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Empresa Não Definida" & vbCrLf
+                                            End If
                                         Else
                                             XReturno = False
-                                            XMensagem = "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Loja Fechada" & vbCrLf
+                                            XMensagem &= "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Loja Fechada" & vbCrLf
                                         End If
                                     Else
                                         XReturno = False
-                                        XMensagem = "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Token Não Definido" & vbCrLf
+                                        XMensagem &= "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Token Não Definido" & vbCrLf
                                     End If
                                 Else
                                     XReturno = False
-                                    XMensagem = "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Token Não Gerado" & vbCrLf
+                                    XMensagem &= "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Token Não Gerado" & vbCrLf
                                 End If
                             Else
                                 XReturno = False
-                                XMensagem = "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Token Não Gerado" & vbCrLf
+                                XMensagem &= "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " - Token Não Gerado" & vbCrLf
                             End If
                         Else
                             XReturno = False
-                            XMensagem = "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " Não Definida" & vbCrLf
+                            XMensagem &= "Delivery Much - " & "Entrega " & DataGridView1.Rows(XCont2).Cells(8).Value.ToString.Trim & " Não Definida" & vbCrLf
                         End If
                     End If
                 End If
@@ -287,6 +292,10 @@ Partial Public Class Form1
             If XReturno Then
                 Timer2.Enabled = True
                 MsgBox("Operação Efetuada Com Sucesso", MsgBoxStyle.Information)
+                Timer2.Enabled = False
+            Else
+                Timer2.Enabled = True
+                MsgBox(XMensagem, MsgBoxStyle.Critical)
                 Timer2.Enabled = False
             End If
         Catch ex As Exception
