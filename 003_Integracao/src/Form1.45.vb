@@ -151,7 +151,7 @@ Partial Public Class Form1
                                     Else
                                         ' Errors accumulate across rows, and OK stays False. After
                                         ' the loop, one box lists every row that was refused.
-                                        OK = False : MError = "Entrega - Delivery Much - " & DataGridView1.Rows(n).Cells(8).Value & " Deve Estar Com Logistica Efetuada" & vbCr & vbLf
+                                        OK = False : MError &= "Entrega - Delivery Much - " & DataGridView1.Rows(n).Cells(8).Value & " Deve Estar Com Logistica Efetuada" & vbCr & vbLf
                                     End If
                                 End If
                             Else
