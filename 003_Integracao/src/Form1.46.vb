@@ -115,20 +115,22 @@ AQUI:
 
                     If RTToken.StatusCode >= 200 And RTToken.StatusCode <= 205 Then
 
-                        ' When the status is not a success, VToken keeps its previous value, and
-                        ' the store request below uses that old token.
+                        ' When the status is not a success, the held access token is cleared, so
+                        ' the store request below is skipped and the next call logs in again.
                         VToken = JsonConvert.DeserializeObject(Of Integracao.AiqFome.TokenResposta)(RTToken.Content)
 
-                        If VToken IsNot Nothing And VToken.data IsNot Nothing Then
+                        If VToken IsNot Nothing AndAlso VToken.data IsNot Nothing Then
                             ' Expiry is stored as local clock time. If expires_in is 3600 at
                             ' 10:00:00, DataHoraExpira is 11:00:00, and with the 180-second margin
                             ' the token is reused until 10:57:00.
                             VToken.data.DataHoraExpira = Now.AddSeconds(VToken.data.expires_in)
                         End If
+                    Else
+                        If VToken IsNot Nothing AndAlso VToken.data IsNot Nothing Then VToken.data.access_token = ""
                     End If
 ' Reached directly from the validity check when the cached token still has enough time left.
 TokenValido:
-                    If VToken.data.access_token.Trim.Length > 0 Then
+                    If VToken IsNot Nothing AndAlso VToken.data IsNot Nothing AndAlso mCstr(VToken.data.access_token).Trim.Length > 0 Then
 
                         Dim Client As New RestClient
 
@@ -249,12 +251,14 @@ U1AQUI:
 
                         VToken1 = JsonConvert.DeserializeObject(Of Integracao.AiqFome.TokenResposta)(RTToken.Content)
 
-                        If VToken1 IsNot Nothing And VToken1.data IsNot Nothing Then
+                        If VToken1 IsNot Nothing AndAlso VToken1.data IsNot Nothing Then
                             VToken1.data.DataHoraExpira = Now.AddSeconds(VToken1.data.expires_in)
                         End If
+                    Else
+                        If VToken1 IsNot Nothing AndAlso VToken1.data IsNot Nothing Then VToken1.data.access_token = ""
                     End If
 TokenValidoU1:
-                    If VToken1.data.access_token.Trim.Length > 0 Then
+                    If VToken1 IsNot Nothing AndAlso VToken1.data IsNot Nothing AndAlso mCstr(VToken1.data.access_token).Trim.Length > 0 Then
 
                         Dim Client As New RestClient
 
