@@ -172,13 +172,12 @@ Partial Public Class Form1
                             Dim VServico As Double = 0
                             Dim VSubTotal As Double = 0
                             Dim MRProductList As New List(Of Goomer.Product)
-                            ' Products, subtotal and service are gathered only when the card
-                            ' itself has COMISSAO "S". Otherwise the bill is sent with zero totals
-                            ' and no products.
-                            If MRCartao.COMISSAO = "S" And MRTermin1 IsNot Nothing Then
+                            ' Products and subtotal are always gathered. Service is added only
+                            ' when the card itself has COMISSAO "S".
+                            If MRTermin1 IsNot Nothing Then
                                 For Each MRTermin1IT As Termin1 In MRTermin1
                                     'Ex. Se 10% Item=10 Se 11% Item=11
-                                    If MRTermin1IT.COMISSAO = "S" Then
+                                    If MRCartao.COMISSAO = "S" And MRTermin1IT.COMISSAO = "S" Then
                                         ' Service applies only to items flagged COMISSAO "S", at
                                         ' the card's Item percent. For example, 2 x 15.00 with
                                         ' Item = 10 gives 3.00, and the subtotal then adds 30.00.
@@ -404,12 +403,18 @@ Partial Public Class Form1
                             VNumeroAtualMesaCartaoTransferenciaAutomaticaEntrega = XTermin1.RetornaNumeroAtualMesaCartaoTransferenciaAutomaticaEntrega
                         End If
                         ' Skips card numbers that return no card or a deactivated ("D") card,
-                        ' advancing the stored counter each time. The loop ends only when a usable
-                        ' card is found.
+                        ' advancing the stored counter each time. The loop ends when a usable
+                        ' card is found, or leaves without transferring once the whole range
+                        ' has been tried.
+                        Dim XTentativas As Integer = 0
                         Do While True
                             Dim MRCartao As New Cartao
                             MRCartao = MRCartao.RetornaCartao(VNumeroAtualMesaCartaoTransferenciaAutomaticaEntrega)
                             If MRCartao.CARTAO.Trim.Length = 0 Or MRCartao.SITUAC = "D" Then
+                                XTentativas = XTentativas + 1
+                                If XTentativas > Math.Abs(VNumeroFinalMesaCartaoTransferenciaAutomaticaEntrega - VNumeroInicialMesaCartaoTransferenciaAutomaticaEntrega) + 1 Then
+                                    Exit Function
+                                End If
                                 XTermin1.AvancaNumeroAtualMesaCartaoTransferenciaAutomaticaEntrega(VNumeroAtualMesaCartaoTransferenciaAutomaticaEntrega, VNumeroInicialMesaCartaoTransferenciaAutomaticaEntrega, VNumeroFinalMesaCartaoTransferenciaAutomaticaEntrega)
                                 VNumeroAtualMesaCartaoTransferenciaAutomaticaEntrega = XTermin1.RetornaNumeroAtualMesaCartaoTransferenciaAutomaticaEntrega
                             Else
