@@ -92,7 +92,7 @@ Partial Public Class Form1
                                         ' and platform state "E" leads to finalize. Each step is
                                         ' skipped if the platform flag already shows it done.
                                         If objEntrega.BAIXA = "P" Then
-                                            If vIfood.Situacao = "T" And vIfood.Expedida <> "S" Then
+                                            If vIfood.Situacao = "T" And vIfood.Expedida <> "S" And objEntrega.Expedido <> "S" Then
                                                 If ExpedirEntrega(i, DataGridView1.Rows(i).Cells(1).Value, "ProcuraEntregasParaCancelarExpedirFinalizar",
                                                         0, mCint(DataGridView1.Rows(i).Cells(3).Value, 0), "") = False Then
                                                     DataGridView1.Rows(i).Cells(11).Value = "Falha na Tentativa de Expedir Pelo PDV"
@@ -115,7 +115,7 @@ Partial Public Class Form1
 
                                         Dim vNotificarItem As New NotificarExpedicaoAppLogistica
                                         ' Neemo and IFoodMerchant are queued only when their
-                                        ' notification setting is on. These items get no UId.
+                                        ' notification setting is on. These items take the Foody Delivery UId.
                                         If DataGridView1.Rows(i).Cells(1).Value = "Neemo" And VNotificarNeemoExpedicaoAppLogistica Then
                                             vNotificarItem.AlterarParaExpedidoNoTaltatix = True
                                             vNotificarItem.NotificarPlataformaDaExpedicao = True
@@ -124,6 +124,7 @@ Partial Public Class Form1
                                             vNotificarItem.Indice = i
                                             vNotificarItem.Numero = DataGridView1.Rows(i).Cells(8).Value
                                             vNotificarItem.PlataformaDoPedido = "Neemo"
+                                            vNotificarItem.UId = objEntrega.UIdFoodDelivery
                                             vNotificarItem.NomeEntregador = objEntrega.NomeEntregador
                                             If VTokenFoodyDelivery.Length > 0 Then
                                                 vNotificarItem.AppLogistica = "Foody Delivery"
@@ -136,6 +137,7 @@ Partial Public Class Form1
                                             vNotificarItem.Indice = i
                                             vNotificarItem.Numero = DataGridView1.Rows(i).Cells(8).Value
                                             vNotificarItem.PlataformaDoPedido = "IFoodMerchant"
+                                            vNotificarItem.UId = objEntrega.UIdFoodDelivery
                                             vNotificarItem.NomeEntregador = objEntrega.NomeEntregador
                                             If VTokenFoodyDelivery.Length > 0 Then
                                                 vNotificarItem.AppLogistica = "Foody Delivery"
@@ -299,7 +301,7 @@ Partial Public Class Form1
                                 ' The search starts at index 1, so entry 0 is never matched by
                                 ' name. A later match overwrites an earlier one.
                                 For mEntregador As Integer = 1 To ComboEntregador.Items.Count - 1
-                                    If ComboEntregador.Items(mEntregador).ToString.Trim = item.NomeEntregador.Trim Then
+                                    If Mid(ComboEntregador.Items(mEntregador).ToString, 9).Trim = item.NomeEntregador.Trim Then
                                         vIdEntregador = mCint(Mid(ComboEntregador.Items(mEntregador), 1, 5).Trim, 0)
                                     End If
                                 Next
