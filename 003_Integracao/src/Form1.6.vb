@@ -93,8 +93,8 @@ Partial Public Class Form1
                             If Not VToken.data Is Nothing Then
                                 If VToken.data.access_token.Trim.Length > 0 Then
                                     ' A refresh is tried only when a token with a non-empty
-                                    ' access_token is held. If the refresh fails, the old token is
-                                    ' kept, and every later pass tries the refresh again. A full
+                                    ' access_token is held. If the refresh fails, its access_token is
+                                    ' cleared, so the next pass makes a full token request. A full
                                     ' token request is made only once VToken, its data or its
                                     ' access_token is empty.
                                     If VToken.data.DataHoraExpira < Now.AddSeconds(180) Then
@@ -174,7 +174,7 @@ pTokenAceso:
                         Dim xRet As IRestResponse = XClient.Execute(XRequest)
                         If xRet.StatusCode >= HttpStatusCode.OK And xRet.StatusCode <= HttpStatusCode.ResetContent Then
                             ' The response body replaces the held token only on a 2xx answer.
-                            ' Other answers keep the previous VToken.
+                            ' Other answers clear the held access_token.
                             VToken = JsonConvert.DeserializeObject(Of AiqFome.TokenResposta)(xRet.Content)
                             If Not VToken Is Nothing AndAlso Not VToken.data Is Nothing Then
                                 ' The expiry time is local and is taken when the answer arrives.
@@ -189,14 +189,17 @@ pTokenAceso:
                             ' there is no retry. A status of zero means RestSharp got no response
                             ' at all, such as a timeout or a refused connection, and the request
                             ' is sent again. TentaToken goes 2, 3, 4, 5, so at most four attempts
-                            ' are made in total. On failure VToken keeps its old value.
+                            ' are made in total. On failure the held access_token is cleared, so
+                            ' the next pass asks for a new token.
                             If xRet.StatusCode > 0 Then
+                                If Not VToken Is Nothing AndAlso Not VToken.data Is Nothing Then VToken.data.access_token = ""
                                 GoTo pTokenAcessoOK
                             End If
                             TentaToken += 1
                             If TentaToken <= 4 Then
                                 GoTo pTokenAceso
                             End If
+                            If Not VToken Is Nothing AndAlso Not VToken.data Is Nothing Then VToken.data.access_token = ""
                         End If
                     End If
 pTokenAcessoOK:
@@ -410,6 +413,7 @@ pTokenAcessoOK:
                                                                 Else
                                                                     Aprovar = Frm.ShowDialog(Me)
                                                                 End If
+                                                                Frm.Dispose()
                                                             End If
                                                             My.Computer.Audio.Stop()
                                                             ' ShowDialog returns a DialogResult, and OK is 1.
@@ -767,16 +771,18 @@ pTokenAcessoOK:
                             XRequest.AddParameter("application/x-www-form-urlencoded", JsonConvert.SerializeObject(XAuth2), ParameterType.RequestBody)
                         End If
 pMontaAceso1:
-                        ' The second account sends its token request only once. A non-2xx or empty
-                        ' answer leaves VToken1 as it was.
+                        ' The second account sends its token request only once. A non-2xx answer
+                        ' clears the held access_token, so the next pass asks for a new token.
                         Dim xRet As IRestResponse = XClient.Execute(XRequest)
                         If xRet.StatusCode >= HttpStatusCode.OK And xRet.StatusCode <= HttpStatusCode.ResetContent Then
                             ' The response body replaces the held token only on a 2xx answer.
-                            ' Other answers keep the previous VToken1.
+                            ' Other answers clear the held access_token.
                             VToken1 = JsonConvert.DeserializeObject(Of AiqFome.TokenResposta)(xRet.Content)
                             If Not VToken1 Is Nothing AndAlso Not VToken1.data Is Nothing Then
                                 VToken1.data.DataHoraExpira = Now.AddSeconds(VToken1.data.expires_in)
                             End If
+                        ElseIf Not VToken1 Is Nothing AndAlso Not VToken1.data Is Nothing Then
+                            VToken1.data.access_token = ""
                         End If
                     End If
                     ' This block assigns no SecurityProtocol of its own. It uses whatever value
@@ -828,14 +834,14 @@ pMontaAceso1:
                                                     Dim xRetStore As IRestResponse = XClientStore.Execute(XRequestStore)
                                                     If xRetStore.StatusCode >= HttpStatusCode.OK And xRetStore.StatusCode <= HttpStatusCode.ResetContent Then
                                                         VLojaAiqFome1Aberta = True
-                                                        DataGridRequisicao.Rows.Add("AiqFome", Now.ToShortDateString & " " & Now.ToLongTimeString, "Loja - IdLoja: " & VIdLojaAiqFome & " Aberta ")
+                                                        DataGridRequisicao.Rows.Add("AiqFome", Now.ToShortDateString & " " & Now.ToLongTimeString, "Loja - IdLoja: " & VIdLoja1AiqFome & " Aberta ")
                                                         DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                                                         DataGridRequisicao.CurrentRow.Cells(0).Style.ForeColor = Color.Red
                                                         DataGridRequisicao.CurrentRow.Cells(1).Style.ForeColor = Color.Red
                                                         DataGridRequisicao.CurrentRow.Cells(2).Style.ForeColor = Color.Red
                                                         Me.Refresh()
                                                     Else
-                                                        DataGridRequisicao.Rows.Add("AiqFome", Now.ToShortDateString & " " & Now.ToLongTimeString, "Loja - IdLoja: " & VIdLojaAiqFome & " Fechada e Não Permite Ser Aberta ")
+                                                        DataGridRequisicao.Rows.Add("AiqFome", Now.ToShortDateString & " " & Now.ToLongTimeString, "Loja - IdLoja: " & VIdLoja1AiqFome & " Fechada e Não Permite Ser Aberta ")
                                                         DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                                                         DataGridRequisicao.CurrentRow.Cells(0).Style.ForeColor = Color.Red
                                                         DataGridRequisicao.CurrentRow.Cells(1).Style.ForeColor = Color.Red
@@ -944,6 +950,7 @@ pMontaAceso1:
                                                                 Else
                                                                     Aprovar = Frm.ShowDialog(Me)
                                                                 End If
+                                                                Frm.Dispose()
                                                             End If
                                                             My.Computer.Audio.Stop()
                                                             ' ShowDialog returns a DialogResult, and OK is 1.
@@ -1185,7 +1192,7 @@ pMontaAceso1:
                                     End If
 
                                 Else
-                                    DataGridRequisicao.Rows.Add("AiqFome", Now.ToShortDateString & " " & Now.ToLongTimeString, "Loja - IDLoja: " & VIdLojaAiqFome & " Fechada")
+                                    DataGridRequisicao.Rows.Add("AiqFome", Now.ToShortDateString & " " & Now.ToLongTimeString, "Loja - IDLoja: " & VIdLoja1AiqFome & " Fechada")
                                     DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                                     DataGridRequisicao.CurrentRow.Cells(0).Style.ForeColor = Color.Red
                                     DataGridRequisicao.CurrentRow.Cells(1).Style.ForeColor = Color.Red
