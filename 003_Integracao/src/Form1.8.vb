@@ -106,7 +106,7 @@ Partial Public Class Form1
                                 End If
                                 If XContador = 2 Then
                                     If linha.IndexOf("-") >= 0 Then
-                                        deliveryPoint.houseNumber = Mid(linha, 1, linha.IndexOf("-") + 1).Trim
+                                        deliveryPoint.houseNumber = Mid(linha, 1, linha.IndexOf("-")).Trim
                                         deliveryPoint.complement = Mid(linha, linha.IndexOf("-") + 2).Trim
                                     Else
                                         deliveryPoint.houseNumber = linha.Trim
