@@ -53,9 +53,8 @@ Partial Public Class Form1
                                 If XCartao.COMISSAO = "S" And row.Comissao = "S" Then
                                     Xterm.COMISSAO = "S"
                                 Else
-                                    Xterm.COMISSAO = "S"
+                                    Xterm.COMISSAO = "N"
                                 End If
-                                Xterm.COMISSAO = XCartao.COMISSAO
                                 Xterm.COZA = row.COZA
                                 Xterm.COZB = row.COZB
                                 Xterm.COZC = row.COZC
@@ -113,7 +112,6 @@ Partial Public Class Form1
                             End If
 
                             DataGridView1.Rows.Add(False, "Meu Cardapio", "Integrada", Vprod, "OK", " ", " ", "OK", XEntrega.Mesa, Now.ToShortDateString & " " & Now.ToShortTimeString, mPedidoEle.data.codigo, " ", mPedidoEle.data.codigo, False, "T")
-                            DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                             ' Selecting the new row keeps CurrentRow on the latest order; the
                             ' display and cancel calls elsewhere in this method rely on that.
                             DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
@@ -263,6 +261,7 @@ Partial Public Class Form1
                                                                             Else
                                                                                 vSimNao = VExibePedido.ShowDialog(Me)
                                                                             End If
+                                                                            VExibePedido.Dispose()
                                                                         End If
 
                                                                         ' Any sound still playing is stopped once the
@@ -288,7 +287,7 @@ Partial Public Class Form1
                                                                                         If XCartao.COMISSAO = "S" And row.Comissao = "S" Then
                                                                                             Xterm.COMISSAO = "S"
                                                                                         Else
-                                                                                            Xterm.COMISSAO = "S"
+                                                                                            Xterm.COMISSAO = "N"
                                                                                         End If
                                                                                         Xterm.COZA = row.COZA
                                                                                         Xterm.COZB = row.COZB
@@ -376,7 +375,7 @@ Partial Public Class Form1
                                                                                     ' order stays imported either way.
                                                                                     If responseStatus.StatusCode >= 200 And responseStatus.StatusCode <= 205 Then
                                                                                         Dim RetornoEle As MeuCardapio.RetornaStatus = JsonConvert.DeserializeObject(Of MeuCardapio.RetornaStatus)(responseStatus.Content)
-                                                                                        If mBool(RetornoEle.sucesso) = False Then
+                                                                                        If Not RetornoEle Is Nothing AndAlso mBool(RetornoEle.sucesso) = False Then
                                                                                             If Not RetornoEle.data Is Nothing Then
                                                                                                 ' Timer2 is enabled only while the message box is
                                                                                                 ' open, then switched off again.
@@ -432,7 +431,7 @@ Partial Public Class Form1
                                                                                 Dim responseStatus As IRestResponse = XClientStatus.Execute(requestStatus)
                                                                                 If responseStatus.StatusCode >= 200 And responseStatus.StatusCode <= 205 Then
                                                                                     Dim RetornoEle As MeuCardapio.RetornaStatus = JsonConvert.DeserializeObject(Of MeuCardapio.RetornaStatus)(responseStatus.Content)
-                                                                                    If mBool(RetornoEle.sucesso) = False Then
+                                                                                    If Not RetornoEle Is Nothing AndAlso mBool(RetornoEle.sucesso) = False Then
                                                                                         If Not RetornoEle.data Is Nothing Then
                                                                                             Timer2.Enabled = True
                                                                                             MsgBox("Status: " & mCstr(RetornoEle.data.status), MsgBoxStyle.Critical)
