@@ -52,6 +52,7 @@ Public Class FrmConfigJimiRobo
                 End If
             End Using
 
+            xcmd.Connection.Close()
             xcmd.CommandText = "Select Codigo,Nome,Tipo,PVenda From Produto Where Finalidade like 'VENDA%'"
             xcmd.Connection = New SqlConnection(Module1.cnmySQL)
             xcmd.Connection.Open()
