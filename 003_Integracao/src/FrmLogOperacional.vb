@@ -65,9 +65,8 @@ Public Class FrmLogOperacional
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         Try
             If DataGridView1.Rows.Count > 0 Then
-                Dim lArquivo As StreamWriter
                 ' True appends, so each export adds a new block after earlier ones.
-                lArquivo = My.Computer.FileSystem.OpenTextFileWriter(Application.StartupPath & "\LogOperacional.txt", True)
+                Using lArquivo As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(Application.StartupPath & "\LogOperacional.txt", True)
                 lArquivo.WriteLine("Data       Entidade             Identidade Descrição")
                 lArquivo.WriteLine(" ")
                 For Each vDataGrid As DataGridViewRow In DataGridView1.Rows
@@ -77,6 +76,7 @@ Public Class FrmLogOperacional
                 Next
                 lArquivo.WriteLine(" ")
                 lArquivo.Close()
+                End Using
                 MsgBox("Arquivo Gerado: " & Application.StartupPath & "\LogOperacional.txt", MsgBoxStyle.Information)
             End If
         Catch ex As Exception
