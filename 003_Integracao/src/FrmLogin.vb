@@ -4,6 +4,7 @@ Public Class FrmLogin
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
 
+        XRGoogleChome = False : XRMozilla = False : XRMicrosoftEdge = False
         If RGoogleChome.Checked Then
             XRGoogleChome = True
         ElseIf RMozilla.Checked Then
@@ -210,7 +211,7 @@ Public Class FrmLogin
                 If Boneco.HasRows = True Then
                     Boneco.Read()
 
-                    If Boneco("Senha").trim <> TxSenha.Text.Trim() Then
+                    If IsDBNull(Boneco("Senha")) OrElse mCstr(Boneco("Senha")).Trim <> TxSenha.Text.Trim() Then
                         MsgBox("Senha Incorreta", MsgBoxStyle.Critical, "Login")
                         TxLogin.Focus()
                         Boneco.Close()
@@ -245,7 +246,7 @@ Public Class FrmLogin
                         CaminhoImpressora = ComboBox1.Text
                     End If
 
-                    NumeroImpressoraParaImpressaoComandoEntrega = Mid(ComboBox2.Text, 1, 1)
+                    NumeroImpressoraParaImpressaoComandoEntrega = Split(ComboBox2.Text, " - ")(0).Trim
                     If NumeroImpressoraParaImpressaoComandoEntrega.Length = 0 Then
                         NumeroImpressoraParaImpressaoComandoEntrega = "1"
                     End If
@@ -273,7 +274,7 @@ Public Class FrmLogin
 
                     Form1.Show()
 
-                    Me.Finalize()
+                    Me.Hide()
 
                     Exit Sub
                 Else
@@ -324,7 +325,7 @@ Public Class FrmLogin
                            C.Trim.Length = 2 And "123456789".IndexOf(Mid(C, 1, 1)) >= 0 And "123456789".IndexOf(Mid(C, 2, 1)) >= 0 Then
                             VMaquina = C
                         End If
-                        If C.Trim.Length = 2 Or C.Trim.Length = 3 Then
+                        If (C.Trim.Length = 2 Or C.Trim.Length = 3) AndAlso C.StartsWith("V") Then
                             If "V1".IndexOf(C) >= 0 Or "V2".IndexOf(C) >= 0 Or "V3".IndexOf(C) >= 0 Or "V4".IndexOf(C) >= 0 Or
                                "V5".IndexOf(C) >= 0 Or "V6".IndexOf(C) >= 0 Or "V7".IndexOf(C) >= 0 Or "V8".IndexOf(C) >= 0 Or
                                "V9".IndexOf(C) >= 0 Or "V10".IndexOf(C) >= 0 Or "V11".IndexOf(C) >= 0 Or "V12".IndexOf(C) >= 0 Or
@@ -408,6 +409,7 @@ Public Class FrmLogin
             MsgBox("Aplicativo Já Está Sendo Executado Em Outro Processo. Este Aplicativo Será Fechado", MsgBoxStyle.Information)
             Me.Finalize()
             Application.Exit()
+            Exit Sub
         End If
 
         Try
@@ -441,6 +443,10 @@ Public Class FrmLogin
         Catch ex As Exception
             MsgBox(ex.Message)
             Exit Sub
+        Finally
+            If DbCommand.Connection IsNot Nothing AndAlso DbCommand.Connection.State <> ConnectionState.Closed Then
+                DbCommand.Connection.Close()
+            End If
         End Try
         Try
 
@@ -683,6 +689,7 @@ Public Class FrmLogin
             End Using
 
             DbCommand.CommandText = "Select Top 1 CGC,NOME,ENDER,CIDADE,FONE,ESTADO From Empresa"
+            DbCommand.Connection.Close()
             DbCommand.Connection = New SqlConnection(cnmySQL)
             DbCommand.Connection.Open()
 
