@@ -223,7 +223,7 @@ Public Class FrmNegociacao
                                                     End If
                                                 End If
 
-                                                TxItensCancelar.Text = mCstr(TxItensCancelar.Text).Trim & mCstr(H.externalCode) & " - " & DescricaoProduto &
+                                                TxItensCancelar.Text = mCstr(TxItensCancelar.Text) & mCstr(H.externalCode) & " - " & DescricaoProduto &
                                                 " - Qtde: " & mCdec(H.quantity) & " - Motivo: " & mCstr(H.reason) & ControlChars.NewLine
                                             Next
                                         End If
@@ -241,7 +241,7 @@ Public Class FrmNegociacao
                                                         DescricaoProduto = mCstr(WProd.NOME)
                                                     End If
                                                 End If
-                                                TxSubItensCancelar.Text = mCstr(TxSubItensCancelar.Text).Trim & mCstr(Y.externalCode) & " - " & DescricaoProduto &
+                                                TxSubItensCancelar.Text = mCstr(TxSubItensCancelar.Text) & mCstr(Y.externalCode) & " - " & DescricaoProduto &
                                                 " - Qtde: " & mCdec(Y.quantity) & " - Motivo: " & mCstr(Y.reason) & ControlChars.NewLine
                                             Next
                                         End If
@@ -250,7 +250,7 @@ Public Class FrmNegociacao
                                     If Not ObjNegociacao.metadata.bv.evidences Is Nothing Then
                                         If ObjNegociacao.metadata.bv.evidences.Count > 0 Then
                                             For Each N As IFoodMerchantAPI.Media In ObjNegociacao.metadata.bv.evidences
-                                                TxEvidences.Text = mCstr(N.contentType) & "»" & mCstr(N.url) & ControlChars.NewLine
+                                                TxEvidences.Text = mCstr(TxEvidences.Text) & mCstr(N.contentType) & "»" & mCstr(N.url) & ControlChars.NewLine
                                             Next
                                         End If
                                     End If
