@@ -19,10 +19,10 @@ Public Class FrmPedidosIntegrados
             DataGridView1.Rows.Clear()
             mcmb.Connection = New SqlConnection(cnmySQL)
             mcmb.Connection.Open()
-            If Len(Trim(TxDataInicial.Text)) = 0 Then
+            If Len(Trim(Replace(TxDataInicial.Text, "/", ""))) = 0 Then
                 TxDataInicial.Text = Now.ToShortDateString
             End If
-            If Len(Trim(TxDataFinal.Text)) = 0 Then
+            If Len(Trim(Replace(TxDataFinal.Text, "/", ""))) = 0 Then
                 TxDataFinal.Text = Now.ToShortDateString
             End If
 
