@@ -10,6 +10,9 @@ Module GetLocalizacao
 
         Dim coord As GeoCoordinate = Watcher.Position.Location
 
+        Watcher.Stop()
+        Watcher.Dispose()
+
         Dim Localizacao As New Localizacao
 
         ' Unknown position leaves both fields Nothing.
