@@ -40,14 +40,15 @@ Public Class Funcoes
             ' Expects accepted_at to begin "yyyy-MM-dd". The parts are rebuilt as "dd/MM/yyyy" for
             ' CDate, so parsing needs a day-first culture. The time of day is dropped, and DATAC
             ' is midnight of that day.
-            XEntrega.DATAC = CDate(Mid(XPedido.accepted_at, 9, 2) & "/" & Mid(XPedido.accepted_at, 6, 2) & "/" & Mid(XPedido.accepted_at, 1, 4))
+            ' Without accepted_at, today's date is used.
+            XEntrega.DATAC = If(mCstr(XPedido.accepted_at).Trim.Length > 0, CDate(Mid(XPedido.accepted_at, 9, 2) & "/" & Mid(XPedido.accepted_at, 6, 2) & "/" & Mid(XPedido.accepted_at, 1, 4)), Now.Date)
             If mCstr(XPedido.fulfill_at).Trim.Length > 0 Then
                 XEntrega.DATAENTREGA = CDate(Mid(mCdate(XPedido.fulfill_at), 9, 2) & "/" & Mid(mCdate(XPedido.fulfill_at), 6, 2) & "/" & Mid(mCdate(XPedido.fulfill_at), 1, 4))
             Else
                 ' Without fulfill_at, delivery is the accepted day at midnight plus the configured
                 ' minutes. With 45 minutes it is 00:45 of that day, not 45 minutes after
                 ' acceptance.
-                XEntrega.DATAENTREGA = CDate(Mid(mCdate(XPedido.accepted_at), 9, 2) & "/" & Mid(mCdate(XPedido.accepted_at), 6, 2) & "/" & Mid(mCdate(XPedido.accepted_at), 1, 4)).AddMinutes(VPrazoMinutosEntregaAposExpedicaoIntegracao)
+                XEntrega.DATAENTREGA = XEntrega.DATAC.AddMinutes(VPrazoMinutosEntregaAposExpedicaoIntegracao)
             End If
             XEntrega.EMPRESA = "W"
             XEntrega.Endereco = mCstr(XPedido.client_address)
@@ -96,7 +97,7 @@ Public Class Funcoes
             End If
             XEntrega.TIPO = "0"
 
-            XEntrega.DESCONTO = 0
+            If XEntrega.TOTAL >= XEntrega.SUBTOTAL Then XEntrega.DESCONTO = 0
             XEntrega.TROCO = mCdec(RetornaValorFormatado(XPedido.total_price, False))
             FINCODIGO = PegaCodigoFinalizadora(mCstr(XPedido.payment), CARTAO, "GloriaFood", XEntrega.TOTAL, valorpagar, valorcredito, "", "", "", False)
             ' A gateway type means the order was paid through the platform. Otherwise the payment
@@ -236,7 +237,7 @@ Public Class Funcoes
                     ElseIf QTDmeiapizza = 5 Then
                         QuantidadeMeiaPizzaTotal = 0.2
                     ElseIf QTDmeiapizza = 6 Then
-                        QuantidadeMeiaPizzaTotal = 0.75
+                        QuantidadeMeiaPizzaTotal = 0.167
                     End If
 
                     Dim produto2 As New ProdutoTaltatix
@@ -391,11 +392,11 @@ Public Class Funcoes
                                     ComplementoOBSAdd = ComplementoOBSAdd & Opc.name & "\"
                                 End If
                             Next
-                            For Each Opc In Item.options
+                            For y = 1 To mCdec(Item.quantity)
                                 ' Every option line is repeated once per unit of the parent item.
                                 ' The loop runs on Decimal, so quantity 0 adds none and 2.5 adds
                                 ' two.
-                                For y = 1 To mCdec(Item.quantity)
+                                For Each Opc In Item.options
                                     Dim ProdutoOpcao As New ProdutoTaltatix
                                     If RetornaSomenteNumero(Opc.CodigoProduto).Length > 0 Then
                                         ProdutoOpcao = ProdutoOpcao.RetornaProduto(RetornaSomenteNumero(Opc.CodigoProduto), 1, "", 0, "", Nothing, False, False)
@@ -554,7 +555,7 @@ Public Class Funcoes
                                         MontMOVENTRAPrincipal2.IMPRESSI = "X"
                                         MontMOVENTRAPrincipal2.impresseWinVideo = "X"
                                         MontMOVENTRAPrincipal2.impressoWinVideo = "X"
-                                        MontMOVENTRAPrincipal2.MAIOR = ProdutoOpcao.Maior
+                                        MontMOVENTRAPrincipal2.MAIOR = mCstr(MontMOVENTRAPrincipal2.MAIOR)
                                         MontMOVENTRAPrincipal2.MAQUINO = VMaquina
                                         MontMOVENTRAPrincipal2.NOMEPROD = mCstr(ProdutoOpcao.NOME)
                                         MontMOVENTRAPrincipal2.TIPO = "0"
@@ -577,8 +578,8 @@ Public Class Funcoes
                                     ComplementoOBSAdd = ComplementoOBSAdd & Opc.name & "\"
                                 End If
                             Next
-                            For Each Opc In Item.options
-                                For y = 1 To mCdec(Item.quantity)
+                            For y = 1 To mCdec(Item.quantity)
+                                For Each Opc In Item.options
                                     Dim ProdutoOpcao As New ProdutoTaltatix
                                     If RetornaSomenteNumero(Opc.CodigoProduto).Length > 0 Then
                                         ProdutoOpcao = ProdutoOpcao.RetornaProduto(RetornaSomenteNumero(Opc.CodigoProduto), 1, "", 0, "", Nothing, False, False)
@@ -634,9 +635,9 @@ Public Class Funcoes
                                                 End If
                                             Else
                                                 If mCdec(RetornaValorFormatado(Opc.price, False)) > 0 Then
-                                                    MontMOVENTRAOpcao.VALOR = mCdec(RetornaValorFormatado(Opc.price, False)) / MontMOVENTRAOpcao.QUANT
+                                                    MontMOVENTRAOpcao.VALOR = mCdec(RetornaValorFormatado(Opc.price, False))
                                                 ElseIf mCdec(RetornaValorFormatado(Item.price, False)) > 0 Then
-                                                    MontMOVENTRAOpcao.VALOR = mCdec(RetornaValorFormatado(Item.price, False)) / MontMOVENTRAOpcao.QUANT
+                                                    MontMOVENTRAOpcao.VALOR = mCdec(RetornaValorFormatado(Item.price, False))
                                                 End If
                                             End If
                                             MontMOVENTRAOpcao.VALORREAL = MontMOVENTRAOpcao.VALOR
@@ -680,7 +681,7 @@ Public Class Funcoes
                                         MontMOVENTRAOpcao.IMPRESSI = "X"
                                         MontMOVENTRAOpcao.impresseWinVideo = "X"
                                         MontMOVENTRAOpcao.impressoWinVideo = "X"
-                                        MontMOVENTRAOpcao.MAIOR = ProdutoOpcao.Maior
+                                        MontMOVENTRAOpcao.MAIOR = mCstr(MontMOVENTRAOpcao.MAIOR)
                                         MontMOVENTRAOpcao.MAQUINO = VMaquina
                                         MontMOVENTRAOpcao.NOMEPROD = mCstr(ProdutoOpcao.NOME)
                                         MontMOVENTRAOpcao.TIPO = "0"
