@@ -11,7 +11,7 @@ Public Class Funcoes
             XEntrega.Plataforma = "Goomer"
             XEntrega.TipoDelivery = ""
             XEntrega.NumeroPedidoDelivery = XPedido.id
-            ' Kept only if the date parsing below throws; otherwise deliveryDateTime replaces it.
+            ' Kept only if the delivery date below cannot be parsed; otherwise deliveryDateTime replaces it.
             XEntrega.DATAENTREGA = Now().AddMinutes(VPrazoMinutosEntregaAposExpedicaoIntegracao)
             If XPedido.customer IsNot Nothing Then
                 XEntrega.cpf = mCstr(XPedido.customer.cpf)
@@ -51,9 +51,11 @@ Public Class Funcoes
             XEntrega.BAIXA = "N"
             ' Characters 1-4, 6-7 and 9-10 are read as year, month and day and rebuilt as
             ' day/month/year for CDate. The time part is dropped, and parsing follows the current
-            ' culture.
-            XEntrega.DATAC = CDate(Mid(XPedido.orderDateTime, 9, 2) & "/" & Mid(XPedido.orderDateTime, 6, 2) & "/" & Mid(XPedido.orderDateTime, 1, 4))
-            XEntrega.DATAENTREGA = CDate(Mid(XPedido.deliveryDateTime, 9, 2) & "/" & Mid(XPedido.deliveryDateTime, 6, 2) & "/" & Mid(XPedido.deliveryDateTime, 1, 4))
+            ' culture. A date that cannot be parsed is skipped.
+            Dim vDataC As String = Mid(XPedido.orderDateTime, 9, 2) & "/" & Mid(XPedido.orderDateTime, 6, 2) & "/" & Mid(XPedido.orderDateTime, 1, 4)
+            If IsDate(vDataC) Then XEntrega.DATAC = CDate(vDataC)
+            Dim vDataEntrega As String = Mid(XPedido.deliveryDateTime, 9, 2) & "/" & Mid(XPedido.deliveryDateTime, 6, 2) & "/" & Mid(XPedido.deliveryDateTime, 1, 4)
+            If IsDate(vDataEntrega) Then XEntrega.DATAENTREGA = CDate(vDataEntrega)
             XEntrega.EMPRESA = "W"
             XEntrega.Expedido = "N"
             XEntrega.FIADO = "N"
@@ -155,9 +157,9 @@ Public Class Funcoes
             Dim XPlus As Integer = 0
             Dim TListaItensMoventra As New List(Of ItemPadrao)
             For Each Produto As Product In XPedido.products
-                ' The bound is rounded to Integer with banker's rounding. Quantity 3 gives three
-                ' lines, 0.5 gives none, and 0.75 gives one.
-                For vQtde As Integer = 1 To mCdec(Produto.quantity)
+                ' The bound is rounded up, so a fractional remainder gets its own line. Quantity 3
+                ' gives three lines, 0.5 gives one, and 2.5 gives three.
+                For vQtde As Integer = 1 To CInt(Math.Ceiling(mCdec(Produto.quantity)))
                     XPlus += 1
                     Dim iXItensCorrentes As New ItemPadrao
                     W += 1
@@ -168,9 +170,9 @@ Public Class Funcoes
                         iXItensCorrentes.CodigoPDV = ""
                     End If
                     iXItensCorrentes.PrecoUnitario = mCdec(RetornaValorFormatado(Produto.price, False))
-                    ' A quantity under 1 is kept as is; otherwise each line holds one unit.
-                    If mCdec(Produto.quantity) < 1 Then
-                        iXItensCorrentes.Quantidade = mCdec(Produto.quantity)
+                    ' A remaining quantity under 1 is kept as is; otherwise each line holds one unit.
+                    If mCdec(Produto.quantity) - (vQtde - 1) < 1 Then
+                        iXItensCorrentes.Quantidade = mCdec(Produto.quantity) - (vQtde - 1)
                     Else
                         iXItensCorrentes.Quantidade = 1
                     End If
