@@ -628,6 +628,7 @@ Public Class ItemPadrao
                     MovCorrente.CODOBS = ""
                     MovCorrente.COMBO = ""
                     MovCorrente.COZA = mCstr(ProdutoPrincipal.COZINHA)
+                    MovCorrente.Comissao = mCstr(ProdutoPrincipal.COMISSAO)
                     MovCorrente.COZB = mCstr(ProdutoPrincipal.COZINHE)
                     MovCorrente.COZC = mCstr(ProdutoPrincipal.COZINHI)
                     MovCorrente.DEPART = mCstr(ProdutoPrincipal.DEPART)
@@ -682,6 +683,7 @@ Public Class ItemPadrao
                     MovCorrente.CODOBS = ""
                     MovCorrente.COMBO = ""
                     MovCorrente.COZA = mCstr(ProdutoPrincipal.COZINHA)
+                    MovCorrente.Comissao = mCstr(ProdutoPrincipal.COMISSAO)
                     MovCorrente.COZB = mCstr(ProdutoPrincipal.COZINHE)
                     MovCorrente.COZC = mCstr(ProdutoPrincipal.COZINHI)
                     MovCorrente.DEPART = mCstr(ProdutoPrincipal.DEPART)
@@ -710,17 +712,17 @@ Public Class ItemPadrao
                     RelacaoMovEntra.Add(MovCorrente)
                 ElseIf TemNumeroESomenteLetraO(mCstr(reg.CodigoPDV)) AndAlso RetornaSomenteNumeroLetraO(mCstr(reg.CodigoPDV)).Length > 0 AndAlso ObsLancada.RetornaObservacao(RetornaSomenteNumero(reg.CodigoPDV)).CODIGO > 0 Then
                     ' The loop runs over a Double quantity. A quantity of 2 adds two observations,
-                    ' each carrying the full ValorTotal; a quantity below 1 adds none.
+                    ' each carrying ValorTotal divided by the quantity; a quantity below 1 adds none.
                     For item = 1 To reg.Quantidade
                         Dim NovaObsLancada As New Observac
                         NovaObsLancada.CODIGO = RetornaSomenteNumero(reg.CodigoPDV)
                         NovaObsLancada.DESCRICAO = reg.Nome
-                        NovaObsLancada.VALOR = mCdec(reg.ValorTotal)
+                        NovaObsLancada.VALOR = mCdec(reg.ValorTotal) / mCdec(reg.Quantidade)
                         RelacaoObsLancada.Add(NovaObsLancada)
                     Next
                 ElseIf RetornaSomenteNumero(mCstr(reg.CodigoPDV)).Length = 0 AndAlso mCdec(reg.ValorTotal) > 0 AndAlso reg.ListaSubItens IsNot Nothing Then
                     If reg.ListaSubItens.Sum(Function(x) x.ValorTotal) = 0 Then
-                        Dim QtdeItensComCodigoPDV As Integer = (From x In reg.ListaSubItens Where RetornaSomenteNumero(mCstr(x.CodigoPDV).Trim).Length > 0 AndAlso ProdutoPrincipal.RetornaProduto(reg.CodigoPDV, 1, reg.Nome, reg.PrecoUnitario, "", ProdutoPrincipal, False, False).CODIGO > 0).Count
+                        Dim QtdeItensComCodigoPDV As Integer = (From x In reg.ListaSubItens Where RetornaSomenteNumero(mCstr(x.CodigoPDV).Trim).Length > 0 AndAlso ProdutoPrincipal.RetornaProduto(x.CodigoPDV, 1, x.Nome, x.PrecoUnitario, "", ProdutoPrincipal, False, False).CODIGO > 0).Count
                         If QtdeItensComCodigoPDV > 0 Then
                             For Each regSub In reg.ListaSubItens
                                 If RetornaSomenteNumero(mCstr(regSub.CodigoPDV).Trim).Length > 0 AndAlso ProdutoPrincipal.RetornaProduto(regSub.CodigoPDV, 1, regSub.Nome, regSub.PrecoUnitario, "", ProdutoPrincipal, False, False).CODIGO > 0 Then
@@ -747,7 +749,7 @@ Public Class ItemPadrao
                                     ' (2)".
                                     ObsItensSemCodigo = ObsItensSemCodigo & "\" & regsub.Nome & IIf(regsub.Quantidade > 1, " (" & regsub.Quantidade.ToString.Trim & ")", "")
                                 Else
-                                    ObsItensSemCodigo = regsub.Nome
+                                    ObsItensSemCodigo = regsub.Nome & IIf(regsub.Quantidade > 1, " (" & regsub.Quantidade.ToString.Trim & ")", "")
                                 End If
                             End If
                             If mCstr(regsub.Obs).Trim.Length > 0 Then
@@ -775,7 +777,7 @@ Public Class ItemPadrao
                                         End If
                                         If mCstr(regsub.Obs).Trim.Length > 0 Then
                                             If RelacaoIndiceAgru(IndiceBuscado).Obs.Trim.Length > 0 Then
-                                                RelacaoIndiceAgru(IndiceBuscado).Obs += regsub.Obs
+                                                RelacaoIndiceAgru(IndiceBuscado).Obs += " " & regsub.Obs
                                             Else
                                                 RelacaoIndiceAgru(IndiceBuscado).Obs = regsub.Obs
                                             End If
@@ -845,6 +847,7 @@ Public Class ItemPadrao
                             MovCorrenteSub.CODOBS = ""
                             MovCorrenteSub.COMBO = ""
                             MovCorrenteSub.COZA = mCstr(ProdutoSub.COZINHA)
+                            MovCorrenteSub.Comissao = mCstr(ProdutoSub.COMISSAO)
                             MovCorrenteSub.COZB = mCstr(ProdutoSub.COZINHE)
                             MovCorrenteSub.COZC = mCstr(ProdutoSub.COZINHI)
                             MovCorrenteSub.DEPART = mCstr(ProdutoSub.DEPART)
@@ -922,6 +925,7 @@ Public Class ItemPadrao
                             MovCorrenteSub.CODOBS = ""
                             MovCorrenteSub.COMBO = ""
                             MovCorrenteSub.COZA = mCstr(ProdutoSub2.COZINHA)
+                            MovCorrenteSub.Comissao = mCstr(ProdutoSub2.COMISSAO)
                             MovCorrenteSub.COZB = mCstr(ProdutoSub2.COZINHE)
                             MovCorrenteSub.COZC = mCstr(ProdutoSub2.COZINHI)
                             MovCorrenteSub.DEPART = mCstr(ProdutoSub2.DEPART)
