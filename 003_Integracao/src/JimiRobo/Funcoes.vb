@@ -37,6 +37,7 @@ Public Class Funcoes
 
 
         Catch ex As Exception
+            Throw
 
         Finally
             com.Connection.Close()
