@@ -231,9 +231,9 @@ Public Class Funcoes
                         If mCdec(RetornaValorFormatado(Prod.total, False)) > 0 Then
                             ' Unit price is the line total divided by the quantity, so 30.00 over
                             ' 3 gives 10.00. A zero total leaves the price at its default.
-                            xitem.PrecoUnitario = CDbl(mCdec(RetornaValorFormatado(Prod.total, False)) / mCdec(Prod.quantity))
+                            xitem.PrecoUnitario = CDbl(mCdec(RetornaValorFormatado(Prod.total, False)) / mCdec(RetornaValorFormatado(Prod.quantity, False)))
                         End If
-                        xitem.ValorTotal = xitem.PrecoUnitario
+                        xitem.ValorTotal = xitem.PrecoUnitario * xitem.Quantidade
                         ' IdVinculo ties every sub-item to the product unit it was built under.
                         xitem.IdVinculo = xSeq
                         xitem.Nome = mCstr(Prod.name)
@@ -247,7 +247,7 @@ Public Class Funcoes
                                 ' Each modifier expands into one sub-item of quantity 1 per unit
                                 ' of its quantity. This is repeated for every unit of the parent
                                 ' product.
-                                For k As Integer = 1 To CInt(mCdec(submodificador.quantity))
+                                For k As Integer = 1 To CInt(mCdec(RetornaValorFormatado(submodificador.quantity, False)))
                                     Dim xSubItem As New SubItemPadrao
                                     If (TemNumeroESomenteNumero(mCstr(submodificador.externalVendorCode)) AndAlso RetornaSomenteNumero(submodificador.externalVendorCode).Length > 0) Or (TemNumeroESomenteLetraO(mCstr(submodificador.externalVendorCode)) AndAlso RetornaSomenteNumero(submodificador.externalVendorCode).Length > 0) Or (TemNumeroESomenteLetraP(mCstr(submodificador.externalVendorCode)) AndAlso RetornaSomenteNumero(submodificador.externalVendorCode).Length > 0) Then
                                         xSubItem.CodigoPDV = RetornaSomenteNumero(mCstr(submodificador.externalVendorCode))
@@ -262,7 +262,7 @@ Public Class Funcoes
                                     xSubItem.IndiceAgru = Chr(xseqint)
                                     xSubItem.Quantidade = CDbl(mCdec(1))
                                     If mCdec(RetornaValorFormatado(submodificador.total, False)) > 0 Then
-                                        xSubItem.PrecoUnitario = CDbl(mCdec(RetornaValorFormatado(submodificador.total, False)) / mCdec(submodificador.quantity))
+                                        xSubItem.PrecoUnitario = CDbl(mCdec(RetornaValorFormatado(submodificador.total, False)) / mCdec(RetornaValorFormatado(submodificador.quantity, False)))
                                     End If
                                     xSubItem.ValorTotal = xSubItem.PrecoUnitario
                                     xSubItem.IdVinculo = xSeq
