@@ -42,22 +42,22 @@ Public Class Funcoes
                 ' every occurrence in the whole JSON, not just the one that was found.
                 For Each d In TrechosParaReplace
                     If TotItemAtual=1 Then
-                        ArqJSon = ArqJSon.Replace(d, "opcao_A")
+                        ArqJSon = ArqJSon.Replace("""" & d & """", """opcao_A""")
                     End If
                     If TotItemAtual=2 Then
-                        ArqJSon = ArqJSon.Replace(d, "opcao_B")
+                        ArqJSon = ArqJSon.Replace("""" & d & """", """opcao_B""")
                     End If
                     If TotItemAtual=3 Then
-                        ArqJSon = ArqJSon.Replace(d, "opcao_C")
+                        ArqJSon = ArqJSon.Replace("""" & d & """", """opcao_C""")
                     End If
                     If TotItemAtual=4 Then
-                        ArqJSon = ArqJSon.Replace(d, "opcao_D")
+                        ArqJSon = ArqJSon.Replace("""" & d & """", """opcao_D""")
                     End If
                     If TotItemAtual=5 Then
-                        ArqJSon = ArqJSon.Replace(d, "opcao_E")
+                        ArqJSon = ArqJSon.Replace("""" & d & """", """opcao_E""")
                     End If
                     If TotItemAtual=6 Then
-                        ArqJSon = ArqJSon.Replace(d, "opcao_F")
+                        ArqJSon = ArqJSon.Replace("""" & d & """", """opcao_F""")
                     End If
                     TotItemAtual+=1
                 Next
@@ -220,6 +220,7 @@ Public Class Funcoes
                 XEntrega.FORMACARTAO = "000"
             End If
             ' The customer is looked up by the platform customer id alone.
+            If XPedido.cliente IsNot Nothing
             XCliente = XCliente.RetornaCliente(0, 0, 0, "", "", "", "", 0, "", "", "", "", "", "", "", "", "", "", "", XPedido.cliente.id, "", "", "", "", "")
             If mCint(XCliente.CODIGO, 0) = 0
                 XCliente.BAIRRO = XEntrega.BAIRRO
@@ -251,6 +252,7 @@ Public Class Funcoes
                 XEntrega.CLIENTE = XCliente.CODIGO
                 ' For a known customer, the stored CPF replaces the CPF sent in the order.
                 XEntrega.cpf = XCliente.CPF
+            End If
             End If
             ' The label starts one before "A". The first generated unit gets A, the next B, and so
             ' on across the whole order. Past Z it continues into the characters that follow Z.
@@ -291,9 +293,8 @@ Public Class Funcoes
                             ItemdaPrincipal.Contador = Contador
                             ItemdaPrincipal.CodigoPDV = mCstr(r.produto.codigoPdv)
                             ItemdaPrincipal.PrecoUnitario = mCdec(RetornaValorFormatado(r.produto.preco, False))
-                            ' Sub-items carry the order quantity r.qtde, not the 1 used on the
-                            ' main item they belong to.
-                            ItemdaPrincipal.Quantidade = mCdec(RetornaValorFormatado(r.qtde, False))
+                            ' Sub-items carry quantity 1, like the main item they belong to.
+                            ItemdaPrincipal.Quantidade = 1
                             ItemdaPrincipal.ValorTotal = mCdec(RetornaValorFormatado(r.produto.preco, False))
                             ItemdaPrincipal.IdVinculo = IdvinculoItem
                             ItemdaPrincipal.Nome = mCstr(r.produto.nome)
@@ -314,7 +315,7 @@ Public Class Funcoes
                                         ItemdaPrincipalTamanho.Contador = Contador
                                         ItemdaPrincipalTamanho.CodigoPDV = mCstr(p.codigoPdv)
                                         ItemdaPrincipalTamanho.PrecoUnitario = mCdec(RetornaValorFormatado(p.preco, False))
-                                        ItemdaPrincipalTamanho.Quantidade = mCdec(RetornaValorFormatado(r.qtde, False))
+                                        ItemdaPrincipalTamanho.Quantidade = 1
                                         ItemdaPrincipalTamanho.ValorTotal = mCdec(RetornaValorFormatado(p.preco, False))
                                         ItemdaPrincipalTamanho.IdVinculo = IdvinculoItem
                                         ItemdaPrincipalTamanho.Nome = mCstr(p.descricao)
@@ -333,7 +334,7 @@ Public Class Funcoes
                             ' For a pizza, the number of flavors is the count of Sabores. For
                             ' example, a half-and-half pizza gives 2, and that number is stamped
                             ' on every flavor and size sub-item below.
-                            If r.produto.tipo.Trim.ToUpper = "PIZZA"
+                            If r.produto IsNot Nothing AndAlso mCstr(r.produto.tipo).Trim.ToUpper = "PIZZA"
                                 qtdeSabores = r.Sabores.Count
                             End If
                             For Each s In r.Sabores
@@ -352,7 +353,7 @@ Public Class Funcoes
                                         End If
                                         SubItem.PrecoUnitario = mCdec(RetornaValorFormatado(s.Produto.preco, False))
 
-                                        SubItem.Quantidade = mCdec(RetornaValorFormatado(r.qtde, False))
+                                        SubItem.Quantidade = 1
 
                                         SubItem.ValorTotal = mCdec(RetornaValorFormatado(s.Produto.preco, False))
                                         SubItem.IdVinculo = IdvinculoItem
@@ -370,16 +371,17 @@ Public Class Funcoes
 
                                     ' The pizza check uses the main product's type, not the
                                     ' flavor's. This skips the size list for pizzas, and for the
-                                    ' rest adds every size except the one equal to produtoTamanho.
-                                    If s.Produto.tamanhos IsNot Nothing AndAlso mCstr(r.produto.tipo).Trim.ToUpper <> "PIZZA"
+                                    ' rest adds only the size equal to produtoTamanho, when the
+                                    ' flavor produced a numeric code.
+                                    If s.Produto.tamanhos IsNot Nothing AndAlso (r.produto Is Nothing OrElse mCstr(r.produto.tipo).Trim.ToUpper <> "PIZZA")
                                         If s.Produto.tamanhos.Count > 0
                                             For Each p In s.Produto.tamanhos
-                                                If TemNumeroESomenteNumero(mCstr(p.codigoPdv)) And mCstr(p.codigoPdv).Trim.Length>0 And (s.produtoTamanho Is Nothing OrElse mCstr(s.produtoTamanho.codigoPdv).Trim <> mCstr(p.codigoPdv).Trim)
+                                                If TemNumeroESomenteNumero(mCstr(p.codigoPdv)) And mCstr(p.codigoPdv).Trim.Length>0 And EncontrouCodPdvNoSabor AndAlso s.produtoTamanho IsNot Nothing AndAlso mCstr(s.produtoTamanho.codigoPdv).Trim = mCstr(p.codigoPdv).Trim
                                                     Dim SubItemdaPrincipalTamanho As New SubItemPadrao
                                                     SubItemdaPrincipalTamanho.Contador = Contador
                                                     SubItemdaPrincipalTamanho.CodigoPDV = mCstr(p.codigoPdv)
                                                     SubItemdaPrincipalTamanho.PrecoUnitario = mCdec(RetornaValorFormatado(p.preco, False))
-                                                    SubItemdaPrincipalTamanho.Quantidade = mCdec(RetornaValorFormatado(r.qtde, False))
+                                                    SubItemdaPrincipalTamanho.Quantidade = 1
                                                     SubItemdaPrincipalTamanho.ValorTotal = mCdec(RetornaValorFormatado(p.preco, False))
                                                     SubItemdaPrincipalTamanho.IdVinculo = IdvinculoItem
                                                     SubItemdaPrincipalTamanho.Nome = p.descricao
@@ -404,7 +406,7 @@ Public Class Funcoes
                                     SubItemSaborTamanho.Contador = Contador
                                     SubItemSaborTamanho.CodigoPDV = mCstr(s.produtoTamanho.codigoPdv)
                                     SubItemSaborTamanho.PrecoUnitario = mCdec(RetornaValorFormatado(s.produtoTamanho.preco, False))
-                                    SubItemSaborTamanho.Quantidade = mCdec(RetornaValorFormatado(r.qtde, False))
+                                    SubItemSaborTamanho.Quantidade = 1
                                     SubItemSaborTamanho.ValorTotal = mCdec(RetornaValorFormatado(s.produtoTamanho.preco, False))
                                     SubItemSaborTamanho.IdVinculo = IdvinculoItem
                                     SubItemSaborTamanho.Nome = s.produtoTamanho.descricao
@@ -420,7 +422,7 @@ Public Class Funcoes
                             Next
                         End If
                     End If
-                    ' The fixed fields campo0 to campo2 use the order quantity, and their unit
+                    ' The fixed fields campo0 to campo2 use quantity 1, and their unit
                     ' value doubles as the total. The lista0 options below use their own qtde and
                     ' valorTotal instead.
                     If r.adicionais IsNot Nothing
@@ -429,7 +431,7 @@ Public Class Funcoes
                             SubItemAdicional0.Contador = Contador
                             SubItemAdicional0.CodigoPDV = mCstr(r.adicionais.campo0.codigoPdv)
                             SubItemAdicional0.PrecoUnitario = mCdec(RetornaValorFormatado(r.adicionais.campo0.valor, False))
-                            SubItemAdicional0.Quantidade = mCdec(RetornaValorFormatado(r.qtde, False))
+                            SubItemAdicional0.Quantidade = 1
                             SubItemAdicional0.ValorTotal = mCdec(RetornaValorFormatado(r.adicionais.campo0.valor, False))
                             SubItemAdicional0.IdVinculo = IdvinculoItem
                             SubItemAdicional0.Nome = r.adicionais.campo0.nome
@@ -444,7 +446,7 @@ Public Class Funcoes
                             SubItemAdicional1.Contador = Contador
                             SubItemAdicional1.CodigoPDV = mCstr(r.adicionais.campo1.codigoPdv)
                             SubItemAdicional1.PrecoUnitario = mCdec(RetornaValorFormatado(r.adicionais.campo1.valor, False))
-                            SubItemAdicional1.Quantidade = mCdec(RetornaValorFormatado(r.qtde, False))
+                            SubItemAdicional1.Quantidade = 1
                             SubItemAdicional1.ValorTotal = mCdec(RetornaValorFormatado(r.adicionais.campo1.valor, False))
                             SubItemAdicional1.IdVinculo = IdvinculoItem
                             SubItemAdicional1.Nome = r.adicionais.campo1.nome
@@ -459,7 +461,7 @@ Public Class Funcoes
                             SubItemAdicional2.Contador = Contador
                             SubItemAdicional2.CodigoPDV = mCstr(r.adicionais.campo2.codigoPdv)
                             SubItemAdicional2.PrecoUnitario = mCdec(RetornaValorFormatado(r.adicionais.campo2.valor, False))
-                            SubItemAdicional2.Quantidade = mCdec(RetornaValorFormatado(r.qtde, False))
+                            SubItemAdicional2.Quantidade = 1
                             SubItemAdicional2.ValorTotal = mCdec(RetornaValorFormatado(r.adicionais.campo2.valor, False))
                             SubItemAdicional2.IdVinculo = IdvinculoItem
                             SubItemAdicional2.Nome = r.adicionais.campo2.nome
