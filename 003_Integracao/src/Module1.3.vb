@@ -103,6 +103,7 @@ Partial Module Module1
                         ' and the command is run again. SqlCommand will not change its connection
                         ' while a reader is open.
                         Reader.Close()
+                        cm.Connection.Close()
                         ' Entrega columns are aliased to the IFood names, so the same field
                         ' mapping below works for either table.
                         cm.CommandText = "Select IdEntrega,Numero as NumEntrega,DataC as DataLeitura,Delivery as App,NomCliente as NomeCliente,NumeroPedidoDelivery as IdDelivery From Entrega Where LTRIM(RTRIM(NumeroPedidoDelivery))=@IdDelivery And Delivery=@App"
