@@ -540,6 +540,8 @@ Partial Module Module1
                         cm.CommandText = "Select * from Ticket Where Len(LTrim(RTrim(CodFinalizadoraAiqFome)))>0 And (Upper(Ltrim(Rtrim(CodFinalizadoraAiqFome))) LIKE '%' + @Cod + '%'" & " or Upper(LTrim(RTrim(CodFinalizadoraAiqFome))) Like '%' + @CouponHash + '%')"
                     ElseIf Cod.Trim.Length > 0 And coupon_hash_Aiq_Fome.Trim.Length = 0 Then
                         cm.CommandText = "Select * from Ticket Where Upper(Ltrim(Rtrim(CodFinalizadoraAiqFome))) LIKE '%' + @Cod + '%'"
+                    Else
+                        cm.CommandText = "Select * from Ticket Where Len(LTrim(RTrim(CodFinalizadoraAiqFome)))>0 And Upper(LTrim(RTrim(CodFinalizadoraAiqFome))) Like '%' + @CouponHash + '%'"
                     End If
                     Using dr As SqlClient.SqlDataReader = cm.ExecuteReader
                         If dr.HasRows Then
