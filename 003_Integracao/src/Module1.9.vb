@@ -105,8 +105,8 @@ Partial Module Module1
         End Try
     End Function
     ''' <summary>
-    ''' Returns the CPU from the first Config row, or "" when the table is empty. The Catch is
-    ''' empty, so on any error the function returns Nothing instead of a string.
+    ''' Returns the CPU from the first Config row, or "" when the table is empty. Any error is
+    ''' passed on to the caller.
     ''' </summary>
     Public Function CarregaCPU()
         Dim CmdSql As New SqlCommand
@@ -125,7 +125,7 @@ Partial Module Module1
             End Using
             Return cpu
         Catch ex As Exception
-
+            Throw
         Finally
             CmdSql.Connection.Close()
         End Try
@@ -173,7 +173,7 @@ Partial Module Module1
                     For Each XInfo As ManagementBaseObject In .GetInstances
                         If XInfo.Item("IPenabled") = True Then
                             Dim XEndereco As New EnderecoIP
-                            XEndereco.IP = XInfo.Item("IP")
+                            XEndereco.IP = CType(XInfo.Item("IPAddress"), String())(0)
                             XEndereco.NomeMaquina = XInfo.Item("Description")
                             XEndereco.MacAddress = XInfo.Item("MacAddress")
                             XListaEnderecoIP.Add(XEndereco)

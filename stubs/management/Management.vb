@@ -1,6 +1,6 @@
 ' Stand-in for System.Management (Windows Management Instrumentation), which Mono leaves
 ' unimplemented. It answers the one class the program asks for, Win32_NetworkAdapterConfiguration,
-' with this machine's own network interfaces: MacAddress, IPEnabled, Description and IP.
+' with this machine's own network interfaces: MacAddress, IPEnabled, Description and IPAddress.
 Imports System.Collections.Generic
 Imports System.Linq
 Imports System.Net.NetworkInformation
@@ -29,7 +29,7 @@ Namespace System.Management
                 Instancia.Propriedades("MacAddress") = String.Join(":", Mac.Select(Function(B) B.ToString("X2")))
                 Instancia.Propriedades("IPEnabled") = Interface_.OperationalStatus = OperationalStatus.Up And IPv4 IsNot Nothing
                 Instancia.Propriedades("Description") = Interface_.Description
-                Instancia.Propriedades("IP") = If(IPv4 Is Nothing, Nothing, IPv4.ToString)
+                Instancia.Propriedades("IPAddress") = If(IPv4 Is Nothing, Nothing, New String() {IPv4.ToString})
                 Instancias.Add(Instancia)
             Next
             Return Instancias
