@@ -278,7 +278,7 @@ Partial Module Module1
 
         Finally
             ' A State of 0 is ConnectionState.Closed, so only an opened connection is closed.
-            If ComandoSQLServer.Connection.State <> 0 Then
+            If ComandoSQLServer.Connection IsNot Nothing AndAlso ComandoSQLServer.Connection.State <> 0 Then
                 ComandoSQLServer.Connection.Close()
             End If
         End Try
