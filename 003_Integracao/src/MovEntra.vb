@@ -245,12 +245,12 @@ Public Class MovEntra
                               "@id_entrega,@FIDELIZADO,@Aplicacao)"
             cmd.Parameters.Clear()
             With cmd.Parameters
-                .Add("@IDMOVENTRA", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = XMoventra.IdMoventra
+                .Add("@IDMOVENTRA", MySql.Data.MySqlClient.MySqlDbType.Int64).Value = XMoventra.IdMoventra
                 .Add("@EMPRESA", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = XMoventra.EMPRESA
-                .Add("@CLIENTE", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = XMoventra.CLIENTE
+                .Add("@CLIENTE", MySql.Data.MySqlClient.MySqlDbType.Int64).Value = XMoventra.CLIENTE
                 .Add("@DATAC", MySql.Data.MySqlClient.MySqlDbType.DateTime).Value = XMoventra.DATAC
-                .Add("@NUMERO", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = XMoventra.NUMERO
-                .Add("@PRODUTO", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = XMoventra.PRODUTO
+                .Add("@NUMERO", MySql.Data.MySqlClient.MySqlDbType.Int64).Value = XMoventra.NUMERO
+                .Add("@PRODUTO", MySql.Data.MySqlClient.MySqlDbType.Int64).Value = XMoventra.PRODUTO
                 .Add("@VALOR", MySql.Data.MySqlClient.MySqlDbType.Decimal).Value = XMoventra.VALOR
                 .Add("@QUANT", MySql.Data.MySqlClient.MySqlDbType.Decimal).Value = XMoventra.QUANT
                 .Add("@TIPO", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = XMoventra.TIPO
@@ -283,7 +283,7 @@ Public Class MovEntra
                 .Add("@IMPRESSI", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = XMoventra.IMPRESSI
                 .Add("@FUNCIONAR", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = mCint(XMoventra.FUNCIONAR)
                 .Add("@DESCRITIVO", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = Mid(XMoventra.DESCRITIVO, 1, 20)
-                .Add("@id_entrega", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = XMoventra.id_entrega
+                .Add("@id_entrega", MySql.Data.MySqlClient.MySqlDbType.Int64).Value = XMoventra.id_entrega
                 .Add("@FIDELIZADO", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = XMoventra.FIDELIZADO
                 .Add("@Aplicacao", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = XMoventra.Aplicacao
                 .Add("@CodLoja", MySql.Data.MySqlClient.MySqlDbType.Int16).Value = VCodLoja
