@@ -410,11 +410,11 @@ Public Class Funcoes
                                                         ' line later, where RetornaMoventraNeemo may resolve
                                                         ' it as a registered observation.
                                                         If mCdec(compl.price_un) = 0 And mCstr(compl.ref).Length > 0 And ProdTaltaTixCompl.CODIGO = 0 Then
-                                                            compl.ref = RetornaSomenteNumero(compl.ref)
-
                                                             If compl.ref.IndexOf("G") > 0 Then
                                                                 compl.Gratis = True
                                                             End If
+
+                                                            compl.ref = RetornaSomenteNumero(compl.ref)
                                                             compl.IndiceAgru = Chr(ContGruposSub)
                                                             compl.IdVinculo = ContVinculo
                                                             compl.price_un = "0"
@@ -671,7 +671,7 @@ Public Class Funcoes
                                                                     XItemC.total = 0
                                                                 Else
                                                                     If precospom > 0 Then
-                                                                        ' If the lines collected so far already reach
+                                                                        ' If this unit's lines collected so far already reach
                                                                         ' precospom, within a 0.05 tolerance for rounding,
                                                                         ' the complement keeps its own prices. Otherwise
                                                                         ' precospom is spread evenly over the item's
@@ -679,7 +679,7 @@ Public Class Funcoes
                                                                         ' and price = total ÷ quantity. Example: precospom
                                                                         ' 30.00, three referenced complements and quantity 2
                                                                         ' give a total of 10.00 and a price of 5.00.
-                                                                        If listaItem.Sum(Function(e) Math.Round(CDbl(e.total), 2)) + 0.05 >= precospom Then
+                                                                        If listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + 0.05 >= precospom Then
                                                                             XItemC.price = mCdec(compl.price_un.Replace(".", ","))
                                                                             XItemC.total = mCdec(compl.total.Replace(".", ","))
                                                                         Else
@@ -707,11 +707,11 @@ Public Class Funcoes
                                                                     ' price recomputed. Example: lines summing 25.00,
                                                                     ' this total 10.00 and precospom 30.00 give an
                                                                     ' excess of 5.00, so the total becomes 5.00.
-                                                                    If listaItem.Sum(Function(e) Math.Round(CDbl(e.total), 2)) + 0.05 < precospom Then
+                                                                    If listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + 0.05 < precospom Then
 
-                                                                        If listaItem.Sum(Function(e) Math.Round(CDbl(e.total), 2)) + CDbl(XItemC.total) > precospom Then
+                                                                        If listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + CDbl(XItemC.total) > precospom Then
 
-                                                                            Dim valresto As Double = listaItem.Sum(Function(e) Math.Round(CDbl(e.total), 2)) + mCdec(XItemC.total) - precospom
+                                                                            Dim valresto As Double = listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + mCdec(XItemC.total) - precospom
 
                                                                             XItemC.total = CDbl(XItemC.total) - valresto
 
@@ -741,8 +741,8 @@ Public Class Funcoes
 
                                         ' Notesitem, the item notes plus the titles of
                                         ' unreferenced complements, is appended to the notes of
-                                        ' every line in listaItem at this point.
-                                        For Each xitem1 In listaItem
+                                        ' every line of this unit in listaItem at this point.
+                                        For Each xitem1 In listaItem.Where(Function(e) e.IdVinculo = ContVinculo)
                                             xitem1.notes += "\" + Notesitem
                                         Next
 
@@ -968,7 +968,7 @@ Public Class Funcoes
                         ' Flavours are processed in descending order of the price field. The first
                         ' one processed gets the 0.334 share of a three-flavour pizza and sets the
                         ' reference price for Maior products.
-                        Dim ListaOrdenadaPrecoSabor As List(Of PizzaSabor) = pizzaOrder.PizzaSabor.OrderByDescending(Function(x) x.price).ToList
+                        Dim ListaOrdenadaPrecoSabor As List(Of PizzaSabor) = pizzaOrder.PizzaSabor.OrderByDescending(Function(x) mCdec(mCstr(x.price).Replace(",", "").Replace(".", ","))).ToList
 
                         Dim ContSabores As Integer = 1
 
@@ -1212,7 +1212,7 @@ Public Class Funcoes
                                             xMoventra.NUMERO = Contador
                                             xMoventra.VALOR = FormatNumber(mCdec(itemCombo.price.Replace(",", "").Replace(".", ",")), 2)
                                             xMoventra.VALORREAL = FormatNumber(mCdec(itemCombo.price.Replace(",", "").Replace(".", ",")), 2)
-                                            xMoventra.PRODUTO = mCstr(itemCombo.ref)
+                                            xMoventra.PRODUTO = ProdTaltaTix1.CODIGO
                                             ' Each combo item takes the combo's quantity, kept to
                                             ' three decimals.
                                             xMoventra.QUANT = FormatNumber(mCdec(comboOrder.quantity.Replace(",", "").Replace(".", ",")), 3)
@@ -1339,6 +1339,7 @@ Public Class Funcoes
                                 Dim ProdTaltaTixPromo As New ProdutoTaltatix
 
                                 Dim precosubin As Decimal = CDec(item.Products.Count(Function(u) TemNumeroESomenteNumero(mCstr(u.ref)) AndAlso mCint(RetornaSomenteNumero(mCstr(u.ref)), 0) > 0 AndAlso ProdTaltaTixPromo.RetornaProduto(RetornaSomenteNumero(mCstr(u.ref)), 1, "", 0, "", ProdTaltaTixPromo, False, False).CODIGO > 0 AndAlso ProdTaltaTixPromo.Vinculo.Trim.ToUpper = "PIZZAS"))
+                                ProdTaltaTixPromo = New ProdutoTaltatix
 
                                 If TemNumeroESomenteNumero(mCstr(itemProdPromo.ref)) Then
                                     If mCint(RetornaSomenteNumero(mCstr(itemProdPromo.ref)), 0) > 0 Then
@@ -1368,7 +1369,6 @@ Public Class Funcoes
                                         xMoventraPROMOCAO.QUANT = 1
                                     End If
 
-                                    xMoventraPROMOCAO.QUANT = CDbl(mCdec(RetornaValorFormatado(itemProdPromo.quantity, False)))
                                     xMoventraPROMOCAO.Aplicacao = "I"
                                     xMoventraPROMOCAO.CLIENTE = XEntrega.CLIENTE
                                     xMoventraPROMOCAO.DATAC = XEntrega.DATAC
@@ -1967,10 +1967,10 @@ Public Class Funcoes
                             If complCat.Complements IsNot Nothing Then
                                 Dim TContguposcomp As Decimal = 1
                                 Dim ContguposcompOLD As String = ""
+                                Dim XOBS As String = ""
                                 For Each compl In complCat.Complements
                                     If compl.ref.Length > 0 Then
                                         ProdTaltaTix = New ProdutoTaltatix
-                                        Dim XOBS As String = ""
                                         XRefProd = compl.ref
                                         ProdTaltaTix = ProdTaltaTix.RetornaProduto(XRefProd, 1, "", 0, "", Nothing, False, False)
                                         If ProdTaltaTix.CODIGO > 0 Then
@@ -2072,10 +2072,10 @@ Public Class Funcoes
                         For Each complCat In XItem.ComplementCategories
                             If complCat.Complements IsNot Nothing Then
                                 Dim TContguposcomp As Decimal = CDec(complCat.Complements.Count)
+                                Dim XOBS As String = ""
                                 For Each compl In complCat.Complements
                                     If compl.ref.Length > 0 Then
                                         Dim ProdTaltaTix As New ProdutoTaltatix
-                                        Dim XOBS As String = ""
                                         XRefProd = compl.ref
                                         ProdTaltaTix = ProdTaltaTix.RetornaProduto(XRefProd, 1, "", 0, "", Nothing, False, False)
                                         If ProdTaltaTix.CODIGO > 0 Then
