@@ -205,7 +205,7 @@ Public Class ObsLancada
         Catch exSql As Exception
             Throw New Exception(exSql.Message)
         Finally
-            If cmdSql.Connection.State Then cmdSql.Connection.Close()
+            If cmdSql.Connection IsNot Nothing AndAlso cmdSql.Connection.State Then cmdSql.Connection.Close()
         End Try
 
     End Function
