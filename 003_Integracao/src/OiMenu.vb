@@ -72,7 +72,7 @@ Public Class Funcoes
                             cmdItem.Parameters.Clear
                             ' The table number is the first four characters of Cartao, sent as an
                             ' Int. If that prefix is not numeric the query fails and the whole
-                            ' call returns Nothing.
+                            ' call fails with it.
                             cmdItem.Parameters.Add("@Mesa", SqlDbType.Int).Value=mid(mesa.Cartao,1,4)
                             Using drItem As SqlDataReader = cmdItem.ExecuteReader
                                 If drItem.HasRows Then
@@ -120,17 +120,16 @@ Public Class Funcoes
                 End If
             End Using
 
-            ' With no matching rows the result is an empty list. Nothing is returned only when an
-            ' exception occurred.
+            ' With no matching rows the result is an empty list.
             Return ListaMesa
         Catch ex As Exception
-
+            Throw
         Finally
             ' State converts to True for any state other than Closed, so only connections that are
             ' not closed get closed here.
-            If cmd IsNot Nothing Then If cmd.Connection.State Then cmd.Connection.Close
-            If cmdW IsNot Nothing Then If cmdW.Connection.State Then cmdW.Connection.Close
-            If cmdItem IsNot Nothing Then If cmdItem.Connection.State Then cmdItem.Connection.Close
+            If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then If cmd.Connection.State Then cmd.Connection.Close
+            If cmdW IsNot Nothing AndAlso cmdW.Connection IsNot Nothing Then If cmdW.Connection.State Then cmdW.Connection.Close
+            If cmdItem IsNot Nothing AndAlso cmdItem.Connection IsNot Nothing Then If cmdItem.Connection.State Then cmdItem.Connection.Close
         End Try
         Return Nothing
     End Function
@@ -171,7 +170,7 @@ Public Class Funcoes
             End Using
             Return ListaTData
         Catch ex As Exception
-
+            Throw
         Finally
             cmd.Connection.Close
         End Try
