@@ -73,7 +73,7 @@ Public Class Funcoes
             XEntrega.SitCancela = ""
             ' SUBTOTAL counts only top-level items, quantity × price; answer prices are not added.
             ' Example: 2 × 30.00 + 1 × 8.50 = 68.50.
-            XEntrega.SUBTOTAL = mCdec(Pedido.pedidos_itens.Sum(Function(e) mCdec(RetornaValorFormatado(e.ite_quantidade, False)) * mCdec(RetornaValorFormatado(e.ite_preco, False))))
+            XEntrega.SUBTOTAL = mCdec(If(Pedido.pedidos_itens Is Nothing, 0, Pedido.pedidos_itens.Sum(Function(e) mCdec(RetornaValorFormatado(e.ite_quantidade, False)) * mCdec(RetornaValorFormatado(e.ite_preco, False)))))
             XEntrega.TARIFA = mCdec(RetornaValorFormatado(Pedido.ped_custoentrega, False))
             XEntrega.TIPO = "0"
             XEntrega.DESCONTO = mCdec(RetornaValorFormatado(Pedido.ped_desconto, False))
@@ -189,6 +189,7 @@ Public Class Funcoes
                         ' ivbmm is the fraction divisor (2 to 5) taken from the first answer that
                         ' has one; it stays 0 when no answer gives one. The check after the inner
                         ' loop also stops the outer loop once a divisor is found.
+                        If Not p.perguntas Is Nothing Then
                         For Each pp In p.perguntas
                             If Not pp.respostas Is Nothing Then
 
@@ -210,6 +211,7 @@ Public Class Funcoes
                             End If
                             If ivbmm > 0 Then Exit For
                         Next
+                        End If
 
                         vitem.IndiceAgru = Chr(j)
                         vitem.CodigoPDV = RetornaSomenteNumero(mCstr(p.ite_sku))
@@ -325,12 +327,12 @@ Public Class Funcoes
                                                 subSubItem.IdVinculo = IdAgrupador
                                                 subSubItem.Nome = mCstr(jh.res_titulo)
                                                 subSubItem.Descricao = mCstr(jh.res_titulo)
-                                                ' The item's own flag is copied here and replaces
-                                                ' whatever the per-question checks above set, so in
-                                                ' this branch a sub-item is charged at the highest
-                                                ' price only when the item's price mode is "MAI";
-                                                ' per_mediaponderada has no lasting effect.
-                                                subSubItem.CobrarPrecoDaMaior = vitem.CobrarPrecoDaMaior
+                                                ' The item's own flag is added here to whatever the
+                                                ' per-question checks above set, so in this branch a
+                                                ' sub-item is charged at the highest price when the
+                                                ' item's price mode is "MAI" or its question has no
+                                                ' weighted average.
+                                                subSubItem.CobrarPrecoDaMaior = subSubItem.CobrarPrecoDaMaior Or vitem.CobrarPrecoDaMaior
                                                 xsublist.Add(subSubItem)
                                             Else
                                                 ' An answer whose SKU is not numeric or has no
@@ -370,6 +372,7 @@ Public Class Funcoes
                         j += 1
                         'Se não tiver perguntas ou se for cada resposta vira item
                         Dim ivbmm As Integer = 0
+                        If Not p.perguntas Is Nothing Then
                         For Each pp In p.perguntas
                             If Not pp.respostas Is Nothing Then
                                 For Each jh In pp.respostas
@@ -390,6 +393,7 @@ Public Class Funcoes
                             End If
                             If ivbmm > 0 Then Exit For
                         Next
+                        End If
 
                         vitem.IndiceAgru = Chr(j)
                         vitem.CodigoPDV = RetornaSomenteNumero(mCstr(p.ite_sku))
@@ -480,6 +484,7 @@ Public Class Funcoes
                         j += 1
                         'Se não tiver perguntas ou se for cada resposta vira item
                         Dim ivbmm As Integer = 0
+                        If Not p.perguntas Is Nothing Then
                         For Each pp In p.perguntas
                             If Not pp.respostas Is Nothing Then
                                 For Each jh In pp.respostas
@@ -500,6 +505,7 @@ Public Class Funcoes
                             End If
                             If ivbmm > 0 Then Exit For
                         Next
+                        End If
 
                         vitem.IndiceAgru = Chr(j)
                         vitem.CodigoPDV = ""
@@ -610,6 +616,7 @@ Public Class Funcoes
                     End If
                     ' Each unit becomes its own entry, and the product lookups are repeated for
                     ' every unit.
+                    If vitem.ListaSubItens Is Nothing Then vitem.ListaSubItens = New List(Of SubItemPadrao)
                     xListaAgrupa.Add(vitem)
                 Next
             Next
@@ -674,7 +681,7 @@ Public Class Funcoes
             ' its changes reach TMoventra.
             TMoventra = item.GeraRegistrosMoventra(xListaAgrupa, XEntrega.CLIENTE, True)
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 
