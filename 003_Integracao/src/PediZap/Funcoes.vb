@@ -111,7 +111,7 @@ Namespace PediZap
                 ' The payment method and card brand are joined and trimmed to find the payment
                 ' code. FORMACARTAO and aberto are read after this call, so they are expected to
                 ' be set by it.
-                FORMA = PegaCodigoFinalizadora((mCstr(XPedido.pagto_metododesc) & " " & mCstr(XPedido.pagto_bandeira)).Trim, FORMACARTAO, "PediZap", CDbl(XPedido.total.Replace(",", "".Replace(".", ","))), 0, aberto, "", "")
+                FORMA = PegaCodigoFinalizadora((mCstr(XPedido.pagto_metododesc) & " " & mCstr(XPedido.pagto_bandeira)).Trim, FORMACARTAO, "PediZap", CDbl(XPedido.total.Replace(",", "").Replace(".", ",")), 0, aberto, "", "")
                 ' An order the platform marks as paid ("Y") is always recorded as paid. Otherwise
                 ' the aberto flag from the payment lookup decides.
                 If XPedido.pago = "Y" Then
@@ -330,7 +330,7 @@ Namespace PediZap
                         ElseIf QuantidadeSabores = 5 Then
                             PORCENTPIZZAS = 0.2
                         ElseIf QuantidadeSabores = 6 Then
-                            PORCENTPIZZAS = 0.75
+                            PORCENTPIZZAS = 0.167
                         End If
 
                         Dim PROD As ProdutoTaltatix = New ProdutoTaltatix
@@ -601,9 +601,8 @@ Namespace PediZap
                                             ITEMOV.HORA = Mid(Now.TimeOfDay.ToString, 1, 5)
 
                                             ITEMOV.NomeVended = NomeOperador
-                                            ' The item's note is appended after a backslash only
-                                            ' when it is not blank.
-                                            ITEMOV.OBS = obs + IIf(mCstr(itm.obs).Trim.Length > 0, "\" & mCstr(itm.obs), "")
+                                            ' The item's note is already at the start of obs.
+                                            ITEMOV.OBS = obs
 
                                             If XEntrega.OBSCLI.IndexOf("Vem Buscar") >= 0 Or XEntrega.RETIRARBALCAO = "S" Then
                                                 ITEMOV.OBS += "Vem Buscar\"
@@ -627,7 +626,6 @@ Namespace PediZap
                                             ITEMOV.IMPRESSI = "X"
                                             ITEMOV.impresseWinVideo = "X"
                                             ITEMOV.impressoWinVideo = "X"
-                                            ITEMOV.MAIOR = PDT.Maior
                                             ITEMOV.MAQUINO = VMaquina
 
                                             ITEMOV.NOMEPROD = mCstr(PDT.NOME)
@@ -721,11 +719,11 @@ Namespace PediZap
                                             ITEMOV.HORA = Mid(Now.TimeOfDay.ToString, 1, 5)
 
                                             ITEMOV.NomeVended = NomeOperador
-                                            ITEMOV.OBS = obs + IIf(mCstr(itm.obs).Trim.Length > 0, "/" & mCstr(itm.obs), "")
+                                            ITEMOV.OBS = obs
 
                                             ' On pickup orders this replaces the OBS built above,
-                                            ' so itm.obs is not kept. The notes from extras still
-                                            ' end with Vem Buscar.
+                                            ' which still holds itm.obs and the notes from extras,
+                                            ' and ends with Vem Buscar.
                                             If XEntrega.OBSCLI.IndexOf("Vem Buscar") >= 0 Or XEntrega.RETIRARBALCAO = "S" Then
                                                 If obs.Length > 0 Then
                                                     ITEMOV.OBS = obs & "\Vem Buscar\"
@@ -752,7 +750,6 @@ Namespace PediZap
                                             ITEMOV.IMPRESSI = "X"
                                             ITEMOV.impresseWinVideo = "X"
                                             ITEMOV.impressoWinVideo = "X"
-                                            ITEMOV.MAIOR = PDT.Maior
                                             ITEMOV.MAQUINO = VMaquina
 
                                             ITEMOV.NOMEPROD = mCstr(PDT.NOME)
