@@ -143,12 +143,12 @@ Public Class ProdutoTaltatix
                                 ' insert, so a failure in the next steps carries this context.
                                 VErroDesc = "Form: " & FormChamou & "  -  Erro1: " & RetornaSomenteNumero(Codigo) & "  -  Erro2: Passo-7"
                                 dtsql.Close()
-                                ' Codigo is sent exactly as the caller passed it, not reduced to
-                                ' digits as in the lookup. The trailing Select @@Identity returns
+                                ' Codigo is sent reduced to its digits, as in the lookup. The
+                                ' trailing Select @@Identity returns
                                 ' the new IdProduto that is used to read the row back.
                                 CMD.CommandText = "INSERT INTO PRODUTO(CODIGO,NOME,TIPO,FISCAL,PVENDA,FINALIDADE,CODLOJA,Cozinha,Cozinhe,Cozinhi,Impresso,Impresse,Impressi,UsoImp1,UsoImp2,UsoImp3,VENDAPORFRACAO) Values (@Codigo,@Nome,@Tipo,@Fiscal,@PVenda,@FINALIDADE,@CODLOJA,@Cozinha,@Cozinhe,@Cozinhi,@Impresso,@Impresse,@Impressi,@UsoImp1,@UsoImp2,@UsoImp3,@VENDAPORFRACAO); Select @@Identity"
                                 CMD.Parameters.Clear()
-                                CMD.Parameters.Add("@Codigo", SqlDbType.BigInt).Value = Codigo
+                                CMD.Parameters.Add("@Codigo", SqlDbType.BigInt).Value = RetornaSomenteNumero(Codigo)
                                 ' Only the first 50 characters of the name are kept. A name of 50
                                 ' or fewer characters is stored unchanged.
                                 CMD.Parameters.Add("@Nome", SqlDbType.VarChar).Value = Mid(NomeProduto, 1, 50)
@@ -176,6 +176,7 @@ Public Class ProdutoTaltatix
                                 Dim ID As Long = CLng(CMD.ExecuteScalar())
                                 If ID > 0 Then
                                     CMD.CommandText = "Select * from Produto Where IdProduto = " & ID
+                                    CMD.Connection.Close()
                                     CMD.Connection = New SqlConnection(cnmySQL)
                                     CMD.Connection.Open()
                                     Using dtsql1 As SqlDataReader = CMD.ExecuteReader
@@ -341,6 +342,7 @@ Public Class ProdutoTaltatix
             Dim ID As Long = CLng(CMD.ExecuteScalar())
             If ID > 0 Then
                 CMD.CommandText = "Select Codigo from Produto Where IdProduto = " & ID
+                CMD.Connection.Close()
                 CMD.Connection = New SqlConnection(cnmySQL)
                 CMD.Connection.Open()
                 Using dtsql1 As SqlDataReader = CMD.ExecuteReader
