@@ -85,7 +85,7 @@ Public Class Funcoes
             XEntrega.OBS = ""
             XEntrega.PorcentTaxa = 0
 
-            XEntrega.RETIRARBALCAO = "N"
+            XEntrega.RETIRARBALCAO = IIf(mCstr(XOrder.order_detail.delivery_method).ToUpper = "DELIVERY", "N", "S")
             XEntrega.SitCancela = ""
 
             XEntrega.SUBTOTAL = mCdec(RetornaValorFormatado(XOrder.order_detail.totals.total_products_without_discount, False))
@@ -182,6 +182,7 @@ Public Class Funcoes
 
                 For Each Item As items In XOrder.order_detail.items
                     Dim XCapeante As Integer = 0
+                    If Item.subitems IsNot Nothing Then
 
                     For Each subitem As subitems In Item.subitems
                         Dim XProd As New ProdutoTaltatix
@@ -200,6 +201,7 @@ Public Class Funcoes
                         End If
 
                     Next
+                    End If
 
                     ' With two to five flavours, each flavour name gets "1/N " in front so the
                     ' later passes can read its share from the name. Above five, Vinculo is set
@@ -276,7 +278,7 @@ Public Class Funcoes
                             ' The fraction is read from the digits and slashes in the first five
                             ' characters of the name, so "1/2 " prefixes added above are picked up
                             ' here.
-                            If RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5)).IndexOfAny({"1/2", "1/3", "1/4", "1/5", "3/4"}) >= 0 Then
+                            If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5))) >= 0 Then
 
                                 If RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5)) = "1/2" Then
                                     v1.QUANT = 0.5
@@ -385,27 +387,27 @@ Public Class Funcoes
                                         v1xproto.VALORREAL = 0
 
                                         v1xproto.PRODUTO = xproto.CODIGO
-                                        If RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)).IndexOfAny({"1/2", "1/3", "1/4", "1/5", "3/4"}) >= 0 Then
+                                        If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5))) >= 0 Then
 
                                             If RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)) = "1/2" Then
-                                                v1.QUANT = 0.5
+                                                v1xproto.QUANT = 0.5
                                             ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)) = "1/3" Then
                                                 If VContMoventra = 0 Then
-                                                    v1.QUANT = 0.334
+                                                    v1xproto.QUANT = 0.334
                                                 Else
-                                                    v1.QUANT = 0.333
+                                                    v1xproto.QUANT = 0.333
                                                 End If
-                                            ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5)) = "1/4" Then
-                                                v1.QUANT = 0.25
-                                            ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5)) = "1/5" Then
-                                                v1.QUANT = 0.2
-                                            ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5)) = "3/4" Then
-                                                v1.QUANT = 0.75
+                                            ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)) = "1/4" Then
+                                                v1xproto.QUANT = 0.25
+                                            ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)) = "1/5" Then
+                                                v1xproto.QUANT = 0.2
+                                            ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)) = "3/4" Then
+                                                v1xproto.QUANT = 0.75
                                             End If
 
                                             VContMoventra += 1
                                         Else
-                                            v1.QUANT = 1
+                                            v1xproto.QUANT = 1
                                         End If
 
                                         v1xproto.Aplicacao = "I"
@@ -448,7 +450,7 @@ Public Class Funcoes
                                         v1xproto.WINVIDEO = ""
                                         v1xproto.DESCRITIVO = subitem.name
                                         v1xproto.INDICEAGRU = Chr(dElemento)
-                                        vtotMoventra += v1.QUANT
+                                        vtotMoventra += v1xproto.QUANT
                                         TMoventra.Add(v1xproto)
                                         ' The threshold is 0.96 rather than 1 so fraction sums
                                         ' close the group even if they fall a little short of 1.
@@ -484,8 +486,8 @@ Public Class Funcoes
                             Dim obsanterior As String = itemafi.comments
                             If itemafi.subitems IsNot Nothing AndAlso itemafi.subitems.Count > 0 Then
                                 VContMoventra = 0
+                                Dim TObjLancadonoProduto As New List(Of ObsLancada)
                                 For Each subitem As subitems In itemafi.subitems
-                                    Dim TObjLancadonoProduto As New List(Of ObsLancada)
                                     Dim EntrouProdutosSemplu As Boolean = False
                                     Dim xproto As New ProdutoTaltatix
                                     Dim objlancadoforitem = New ObsLancada
@@ -589,7 +591,7 @@ Public Class Funcoes
                                             v1xproto.VALOBS = 0
                                             v1xproto.InserirListaObsLancada = True
                                             If TObjLancadonoProduto.Count > 0 Then
-                                                v1xproto.ListaObsLancada = TObjLancadonoProduto
+                                                v1xproto.ListaObsLancada = New List(Of ObsLancada)(TObjLancadonoProduto)
                                                 v1xproto.InserirListaObsLancada = False
                                                 TObjLancadonoProduto.Clear()
                                             End If
