@@ -116,7 +116,8 @@ Public Class Funcoes
 
             ' The grouping index starts at Chr(65), "A". It moves to the next letter each time the
             ' quantities added under one letter reach 0.96. That lets three thirds (0.334 + 0.333
-            ' + 0.333) or two halves close a group.
+            ' + 0.333) or two halves close a group. The pizza-flavour path closes its group once
+            ' per product.
             Vind = 65
             k = 0
             VquantInd = 0
@@ -197,7 +198,7 @@ Public Class Funcoes
                 End If
 
                 ' If both the main code and codigo_2 are pizzas in the catalogue, the order is
-                ' treated as half-and-half. The quantity becomes 0.5, and each half gets its own
+                ' treated as half-and-half. The quantity is halved, and each half gets its own
                 ' line further down.
                 If xProd.CODIGO > 0 AndAlso xProd.Vinculo.ToUpper = "PIZZAS" Then
 
@@ -206,7 +207,7 @@ Public Class Funcoes
                         ProdMeioMeio2 = ProdMeioMeio2.RetornaProduto(RetornaSomenteNumero(vPro.codigo_2), 1, "", 0, "", Nothing, False, False)
                     End If
                     If ProdMeioMeio2.CODIGO > 0 AndAlso ProdMeioMeio2.Vinculo.ToUpper = "PIZZAS" Then
-                        vPro.quantidade = "0,5"
+                        vPro.quantidade = mCdec(RetornaValorFormatado(vPro.quantidade, False)) / 2
                     End If
                 End If
 
@@ -257,7 +258,7 @@ Public Class Funcoes
                 ElseIf contaPizzas = 5 Then
                     vQuantPizza = 0.2
                 ElseIf contaPizzas = 6 Then
-                    vQuantPizza = 0.75
+                    vQuantPizza = 0.167
                 End If
                 Dim xProd2 As New ProdutoTaltatix
                 If RetornaSomenteNumero(mCstr(vPro.codigo)).Length > 0 Then
@@ -473,6 +474,7 @@ Public Class Funcoes
                     End If
                 ElseIf contaPizzas > 0 Then
                     vMonta = ""
+                    Dim vInicio As Integer = TMoventra.Count
                     If vPro.adicionais IsNot Nothing Then
                         For Each adic In vPro.adicionais
                             Dim ProAdic As New ProdutoTaltatix
@@ -481,6 +483,8 @@ Public Class Funcoes
                                 ProAdic = ProAdic.RetornaProduto(RetornaSomenteNumero(adic.codigo), 1, "", 0, "", Nothing, False, False)
                             End If
                             If ProAdic.CODIGO > 0 Then
+                                vItem = vItem + 1
+                                vLista.Add(vItem)
                                 Dim xMo1 As New MovEntra
                                 xMo1.idvinculo = adic.IdVinculo
                                 xMo1.NUMERO = vItem
@@ -543,8 +547,12 @@ Public Class Funcoes
                                         Else
                                             xMo1.QUANT = 1
                                         End If
-                                        xMo1.VALOR = mCdec(RetornaValorFormatado(vPro.valor, False))
-                                        xMo1.VALORREAL = mCdec(RetornaValorFormatado(vPro.valor, False))
+                                        If xMo1.QUANT = 1 Then
+                                            xMo1.VALOR = mCdec(RetornaValorFormatado(adic.valor, False))
+                                        Else
+                                            xMo1.VALOR = mCdec(RetornaValorFormatado(vPro.valor, False))
+                                        End If
+                                        xMo1.VALORREAL = xMo1.VALOR
                                     End If
                                 Else
                                     ' When the share is 0, an add-on line is priced at the
@@ -616,7 +624,9 @@ Public Class Funcoes
                                 xMo1.IMPRESSI = "X"
                                 xMo1.impresseWinVideo = "X"
                                 xMo1.impressoWinVideo = "X"
-                                xMo1.MAIOR = ProAdic.Maior
+                                If xMo1.MAIOR <> "N" Then
+                                    xMo1.MAIOR = ProAdic.Maior
+                                End If
                                 xMo1.MAQUINO = VMaquina
 
                                 If mCstr(ProAdic.NOME).Length > 0 And VCodLoja <> 2767 Then
@@ -631,6 +641,9 @@ Public Class Funcoes
                                 xMo1.DESCRITIVO = mCstr(adic.nome)
                                 xMo1.INDICEAGRU = Chr(Vind)
                                 xMo1.VALOBS = 0
+                                If vMonta.Length > 0 Then
+                                    xMo1.OBS = If(xMo1.OBS.Length > 0, xMo1.OBS + "\", "") + vMonta.TrimEnd("\"c)
+                                End If
                                 TMoventra.Add(xMo1)
 
                                 vMonta = ""
@@ -639,6 +652,13 @@ Public Class Funcoes
                             End If
 
                         Next
+                        If vMonta.Length > 0 AndAlso TMoventra.Count > vInicio Then
+                            Dim xUlt As MovEntra = TMoventra(TMoventra.Count - 1)
+                            xUlt.OBS = If(mCstr(xUlt.OBS).Length > 0, xUlt.OBS + "\", "") + vMonta.TrimEnd("\"c)
+                        End If
+                        If TMoventra.Count > vInicio Then
+                            Vind = Vind + 1
+                        End If
                     End If
 
                 Else
@@ -647,6 +667,7 @@ Public Class Funcoes
                     ' quantity. A fraction-named add-on takes the product's price and its fraction
                     ' as quantity. Any other add-on keeps its own value.
                     Dim vMon1 As String = ""
+                    Dim vInicio As Integer = TMoventra.Count
                     If vPro.adicionais IsNot Nothing Then
                         For Each adic In vPro.adicionais
 
@@ -658,6 +679,8 @@ Public Class Funcoes
 
 
                             If ProAdic.CODIGO > 0 Then
+                                vItem = vItem + 1
+                                vLista.Add(vItem)
                                 Dim xMo1 As New MovEntra
                                 xMo1.idvinculo = adic.IdVinculo
                                 xMo1.NUMERO = vItem
@@ -723,7 +746,9 @@ Public Class Funcoes
                                 xMo1.IMPRESSI = "X"
                                 xMo1.impresseWinVideo = "X"
                                 xMo1.impressoWinVideo = "X"
-                                xMo1.MAIOR = ProAdic.Maior
+                                If xMo1.MAIOR <> "N" Then
+                                    xMo1.MAIOR = ProAdic.Maior
+                                End If
                                 xMo1.MAQUINO = VMaquina
 
                                 If mCstr(ProAdic.NOME).Length > 0 And VCodLoja <> 2767 Then
@@ -738,6 +763,9 @@ Public Class Funcoes
                                 xMo1.DESCRITIVO = mCstr(adic.nome)
                                 xMo1.INDICEAGRU = Chr(Vind)
                                 xMo1.VALOBS = 0
+                                If vMon1.Length > 0 Then
+                                    xMo1.OBS = If(xMo1.OBS.Length > 0, xMo1.OBS + "\", "") + vMon1
+                                End If
                                 TMoventra.Add(xMo1)
                                 vMon1 = ""
                             Else
@@ -751,6 +779,10 @@ Public Class Funcoes
                             End If
 
                         Next
+                        If vMon1.Length > 0 AndAlso TMoventra.Count > vInicio Then
+                            Dim xUlt As MovEntra = TMoventra(TMoventra.Count - 1)
+                            xUlt.OBS = If(mCstr(xUlt.OBS).Length > 0, xUlt.OBS + "\", "") + vMon1
+                        End If
                     End If
                 End If
             Next
