@@ -194,7 +194,7 @@ Public Class Funcoes
                 'outro, cash
                 If Ped.payment IsNot Nothing AndAlso Ped.payment.charges IsNot Nothing AndAlso Ped.payment.charges.cash_amount_due IsNot Nothing AndAlso (mCdec(Ped.payment.charges.cash_amount_due.formatted_amount.Replace("R$", "").Replace(".", ",").Trim)) > 0 Then
                     Fin = PegaCodigoFinalizadora("DINHEIRO", FINNFE, "UberEats", mCdec(RetornaValorFormatado(Ped.payment.charges.cash_amount_due.formatted_amount.Trim, False)), DESCONTO_VI, False, "", "", "", False)
-                    XEntrega.TROCO = mCdec(RetornaValorFormatado(Ped.payment.charges.cash_amount_due.formatted_amount.Trim, False)) - mCdec(RetornaValorFormatado(Ped.payment.charges.cash_amount_due.formatted_amount.Trim, False))
+                    XEntrega.TROCO = mCdec(RetornaValorFormatado(Ped.payment.charges.cash_amount_due.formatted_amount.Trim, False))
 
                 ElseIf Ped.payment IsNot Nothing AndAlso Ped.payment.charges IsNot Nothing AndAlso Ped.payment.charges.total IsNot Nothing Then
                     Fin = PegaCodigoFinalizadora(mCstr(Ped.payment.charges.total.currency_code), FINNFE, "UberEats", mCdec(RetornaValorFormatado(Ped.payment.charges.total.formatted_amount.Trim, False)), DESCONTO_VI, VaPAGO, "", "", "", False)
@@ -384,7 +384,7 @@ Public Class Funcoes
                     ElseIf VaQuantidade = 5 Then
                         PizzaQuantidade = 0.2
                     ElseIf VaQuantidade = 6 Then
-                        PizzaQuantidade = 0.75
+                        PizzaQuantidade = 0.167
                     End If
 
                     Dim tProdItem As New ProdutoTaltatix
@@ -693,7 +693,6 @@ Public Class Funcoes
                                             IT.impresseWinVideo = "X"
                                             IT.impressoWinVideo = "X"
 
-                                            IT.MAIOR = tProdMix.Maior
                                             IT.MAQUINO = VMaquina
                                             IT.NOMEPROD = mCstr(tProdMix.NOME)
                                             IT.TIPO = "0"
