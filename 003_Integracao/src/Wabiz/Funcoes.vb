@@ -191,7 +191,7 @@ Public Class Funcoes
                 IdClienteWabiz = XEntrega.cpf
             ElseIf XEntrega.EMAIL.Length > 0 Then
                 IdClienteWabiz = XEntrega.EMAIL
-            ElseIf XEntrega.FONE.Length > 0 Then
+            ElseIf XEntrega.FONE.Trim.Length > 0 Then
                 IdClienteWabiz = XEntrega.FONE
             ElseIf XEntrega.Nome.Length > 0 Then
                 IdClienteWabiz = Mid(XEntrega.Nome.Trim, 1, 30)
@@ -240,6 +240,7 @@ Public Class Funcoes
             Dim ITENS As Integer = 0
             Dim TObs As New List(Of String)
             Dim TotInsePizza As Double = 0
+            Dim IniGrupo As Integer = 0
             If Ped.items IsNot Nothing Then
                 For Each IT In Ped.items
                     For Each ITMn In IT.products
@@ -343,6 +344,8 @@ Public Class Funcoes
                             ' 0.5.
                             For I As Integer = 1 To ITMn.qty
                                 Dim EhPrin As Boolean = True
+                                Dim IniUnidade As Integer = TMoventra.Count
+                                TObspizza = ""
                                 For Each ITPart In ITMn.parts
                                     If mCstr(ITPart.externalCode).Length > 0 Then
                                         Dim ProdutoTaltatix As New ProdutoTaltatix
@@ -450,7 +453,7 @@ Public Class Funcoes
                                                 ITMov.DESCRITIVO = ProdutoTaltatix.NOME
                                                 ' This group letter is provisional. The grouping
                                                 ' pass after the products loop rewrites INDICEAGRU
-                                                ' on every line.
+                                                ' on every line of this order item.
                                                 ITMov.INDICEAGRU = Chr(CODASC)
 
                                                 Dim TSubItens As New List(Of MovEntra)
@@ -746,7 +749,7 @@ Public Class Funcoes
                                                                         If HaAdd Then
                                                                             ITMov.OBS += "\" + mCstr(ITPart.customization.edge.name)
                                                                         End If
-                                                                        ITMov.OBS += mCstr(OPT.name)
+                                                                        ITMov.OBS += "\" + mCstr(OPT.name)
                                                                         If OPT.price IsNot Nothing Then
                                                                             If mCdec(RetornaValorFormatado(OPT.price, False)) > 0 Then
                                                                                 ' Edge prices are scaled by the fraction. On a
@@ -806,10 +809,10 @@ Public Class Funcoes
                                 Next
 
                                 ' Appends the shared pizza observation to the main lines of the
-                                ' current group only. Extra lines are told apart by the temporary
-                                ' CANCELA value "X". CANCELA is then reset to "" on every line, so
-                                ' "X" never leaves this method.
-                                For I2 As Integer = 0 To TMoventra.Count - 1
+                                ' current unit only. Extra lines are told apart by the temporary
+                                ' CANCELA value "X". CANCELA is then reset to "" on every line of the
+                                ' unit, so "X" never leaves this method.
+                                For I2 As Integer = IniUnidade To TMoventra.Count - 1
                                     If TMoventra(I2).INDICEAGRU = Chr(CODASC) And TMoventra(I2).CANCELA <> "X" Then
                                         TMoventra(I2).OBS += TObspizza
                                     End If
@@ -911,7 +914,7 @@ Public Class Funcoes
                                             ITMov.OBS += "\" + mCstr(ITMn.parts(0).customization.edge.name)
                                             If ITMn.parts(0).customization.edge.options IsNot Nothing Then
                                                 For Each OPT In ITMn.parts(0).customization.edge.options
-                                                    ITMov.OBS += OPT.name
+                                                    ITMov.OBS += "\" + OPT.name
                                                     If OPT.price IsNot Nothing Then
                                                         TotInsePizza += mCdec(RetornaValorFormatado(OPT.price, False))
                                                     End If
@@ -924,24 +927,28 @@ Public Class Funcoes
                             End If
                         End If
                     Next
-                    ' Regroups every line collected so far into pizza groups after each order
+                    ' Regroups the lines added since the previous pass (on the first pass, every
+                    ' line collected so far) into pizza groups after each order
                     ' item. Lines are walked in order and each takes the current letter; their
                     ' QUANT values are summed, and once the sum reaches 0.96 the next line starts
                     ' a new letter. For example, halves 0.5 + 0.5 = 1.0 close group "A". Thirds
                     ' 0.334 + 0.333 + 0.333 = 1.0 close it as well. The 0.96 threshold, not 1,
                     ' lets a whole pizza close its group even if its fractions sum slightly below
-                    ' 1. Extra lines also add their QUANT of 1, so an extra closes the group it
-                    ' falls in.
+                    ' 1. A whole-quantity line inside an open group, such as an extra, adds
+                    ' nothing, so it stays in that group.
                     If TMoventra IsNot Nothing Then
                         Dim SHARE As Double = 0
-                        For Each ITV In TMoventra
+                        For Each ITV In TMoventra.GetRange(IniGrupo, TMoventra.Count - IniGrupo)
                             ITV.INDICEAGRU = Chr(CODASC)
-                            SHARE += ITV.QUANT
+                            If SHARE = 0 Or ITV.QUANT < 1 Then
+                                SHARE += ITV.QUANT
+                            End If
                             If SHARE >= 0.96 Then
                                 CODASC += 1
                                 SHARE = 0
                             End If
                         Next
+                        IniGrupo = TMoventra.Count
                     End If
                     ' idvinculo ties together all lines produced from one order item, including
                     ' every unit and extra. It changes only after the item is finished.
