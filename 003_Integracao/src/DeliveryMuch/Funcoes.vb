@@ -268,7 +268,7 @@ Mid(mCstr(d.name), 1, 3) <> "1/4" AndAlso Mid(mCstr(d.name), 1, 3) <> "1/5" AndA
                         ElseIf QuantSabor = 5 Then
                             Fracao = 0.2
                         ElseIf QuantSabor = 6 Then
-                            Fracao = 0.75
+                            Fracao = 0.167
                         End If
                         Dim ProdutoTaltatix = New ProdutoTaltatix()
                         ' A product unknown to the catalogue and with no linked products is
@@ -639,7 +639,6 @@ Mid(mCstr(d.name), 1, 3) <> "1/4" AndAlso Mid(mCstr(d.name), 1, 3) <> "1/5" AndA
                                                         XMovEntra1.IMPRESSI = "X"
                                                         XMovEntra1.impresseWinVideo = "X"
                                                         XMovEntra1.impressoWinVideo = "X"
-                                                        XMovEntra1.MAIOR = ProdutoTaltatix1.Maior
                                                         XMovEntra1.MAQUINO = VMaquina
                                                         If VCodLoja = 761 Or VCodLoja = 1173 Or VCodLoja = 601 Then
                                                             XMovEntra1.NOMEPROD = mCstr(ProdutoTaltatix1.NOME)
