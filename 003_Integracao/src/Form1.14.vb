@@ -70,7 +70,7 @@ Partial Public Class Form1
                 If VEmailLoginWabiz.Trim.Length > 0 And VSenhaLoginWabiz.Trim.Length > 0 And xlogintoken = 1 Then
                     request.Resource = "token"
                     request.AddHeader("Accept", "application/json")
-                    request.AddHeader("Content-Type", "x-www-form-urlencoded")
+                    request.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                     request.AddParameter("grant_type", "password")
                     request.AddParameter("username", VEmailLoginWabiz)
                     request.AddParameter("password", VSenhaLoginWabiz)
@@ -82,7 +82,7 @@ Partial Public Class Form1
                 ElseIf VEmailLoginWabiz2.Trim.Length > 0 And VSenhaLoginWabiz2.Trim.Length > 0 And xlogintoken = 2 Then
                     request.Resource = "token"
                     request.AddHeader("Accept", "application/json")
-                    request.AddHeader("Content-Type", "x-www-form-urlencoded")
+                    request.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                     request.AddParameter("grant_type", "password")
                     request.AddParameter("username", VEmailLoginWabiz2)
                     request.AddParameter("password", VSenhaLoginWabiz2)
@@ -239,6 +239,7 @@ Partial Public Class Form1
                                                     Else
                                                         resRevisao = CExibe.ShowDialog(Me)
                                                     End If
+                                                    CExibe.Dispose()
 
                                                 End If
                                                 ' Stop must come before the insert or the rejection,
