@@ -204,6 +204,7 @@ Partial Public Class Form1
                                             Else
                                                 R = FrmExibeP.ShowDialog(Me)
                                             End If
+                                            FrmExibeP.Dispose()
 
                                         End If
 
@@ -279,6 +280,9 @@ Partial Public Class Form1
 
 
 
+                                                Else
+                                                    DataGridView1.Rows(DataGridView1.CurrentRow.Index).DefaultCellStyle.BackColor = Color.Red
+                                                    DataGridRequisicao.Rows.Add("CardapioWeb", Now.ToShortDateString & " " & Now.ToShortTimeString, "Confirm - Falha - " & VResponseRestCarPagConfirma.StatusCode & " - " & VResponseRestCarPagConfirma.Content)
                                                 End If
 
                                             Else
@@ -360,7 +364,7 @@ Partial Public Class Form1
             Else
 
                 ' This row is reached only when there is no order text and no CardapioWeb token.
-                DataGridView1.Rows.Add({False, "CardapioWeb", "", "", "Falha", " ", " ", "Falha", "", Now.ToShortDateString & " " & Now.ToShortTimeString, "", "Informações Insuficientes na Configuração CardapioWeb", False, " "})
+                DataGridView1.Rows.Add({False, "CardapioWeb", "", "", "Falha", " ", " ", "Falha", "", Now.ToShortDateString & " " & Now.ToShortTimeString, "", "Informações Insuficientes na Configuração CardapioWeb", " ", False, " "})
 
                 DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                 DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
