@@ -234,6 +234,8 @@ Partial Public Class Form1
                                                             Dim responseNext As IRestResponse = clientNext.Execute(RespostaClientNext)
 
                                                             If responseNext.StatusCode >= 200 And responseNext.StatusCode <= 205 Then
+                                                            Else
+                                                                DataGridRequisicao.Rows.Add("Melrelio", Now.ToShortDateString & " " & Now.ToShortTimeString, "Pedido " & Pedido._id.Trim & ": " & responseNext.StatusCode.ToString & " - " & responseNext.StatusDescription)
                                                             End If
 
                                                         Else
