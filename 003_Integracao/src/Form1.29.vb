@@ -341,7 +341,7 @@ Partial Public Class Form1
         Catch ex As Exception
             ' One exception anywhere stops the loop, so orders after the failing one in this list
             ' wait for the next poll. Only the message is shown, and no order id is recorded.
-            DataGridView1.Rows.Add(False, "FoodCrowd", "Nao Integrada", "", "Falha", " ", " ", "Falha", "", Now.ToShortDateString & " " & Now.ToShortTimeString, "", ex.Message, False, " ")
+            DataGridView1.Rows.Add(False, "FoodCrowd", "Nao Integrada", "", "Falha", " ", " ", "Falha", "", Now.ToShortDateString & " " & Now.ToShortTimeString, "", ex.Message, " ", False, " ")
             DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
             DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
             Me.Refresh()
