@@ -279,6 +279,7 @@ Partial Public Class Form1
                                                         Else
                                                             Resposta = FrmExibePedido.ShowDialog(Me)
                                                         End If
+                                                        FrmExibePedido.Dispose()
                                                     End If
 
 
