@@ -16,12 +16,12 @@ Partial Public Class Form1
     ''' branch always updates the grid and the record.
     ''' </summary>
     Public Function CancelarEntrega(ByVal Indice As Integer, ByVal XMotivo As String, ByVal NomeDelivery As String, Optional ByVal AtualizarRegIFood As Boolean = True, Optional ByVal CancelarRegEntrega As Boolean = True, Optional ByVal CodigoMotivo As String = "") As Boolean
-        ' Any exception in the body is caught and the function returns False, the Boolean default.
-        ' Examples are an out-of-range Indice, a cell whose Value is Nothing, or a reply that is
-        ' not valid JSON. Anything already done before the throw, such as the grid colour or a
-        ' stored record, is left as it is.
+        ' Any exception in the body is caught and the function returns MRetorno as it stood, False
+        ' unless a branch had already confirmed the cancellation. Examples are an out-of-range
+        ' Indice, a cell whose Value is Nothing, or a reply that is not valid JSON. Anything already
+        ' done before the throw, such as the grid colour or a stored record, is left as it is.
+        Dim MRetorno As Boolean = False
         Try
-            Dim MRetorno As Boolean = False
             If NomeDelivery = "IFoodMerchant" Then
                 Dim Fn As New IFoodMerchantAPI.Funcoes
                 Dim ValidarToken As Boolean = False
@@ -148,7 +148,7 @@ Partial Public Class Form1
                         Dim requestLogin = New RestRequest(Method.POST)
                         requestLogin.Resource = "token"
                         requestLogin.AddHeader("Accept", "application/json")
-                        requestLogin.AddHeader("Content-Type", "x-www-form-urlencoded")
+                        requestLogin.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                         requestLogin.AddParameter("grant_type", "password")
                         requestLogin.AddParameter("username", VEmailLoginWabiz)
                         requestLogin.AddParameter("password", VSenhaLoginWabiz)
@@ -206,7 +206,7 @@ Partial Public Class Form1
                 XIFood = XIFood.RetornaIFood("", DataGridView1.Rows(Indice).Cells(10).Value.ToString().Trim, "C", "", "")
                 If Not XIFood Is Nothing Then
                     If XIFood.IdDelivery.Length > 0 Then
-                        Dim client As New RestClient("http://api.ccmpedidoonline.com.br/wsccm.php?token=" & VCCMToken & "&funcao=recusarPedido&pedido=" & DataGridView1.Rows(Indice).Cells(10).Value.ToString().Trim() & "&msg=" & XMotivo)
+                        Dim client As New RestClient("https://api.ccmpedidoonline.com.br/wsccm.php?token=" & VCCMToken & "&funcao=recusarPedido&pedido=" & DataGridView1.Rows(Indice).Cells(10).Value.ToString().Trim() & "&msg=" & XMotivo)
                         Dim request = New RestRequest(Method.GET)
                         Dim ResultadoRegistro As IRestResponse = client.Execute(request)
                         If ResultadoRegistro.StatusCode >= 200 And ResultadoRegistro.StatusCode <= 205 Then
@@ -239,7 +239,7 @@ Partial Public Class Form1
                                     ' reply is ignored, so True is returned even if the push
                                     ' fails. Mid keeps the first 150 characters of XMotivo; a
                                     ' 200-character reason is cut to 150.
-                                    Dim restbaixa As New RestClient("http://api.ccmpedidoonline.com.br/wsccm.php?token=" & VCCMToken & "&funcao=pushCliente&msgPush=Pedido Cancelado - " & Mid(XMotivo, 1, 150) & "&titulo=Pedido Cancelado - " & DataGridView1.Rows(Indice).Cells(10).Value.ToString().Trim() & "&codCliente=" & XIFood.PastaLeitura)
+                                    Dim restbaixa As New RestClient("https://api.ccmpedidoonline.com.br/wsccm.php?token=" & VCCMToken & "&funcao=pushCliente&msgPush=Pedido Cancelado - " & Mid(XMotivo, 1, 150) & "&titulo=Pedido Cancelado - " & DataGridView1.Rows(Indice).Cells(10).Value.ToString().Trim() & "&codCliente=" & XIFood.PastaLeitura)
                                     Dim requestbaixa = New RestRequest(Method.GET)
                                     Dim ResultadoBaixa As IRestResponse = restbaixa.Execute(requestbaixa)
                                     MRetorno = True
@@ -864,11 +864,12 @@ Partial Public Class Form1
                     End If
                 End If
             End If
-            ' This is reached only when no exception occurred; the value is False unless a branch
-            ' confirmed the cancellation.
+            ' The value is False unless a branch confirmed the cancellation. After an exception
+            ' MRetorno is returned as it stood.
             Return MRetorno
         Catch ex As Exception
         End Try
+        Return MRetorno
     End Function
 
 End Class
