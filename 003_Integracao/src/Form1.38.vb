@@ -12,7 +12,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Dispatches every ticked grid row to the courier given by CodigoEntregador. Returns True only
     ''' when no processed row failed dispatch or had an ineligible status. The two ByRef strings are
-    ''' written only when a row produces a message. With no ticked rows they come back exactly as
+    ''' appended to only when a row produces a message. With no ticked rows they come back exactly as
     ''' the caller passed them, and the result is True.
     ''' </summary>
     Public Function ExecutarExpedicao(ByVal CodigoEntregador As Long, ByRef RetornoOperacao As String, ByRef RetornoErroOperacao As String) As Boolean
@@ -61,18 +61,17 @@ Partial Public Class Form1
                                 ' order must stay fixed until this call returns.
                                 If ExpedirEntrega(Count, "IFoodMerchant", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    ' This assignment replaces any earlier text, so after the loop
-                                    ' RetornoOperacao holds the message for the last successful
-                                    ' row only, ending in CR LF. RetornoErroOperacao works the
-                                    ' same way and keeps only the last failure.
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - IFoodMerchant " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    ' Each row's message is appended, ending in CR LF, so after the
+                                    ' loop RetornoOperacao lists every successful row and
+                                    ' RetornoErroOperacao every failed one.
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - IFoodMerchant " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     ' A failed dispatch marks the whole call as failed, but the
                                     ' loop carries on with the next row.
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - IFoodMerchant - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - IFoodMerchant - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
@@ -82,7 +81,7 @@ Partial Public Class Form1
                                 ' No dispatch is attempted for a row in a status outside the
                                 ' accepted set. The message identifies the row by its column 8
                                 ' value.
-                                RetornoErroOperacao = "Entrega - IFoodMerchant - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada, Confirmada, Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - IFoodMerchant - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada, Confirmada, Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -102,19 +101,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "Neemo", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - Neemo " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - Neemo " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - Neemo - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - Neemo - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - Neemo - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - Neemo - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -131,19 +130,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "ZENVAFEN", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - ZENVAFEN " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - ZENVAFEN " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - ZENVAFEN - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - ZENVAFEN - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - ZENVAFEN - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - ZENVAFEN - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -160,19 +159,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "Wabiz", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - Wabiz " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - Wabiz " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - Wabiz - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - Wabiz - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - Wabiz - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - Wabiz - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -189,19 +188,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "Delivery Direto", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - Delivery Direto " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - Delivery Direto " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - Delivery Direto - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - Delivery Direto - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - Delivery Direto - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - Delivery Direto - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -218,19 +217,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "Melrelio", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - Melrelio " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - Melrelio " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - Melrelio - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - Melrelio - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - Melrelio - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - Melrelio - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -247,19 +246,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "UaiRango", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - UaiRango " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - UaiRango " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - UaiRango - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - UaiRango - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - UaiRango - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - UaiRango - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -276,19 +275,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "Delivery Much", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - Delivery Much " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - Delivery Much " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - Delivery Much - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - Delivery Much - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - Delivery Much - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - Delivery Much - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -305,19 +304,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "PediZap", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - PediZap " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - PediZap " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - PediZap - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - PediZap - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - PediZap - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - PediZap - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -334,19 +333,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "AnotaAi", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - AnotaAi " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - AnotaAi " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - AnotaAi - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - AnotaAi - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - AnotaAi - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - AnotaAi - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -363,19 +362,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "Rappi", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - Rappi " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - Rappi " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - Rappi - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - Rappi - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - Rappi - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - Rappi - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -392,19 +391,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "PedZap", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - PedZap " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - PedZap " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - PedZap - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - PedZap - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - PedZap - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - PedZap - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -421,19 +420,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "ELREBEX", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - ELREBEX " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - ELREBEX " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - ELREBEX - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - ELREBEX - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - ELREBEX - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - ELREBEX - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -450,19 +449,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "AiqFome", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - AiqFome " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - AiqFome " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - AiqFome - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - AiqFome - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - AiqFome - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - AiqFome - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -479,19 +478,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "ByFood", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - ByFood " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - ByFood " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - ByFood - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - ByFood - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - ByFood - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - ByFood - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -508,19 +507,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "PedeAgora", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - PedeAgora " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - PedeAgora " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - PedeAgora - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - PedeAgora - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - PedeAgora - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - PedeAgora - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -537,19 +536,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "Meu Cardapio", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - Meu Cardapio " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - Meu Cardapio " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - Meu Cardapio - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - Meu Cardapio - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - Meu Cardapio - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - Meu Cardapio - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -566,19 +565,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "Goomer", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - Goomer " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - Goomer " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - Goomer - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - Goomer - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - Goomer - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - Goomer - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -595,19 +594,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "Americanas", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - Americanas " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - Americanas " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - Americanas - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - Americanas - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - Americanas - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - Americanas - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
@@ -624,19 +623,19 @@ Partial Public Class Form1
 
                                 If ExpedirEntrega(Count, "CardapioWeb", "Button7", CodigoEntregador, mCint(DataGridView1.Rows(Count).Cells(3).Value, 0), "") = True Then
 
-                                    RetornoOperacao = "Operação Efetuada Com Sucesso Na Entrega - CardapioWeb " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoOperacao &= "Operação Efetuada Com Sucesso Na Entrega - CardapioWeb " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 Else
 
                                     Confirmar = False
-                                    RetornoErroOperacao = "Operação Não Efetuada Na Entrega - CardapioWeb - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
+                                    RetornoErroOperacao &= "Operação Não Efetuada Na Entrega - CardapioWeb - " & DataGridView1.Rows(Count).Cells(8).Value & Chr(13) & Chr(10)
 
                                 End If
 
                             Else
 
                                 Confirmar = False
-                                RetornoErroOperacao = "Entrega - CardapioWeb - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
+                                RetornoErroOperacao &= "Entrega - CardapioWeb - " & DataGridView1.Rows(Count).Cells(8).Value & " Deve Estar Integrada e Não Expedida e Não Finalizada" & Chr(13) & Chr(10)
 
                             End If
 
