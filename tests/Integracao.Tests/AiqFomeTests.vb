@@ -64,6 +64,21 @@ Public Class AiqFomeTests
         Principal.Dispose()
     End Sub
 
+    ' An order sent without payment_method is still imported and accepted.
+    <Fact>
+    Public Sub OrderWithoutPaymentMethod_IsImported()
+        Dim A = Plataformas.Novo
+        Dim Principal = Prepara("S")
+        Dim SemPagamento = JObject.FromObject(Pedido(A))
+        SemPagamento.Remove("payment_method")
+        Plataformas.Stub("POST", Base & "/_stub/orders?store=1001", SemPagamento)
+        Principal.ProcuraPedidosPendentesAiqFome("")
+
+        Assert.Equal("T", Entregas.Situacao("F", A))
+        Assert.Equal("N 4", Entregas.Estado(A))
+        Principal.Dispose()
+    End Sub
+
     ' B19 on the sandbox host ("Desenvolve", http on port 8889): an order cancelled on the platform
     ' comes back in orders with is_cancelled and is cancelled in the database.
     <Fact>

@@ -58,6 +58,33 @@ Public Class AnotaAiTests
         Principal.Dispose()
     End Sub
 
+    ' A subitem without a code, taken 3 times on an item sent at zero, is charged 3 times.
+    <Fact>
+    Public Sub UncodedSubitemTakenThreeTimes_IsChargedThreeTimes()
+        Dim D = Plataformas.Novo
+        Dim P = JObject.FromObject(Pedido(D))
+        P("items")(0)("price") = "0" : P("items")(0)("total") = "0"
+        P("items")(0)("subItems") = JArray.FromObject({New With {.id = "2", .name = "BACON", .quantity = "3", .price = "2.00", .total = "6.00", .externalId = ""}})
+        Dim Principal = Prepara("S", P)
+        Principal.ProcuraPedidosPendentesAnotaAi("")
+
+        Assert.Equal(6.0, CDbl(Programa.Valor("Select Sum(M.Valor) From Moventra M Join Entrega E On E.IdEntrega=M.Id_Entrega Where E.NumeroPedidoDelivery=@p0", D)), 2)
+        Principal.Dispose()
+    End Sub
+
+    ' With the start date set to yesterday, an order placed today is imported, not rejected.
+    <Fact>
+    Public Sub StartDateYesterday_OrderOfTodayIsImported()
+        Dim D = Plataformas.Novo
+        Dim Principal = Prepara("S", Pedido(D))
+        Principal.DataNeemo.Text = Now.AddDays(-1).ToShortDateString
+        Principal.ProcuraPedidosPendentesAnotaAi("")
+
+        Assert.Equal("T", Entregas.Situacao("T", D))
+        Assert.Equal("N 1", Entregas.Estado(D))
+        Principal.Dispose()
+    End Sub
+
     ' B14: an order cancelled on the platform (check 6) is cancelled in the database and
     ' acknowledged with finalize.
     <Fact>

@@ -5,18 +5,18 @@ Public Class CardapioWebTests
 
     Private Const Base As String = "https://integracao.cardapioweb.com"
 
-    Private Shared Function Pedido(Id As String) As Object
+    Private Shared Function Pedido(Id As String, Optional Opcoes As Object() = Nothing) As Object
         Return New With {.id = Id, .display_id = Id, .order_type = "delivery", .total = "30.90", .delivery_fee = "5.00", .additional_fee = "0",
             .customer = New With {.id = "cw" & Id, .name = "Gil Nunes", .phone = "41955554444"},
             .delivery_address = New With {.street = "Rua Cinco", .number = "50", .complement = "", .neighborhood = "Centro", .city = "Curitiba", .state = "PR", .postal_code = "80000-000"},
             .payments = {New With {.total = "30.90", .payment_type = "OFFLINE", .payment_method = "CASH"}}, .discounts = New Object() {},
-            .items = {New With {.item_id = "1", .name = "X-BURGUER", .quantity = "1", .unit_price = "25.90", .total_price = "25.90", .external_code = "1", .observation = "", .options = New Object() {}}}}
+            .items = {New With {.item_id = "1", .name = "X-BURGUER", .quantity = "1", .unit_price = "25.90", .total_price = "25.90", .external_code = "1", .observation = "", .options = If(Opcoes, New Object() {})}}}
     End Function
 
-    Private Shared Function Prepara(Aprovacao As String, Id As String) As Form1
+    Private Shared Function Prepara(Aprovacao As String, Id As String, Optional Opcoes As Object() = Nothing) As Form1
         Plataformas.Stub("DELETE", Base & "/_stub")
         Plataformas.Stub("POST", Base & "/_stub/credentials", New With {.api_key = "cw10"})
-        Plataformas.Stub("POST", Base & "/_stub/orders", Pedido(Id))
+        Plataformas.Stub("POST", Base & "/_stub/orders", Pedido(Id, Opcoes))
         Return Plataformas.Principal("Q"c, "TokenCardapioWeb", "cw10", "AprovacaoAutomaticaIntegracaoIFoodAPI", Aprovacao)
     End Function
 
@@ -41,6 +41,17 @@ Public Class CardapioWebTests
         Assert.Equal(If(Aceitar, "T", "C"), CStr(Programa.Valor("Select Situacao From IFood Where App='1' And IdDelivery=@p0", A)))
         Assert.Equal(If(Aceitar, 1, 0), CInt(Programa.Valor("Select Count(*) From Entrega Where Plataforma='CardapioWeb' And NumeroPedidoDelivery=@p0", A)))
         Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From IFood Where IdDelivery=@p0", A)))
+        Principal.Dispose()
+    End Sub
+
+    ' An option with no code, priced 2.00 and taken twice, adds 4.00 to its item's value.
+    <Fact>
+    Public Sub UncodedOptionTakenTwice_IsChargedTwice()
+        Dim A = Plataformas.Novo
+        Dim Principal = Prepara("S", A, {New With {.option_id = "9", .external_code = "", .name = "BACON", .quantity = "2", .unit_price = "2.00"}})
+        Principal.ProcuraPedidosPendentesCardapioWeb("")
+
+        Assert.Equal(29.9, CDbl(Programa.Valor("Select Sum(M.Valor) From Moventra M Join Entrega E On E.IdEntrega=M.Id_Entrega Where E.NumeroPedidoDelivery=@p0", A)), 2)
         Principal.Dispose()
     End Sub
 

@@ -5,9 +5,14 @@ Public Class FoodCrowdTests
 
     Private Const Host = "https://apimktprod.foodcrowd.com.br"
 
-    Private Function Pedido(Pagamento As String) As String
+    ' Each test starts on an empty stand-in, so an order another test left pending is not listed.
+    Public Sub New()
+        Plataformas.Stub("DELETE", Host & "/_stub")
+    End Sub
+
+    Private Function Pedido(Pagamento As String, Optional Cliente As String = Nothing) As String
         Return Newtonsoft.Json.Linq.JObject.Parse("{'OrderDate':'" & Now.ToString("dd/MM/yyyy HH:mm") & "','OrderEmail':'ana@exemplo.com','OrderTotalItens':'25.90','OrderTotal':'30.90','OrderTotalFrete':'5.00'," &
-            "'Customer':{'id':'FC" & Now.Ticks & "','name':'Ana Prado','adressStreet':'Rua A','addressNumber':'10','addressCity':'Sao Paulo','addressState':'SP','phonesPhoneDDD':'11','phonesPhoneNumber':'999990000'}," &
+            "'Customer':{'id':'" & If(Cliente, "FC" & Now.Ticks) & "','name':'Ana Prado','adressStreet':'Rua A','addressNumber':'10','addressCity':'Sao Paulo','addressState':'SP','phonesPhoneDDD':'11','phonesPhoneNumber':'999990000'}," &
             "'ItensDoPedido':[{'NomeProduto':'X-BURGUER','Preco_Unitario':'25.90','Quantidade':'1','sellerSKU':'1'}],'deliveryName':'Ana Prado','deliveryAddressStreet':'Rua A'," &
             "'deliveryAddressNumber':'10','deliveryAddressCounty':'Centro','deliveryAddressCity':'Sao Paulo','deliveryPhoneDDD':'11','deliveryPhoneNumber':'999990000','paymentTypeId':'" & Pagamento & "','status':'001'}").ToString
     End Function
@@ -34,6 +39,19 @@ Public Class FoodCrowdTests
         Assert.Single(Plataformas.Registros("apimktprod.foodcrowd.com.br", "/order/confirm/" & Ids(0), "PUT"))
         Assert.Contains("Status Incorreto", Plataformas.Registros("apimktprod.foodcrowd.com.br", "/order/cancel/" & Ids(1), "PUT").Single()("body").ToString)
         Assert.Null(Programa.Valor("Select IdEntrega From Entrega Where NumeroPedidoDelivery=@p0", Ids(1)))
+        Frm.Dispose()
+    End Sub
+
+    ' Two orders of the same customer (one platform id) are both integrated, on one customer.
+    <Fact>
+    Public Sub SecondOrderOfACustomerIsIntegrated()
+        Dim Cliente = "FC" & Now.Ticks
+        Dim Ids = Plataformas.Stub("POST", Host & "/_stub/orders", JToken.Parse("[" & Pedido("22", Cliente) & "," & Pedido("22", Cliente) & "]")).Select(Function(P) P("orderId").ToString).ToArray
+        Dim Frm = Abre()
+        Frm.ProcuraPedidosPendentesValvonex()
+
+        Assert.All(Ids, Sub(Id) Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='O'", Id)))
+        Assert.Equal(1, CInt(Programa.Valor("Select Count(Distinct Cliente) From Entrega Where NumeroPedidoDelivery In (@p0, @p1) And Delivery='O'", Ids(0), Ids(1))))
         Frm.Dispose()
     End Sub
 

@@ -4,11 +4,11 @@ Public Class GloriaFoodTests
 
     Private Const Base As String = "https://pos.globalfoodsoft.com"
 
-    Private Shared Function Pedido(Id As String, Status As String) As Object
+    Private Shared Function Pedido(Id As String, Status As String, Optional Total As Double = 30.9) As Object
         Return New With {.id = Id, .type = "delivery", .status = Status, .accepted_at = Now.ToString("yyyy-MM-dd HH:mm:ss"), .client_id = "gf" & Id,
             .client_first_name = "Bia", .client_last_name = "Lima", .client_email = "bia@exemplo.com", .client_phone = "+5511999990000",
             .client_address = "Rua Um, 5", .client_address_parts = New With {.city = "São Paulo", .zipcode = "01000-000", .more_address = ""},
-            .payment = "CASH", .total_price = 30.9, .sub_total_price = 25.9, .instructions = "",
+            .payment = "CASH", .total_price = Total, .sub_total_price = 25.9, .instructions = "",
             .items = {New With {.id = 1, .name = "X-BURGUER (1)", .instructions = "", .type = "item", .price = 25.9, .total_item_price = 25.9, .quantity = 1, .options = New Object() {}}}}
     End Function
 
@@ -39,6 +39,18 @@ Public Class GloriaFoodTests
         Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From IFood Where IdDelivery=@p0", C)))
         Assert.Equal(2, Plataformas.Chamadas(Base, "/pos/order/pop").Count)
         Assert.Empty(Plataformas.Stub("GET", Base & "/_stub/state")("waiting"))
+        Principal.Dispose()
+    End Sub
+
+    ' A total below the subtotal is stored as the order's discount.
+    <Fact>
+    Public Sub TotalBelowTheSubtotal_IsStoredAsTheDiscount()
+        Dim Principal = Prepara("S")
+        Dim A = Plataformas.Novo
+        Plataformas.Stub("POST", Base & "/_stub/orders", Pedido(A, "accepted", 20.9))
+        Principal.ProcuraPedidosPendentesGloriaFood("")
+
+        Assert.Equal(5.0, CDbl(Programa.Valor("Select Desconto From Entrega Where Plataforma='GloriaFood' And NumeroPedidoDelivery=@p0", A)), 2)
         Principal.Dispose()
     End Sub
 

@@ -70,6 +70,23 @@ Public Class MelrelioTests
         End Try
     End Sub
 
+    ' A weighed product (quantity 2.5, total 25.00) is stored at its unit price: value × quantity
+    ' gives the total.
+    <Fact>
+    Public Sub WeighedProductKeepsItsTotal()
+        Dim Id = Plataformas.Novo
+        Dim Arquivo = IO.Path.Combine(IO.Path.GetTempPath, "Melrelio" & Id & ".Json")
+        IO.File.WriteAllText(Arquivo, "[" & Pedido(Id, Today).Replace("""quantity"":""1"",""total"":""25.90""", """quantity"":""2.5"",""total"":""25.00""") & "]" & vbCrLf)
+        Dim Frm = Integracoes.Principal("4")
+        Try
+            Bancada.ImportaArquivo(Frm, "Melrelio", Arquivo)
+            Assert.Equal(25.0, CDbl(Programa.Valor("Select Sum(A.Valor*A.Quant) From Moventra A Inner Join Entrega B On A.Id_Entrega=B.IdEntrega Where B.NumeroPedidoDelivery=@p0 And A.Produto=1", Id)), 2)
+        Finally
+            Integracoes.Fecha(Frm)
+            IO.File.Delete(Arquivo)
+        End Try
+    End Sub
+
     ' C8: a saved order list is imported with no call to the platform.
     <Fact>
     Public Sub C8_SavedOrderListIsImported()

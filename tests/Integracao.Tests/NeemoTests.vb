@@ -136,6 +136,29 @@ Public Class NeemoTests
         End Try
     End Sub
 
+    ' A pizza of three flavours priced "9.00", "50.00" and "40.00" takes its flavours in price order:
+    ' the dearest one carries the 0.334 share.
+    <Fact>
+    Public Sub ThreeFlavourPizza_GivesTheLargerShareToTheDearestFlavour()
+        For Codigo = 9321 To 9323
+            Programa.Executa("Insert Into Produto (Codigo, Nome, PVenda, Finalidade, CodLoja, Vinculado) Select @p0, 'SABOR', 50, 'VENDA/PRODUÇAO', 2300, 'PIZZAS' Where Not Exists (Select 1 From Produto Where Codigo=@p0)", Codigo)
+        Next
+        Dim Id = Plataformas.Novo
+        Dim Pizza = "[],""PizzaOrders"":[{""quantity"":""1"",""total_un"":""0"",""notes"":"""",""PizzaTamanho"":[{""title"":""GRANDE"",""qtd_sabor"":""3"",""ref"":""""}],""PizzaSabor"":[" &
+                    "{""title"":""CALABRESA"",""price"":""9.00"",""ref"":""9321""},{""title"":""CAMARAO"",""price"":""50.00"",""ref"":""9322""},{""title"":""ATUM"",""price"":""40.00"",""ref"":""9323""}]}]"
+        Dim Arquivo = IO.Path.Combine(IO.Path.GetTempPath, "Neemo" & Id & ".Json")
+        IO.File.WriteAllText(Arquivo, "{""code"":""200"",""Order"":" & Pedido(Id, Itens:=Pizza) & "}" & vbCrLf)
+        Dim Frm = Integracoes.Principal("3")
+        Try
+            Bancada.ImportaArquivo(Frm, "Neemo", Arquivo)
+            Dim IdEntrega = CLng(Programa.Valor("Select IdEntrega From Entrega Where NumeroPedidoDelivery=@p0", Id))
+            Assert.Equal(0.334, CDbl(Programa.Valor("Select Quant From Moventra Where Id_Entrega=@p0 And Produto=9322", IdEntrega)), 3)
+        Finally
+            Integracoes.Fecha(Frm)
+            IO.File.Delete(Arquivo)
+        End Try
+    End Sub
+
     ' C8: a saved order file ({"code","Order"} a line) is imported with its nested lists: the
     ' complement with a product code becomes an item, the one without is a note on its item.
     <Fact>

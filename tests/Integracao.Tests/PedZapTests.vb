@@ -62,6 +62,20 @@ Public Class PedZapTests
         Principal.Dispose()
     End Sub
 
+    ' An item sent without questions is stored as its line.
+    <Fact>
+    Public Sub ItemWithoutQuestions_IsStored()
+        Dim A = Plataformas.Novo
+        Dim Principal = Prepara("S")
+        Dim P = JObject.FromObject(Pedido(A))
+        CType(P("pedidos_itens")(0), JObject).Remove("perguntas")
+        Plataformas.Stub("POST", Base & "/_stub/orders", P)
+        Principal.ProcuraPedidosPendentesPedZap("")
+
+        Assert.Equal("N 1", Entregas.Estado(A))
+        Principal.Dispose()
+    End Sub
+
     ' C8: the order file the poll saved (the order rejected) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()

@@ -59,6 +59,36 @@ Public Class PediZapTests
         Principal.Dispose()
     End Sub
 
+    ' An accepted order the platform lists again as new (status 2) is confirmed again, not
+    ' inserted a second time.
+    <Fact>
+    Public Sub AcceptedOrderListedAgainAsNew_IsNotInsertedTwice()
+        Dim A = Plataformas.Novo
+        Dim Principal = Prepara("S", A)
+        Principal.ProcuraPedidosPendentesPediZap("")
+        Plataformas.Stub("POST", Base & "/_stub/orders/" & A & "/status", New With {.status = "2"})
+        Principal.ProcuraPedidosPendentesPediZap("")
+
+        Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From Entrega Where Plataforma='PediZap' And NumeroPedidoDelivery=@p0", A)))
+        Assert.Equal({"4", "4"}, Pedidos()(0)("statusCalls").Select(Function(S) CStr(S)).ToArray)
+        Principal.Dispose()
+    End Sub
+
+    ' With only the second account set up, its orders are imported and accepted on its host.
+    <Fact>
+    Public Sub OnlyTheSecondAccount_ItsOrderIsImported()
+        Dim B = Plataformas.Novo
+        Plataformas.Stub("DELETE", Base & "/_stub")
+        Plataformas.Stub("POST", Base2 & "/_stub/credentials", New With {.token = "pz-dois"})
+        Plataformas.Stub("POST", Base2 & "/_stub/orders", Pedido(B))
+        Dim Principal = Plataformas.Principal("D"c, "Token2RS", "", "URL2RS", "", "Token2RS1", "pz-dois", "URL2RS1", Base2, "AprovacaoAutomaticaIntegracaoIFoodAPI", "S")
+        Principal.ProcuraPedidosPendentesPediZap("")
+
+        Assert.Equal("N 1", Entregas.Estado(B))
+        Assert.Equal({"4"}, Pedidos()(0)("statusCalls").Select(Function(S) CStr(S)).ToArray)
+        Principal.Dispose()
+    End Sub
+
     ' B13: an order cancelled on the platform (status 3) is cancelled in the database and
     ' acknowledged with 6.
     <Fact>

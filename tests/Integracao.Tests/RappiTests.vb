@@ -6,12 +6,12 @@ Public Class RappiTests
     Private Const Auth As String = "https://rests-integrations.auth0.com", Api As String = "https://services.rappi.com.br"
     Private Const AuthDev As String = "https://rests-integrations-dev.auth0.com", ApiDev As String = "https://microservices.dev.rappi.com"
 
-    Private Shared Function Pedido(Id As String) As Object
-        Return New With {.order_detail = New With {.order_id = Id, .created_at = Now.ToString("yyyy-MM-dd HH:mm:ss"), .delivery_method = "delivery", .payment_method = "cash",
+    Private Shared Function Pedido(Id As String, Optional Metodo As String = "delivery", Optional Nome As String = "X-BURGUER") As Object
+        Return New With {.order_detail = New With {.order_id = Id, .created_at = Now.ToString("yyyy-MM-dd HH:mm:ss"), .delivery_method = Metodo, .payment_method = "cash",
                 .billing_information = New With {.address = "Rua Cinco, 50", .name = "Ivo Melo", .phone = "11955554444"},
                 .totals = New With {.total_products_without_discount = "25.90", .total_other_discounts = "0", .total_order = "30.90", .total_to_pay = "30.90",
                     .charges = New With {.shipping = "5.00", .service_fee = "5.00"}},
-                .items = {New With {.sku = "1", .id = "1", .name = "X-BURGUER", .type = "PRODUCT", .unit_price_with_discount = "25.90", .unit_price_without_discount = "25.90", .quantity = "1", .subitems = New Object() {}}}},
+                .items = {New With {.sku = "1", .id = "1", .name = Nome, .type = "PRODUCT", .unit_price_with_discount = "25.90", .unit_price_without_discount = "25.90", .quantity = "1", .subitems = New Object() {}}}},
             .customer = New With {.first_name = "Ivo", .last_name = "Melo", .phone_number = "11955554444"},
             .store = New With {.internal_id = "700", .external_id = "loja10", .name = "Loja"}}
     End Function
@@ -69,6 +69,20 @@ Public Class RappiTests
         Assert.Equal("C", Entregas.Situacao("X", A))
         Assert.Equal("C 0", Entregas.Estado(A))
         Assert.Equal(1, Plataformas.Chamadas(AuthDev, "/oauth/token").Count)
+        Principal.Dispose()
+    End Sub
+
+    ' A pickup order is stored as a pickup, and an item whose name starts with a count ("1 X-Burguer")
+    ' is one unit.
+    <Fact>
+    Public Sub PickupOrder_KeepsThePickupFlagAndTheItemsQuantity()
+        Dim A = Plataformas.Novo
+        Dim Principal = Prepara("S", True)
+        Plataformas.Stub("POST", Api & "/_stub/orders", Pedido(A, "pickup", "1 X-Burguer"))
+        Principal.ProcuraPedidosPendentesRappi("")
+
+        Assert.Equal("S", CStr(Programa.Valor("Select RetirarBalcao From Entrega Where NumeroPedidoDelivery=@p0", A)))
+        Assert.Equal(1D, CDec(Programa.Valor("Select Sum(M.Quant) From Moventra M Join Entrega E On E.IdEntrega=M.Id_Entrega Where E.NumeroPedidoDelivery=@p0", A)))
         Principal.Dispose()
     End Sub
 

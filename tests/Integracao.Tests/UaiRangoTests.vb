@@ -97,6 +97,23 @@ Public Class UaiRangoTests
         Frm.Dispose()
     End Sub
 
+    ' A pizza of six flavours stores each flavour with a sixth of the pizza.
+    <Fact>
+    Public Sub SixFlavourPizzaStoresASixthPerFlavour()
+        For Codigo = 9311 To 9316
+            Programa.Executa("Insert Into Produto (Codigo, Nome, PVenda, Finalidade, CodLoja, Vinculado) Select @p0, 'SABOR', 49.9, 'VENDA/PRODUÇAO', 2300, 'PIZZAS' Where Not Exists (Select 1 From Produto Where Codigo=@p0)", Codigo)
+        Next
+        Dim Sabores = String.Join(",", Enumerable.Range(9311, 6).Select(Function(C) "{'codigo':'" & C & "','nome':'SABOR " & C & "','valor':'0'}"))
+        Dim Frm = Abre()
+        Dim Cod = Plataformas.Stub("POST", Host & "/_stub/orders?estabelecimento=811", JToken.Parse(Pedido("delivery").Replace("'quantidade':'1'}", "'quantidade':'1','adicionais':[" & Sabores & "]}")))(0)("cod_pedido").ToString
+        Frm.ProcuraPedidosPendentesUaiRango("")
+
+        Dim Linhas = "From Moventra M Join Entrega E On E.IdEntrega=M.Id_Entrega Where E.NumeroPedidoDelivery=@p0 And E.Delivery='R'"
+        Assert.Equal(6, CInt(Programa.Valor("Select Count(*) " & Linhas, Cod)))
+        Assert.Equal(1.002, CDbl(Programa.Valor("Select Sum(M.Quant) " & Linhas, Cod)), 3)
+        Frm.Dispose()
+    End Sub
+
     ' C8: the saved detail (a JSON string on the first line, as polling writes it) is imported.
     <Fact>
     Public Sub SavedOrderFileIsImported()
