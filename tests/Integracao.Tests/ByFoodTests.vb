@@ -44,7 +44,8 @@ Public Class ByFoodTests
         Frm.Dispose()
     End Sub
 
-    ' An INDOOR order goes onto the table's open tab (Termin1), with kitchen print flags.
+    ' An INDOOR order goes onto the table's open tab (Termin1), with kitchen print flags; on a card
+    ' without service (Comissao 'N') its lines carry no service either.
     <Fact>
     Public Sub TableOrderGoesToTermin1()
         Dim Cartao = ColocaEspaco(Mesa, 4)
@@ -57,6 +58,7 @@ Public Class ByFoodTests
 
         Dim Id = Plataformas.Stub("GET", Host & "/_stub/state")("orders").Single(Function(O) O("reference").ToString = Ref)("id").ToString
         Assert.Equal("C", Programa.Valor("Select Tipo From Termin1 Where Cartao Like @p0 And IdLanctoAppIntegracao=@p1 And Prod=1", Cartao & "%", Id))
+        Assert.Equal("N", Programa.Valor("Select Comissao From Termin1 Where Cartao Like @p0 And IdLanctoAppIntegracao=@p1 And Prod=1", Cartao & "%", Id))
         Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='G'", Ref))
         Frm.Dispose()
     End Sub

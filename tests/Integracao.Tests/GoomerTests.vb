@@ -128,11 +128,15 @@ Public Class GoomerTests
         Principal.Dispose()
     End Sub
 
-    ' C10: "Enviar Pré-Conta" sends the table's bill with its items and service.
-    <Fact>
-    Public Sub PreBill_SendsTheTablesItems()
+    ' C10: "Enviar Pré-Conta" sends the table's bill with its items and service; a card without
+    ' service (Comissao 'N') still sends its items and subtotal, with no service.
+    <Theory>
+    <InlineData("S", "2,59", "28,49")>
+    <InlineData("N", "0", "25,9")>
+    Public Sub PreBill_SendsTheTablesItems(Comissao As String, Servico As String, Total As String)
         Dim T = Plataformas.Novo
         Dim Principal = Prepara("S", Pedido(T, "table"))
+        Programa.Executa("Update Cartao Set Comissao=@p0 Where Cartao=@p1", Comissao, ColocaEspaco(Mesa.ToString, 4))
         Principal.ProcuraPedidosPendentesGoomer("")
         Principal.ComboBox4.Text = "Goomer"
         Programa.Senha = Mesa.ToString
@@ -141,7 +145,9 @@ Public Class GoomerTests
         Dim Conta = Plataformas.Stub("GET", Base & "/_stub/state")("bills").Last
         Assert.Equal("CONSUMING", CStr(Conta("status")))
         Assert.Equal("1", CStr(Conta("products")(0)("code")))
-        Assert.Equal("28,49", CStr(Conta("total")))
+        Assert.Equal("25,9", CStr(Conta("subtotal")))
+        Assert.Equal(Servico, CStr(Conta("service")))
+        Assert.Equal(Total, CStr(Conta("total")))
         Assert.True(Programa.Viu("Operação Efetuada Com Sucesso"))
         Principal.Dispose()
     End Sub

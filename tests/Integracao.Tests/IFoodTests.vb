@@ -58,8 +58,8 @@ Public Class IFoodTests
 
     ' B1 and D5: the code and verifier left in Config are exchanged for tokens, written to Config;
     ' the store's status is read, a new order saved (Entrega, Moventra, ObsLancada, Clientes, IFood
-    ' 'T'), confirmed and its event acknowledged; when the access token runs out, the refresh token
-    ' renews it.
+    ' 'T'), confirmed and its event acknowledged; when the access token runs out, or iFood refuses
+    ' it (401), the refresh token renews it on the next poll, which imports the new order.
     <Fact>
     Public Sub B1_NewOrderIsSavedConfirmedAndTokenRefreshed()
         Dim Id = Importa()
@@ -76,6 +76,12 @@ Public Class IFoodTests
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
         Assert.Contains(Plataformas.Chamadas(Host, "/oauth/token", True), Function(C) C.Contains(" 200 grantType=refresh_token&clientId=" & App))
         Assert.True(Frm.XTokenIFoodMerchant.DataExpiracao > Now.AddHours(1))
+
+        Frm.XTokenIFoodMerchant.accessToken = "invalido"
+        Frm.ProcuraPedidosPendentesIFoodMerchant("")
+        Dim Seguinte = Importa()
+        Assert.Equal(2, Plataformas.Chamadas(Host, "/oauth/token", True).Where(Function(C) C.Contains(" 200 grantType=refresh_token&clientId=" & App)).Count)
+        Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Seguinte)))
     End Sub
 
     ' STD-IMPORT: the operator rejects the order in FrmExibePedido (ledger 'R', cancellation 509),

@@ -56,6 +56,27 @@ Public Class MeuCardapioTests
         Principal.Dispose()
     End Sub
 
+    ' B21: an item of quantity 2 whose product comes as a sub-item (produto) gives one line of
+    ' quantity 1 per unit.
+    <Fact>
+    Public Sub Polling_ProductSubItemGivesOneLinePerUnit()
+        Dim D = Plataformas.Novo
+        Dim Principal = Prepara("S", New With {.codigo = D, .horario = Now.ToString("yyyy-MM-dd HH:mm:ss"), .status = "novo",
+            .cliente = New With {.id = "mc" & D, .nome = "Caio Dias", .cpf = "", .telefone = "11988887777"},
+            .endereco = New With {.logradouro = "Rua Dois", .numero = "20", .bairro = "Centro", .complemento = "", .descricao = "Casa", .cep = "01000-000",
+                .localizacao = "", .cidade = New With {.nome = "São Paulo"}, .estado = New With {.sigla = "SP"}},
+            .itens = {New With {.id = "1", .nome = "X-BURGUER", .qtde = "2", .valor = "25.90", .total = "51.80", .codigoPDV = "", .observacao = "",
+                .produto = New With {.id = "1", .nome = "X-BURGUER", .preco = "25.90", .tipo = "normal", .codigoPdv = "1"}}},
+            .pagamentos = {New With {.id = "1", .formaDePagamento = "Dinheiro", .trocoPara = "0", .levarTroco = "false", .valor = "56.80"}},
+            .subvalor = "51.80", .desconto = "0", .taxaEntrega = "5.00", .total = "56.80", .formaDeEntrega = "entrega", .retirar = "false", .foiPagoOnline = "false"})
+        Principal.ProcuraPedidosPendentesMeuCardapio("")
+
+        Dim Linhas = "From Moventra M Join Entrega E On E.IdEntrega=M.Id_Entrega Where E.NumeroPedidoDelivery=@p0 And M.Produto=1"
+        Assert.Equal(2, CInt(Programa.Valor("Select Count(*) " & Linhas, D)))
+        Assert.Equal(2, CInt(Programa.Valor("Select Sum(M.Quant) " & Linhas, D)))
+        Principal.Dispose()
+    End Sub
+
     ' B21: the last order listed again, cancelled on the platform, is cancelled in the database.
     <Fact>
     Public Sub OrderCancelledOnThePlatform_IsCancelledInTheDatabase()

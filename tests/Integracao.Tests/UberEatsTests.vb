@@ -5,7 +5,9 @@ Public Class UberEatsTests
 
     Private Const Api = "https://api.uber.com"
 
+    ' The stand-in emptied first, so no order of an earlier test is listed again.
     Private Function Abre(Automatica As String) As Form1
+        Plataformas.Stub("DELETE", Api & "/_stub")
         Plataformas.Stub("POST", "https://login.uber.com/_stub/credentials", JToken.Parse("{'clientId':'UEC1','clientSecret':'UES1','stores':['UE-LOJA1','UE-LOJA2']}"))
         Plataformas.Stub("POST", "https://maps.googleapis.com/_stub/credentials", JToken.Parse("{'key':'YOUR_GOOGLE_API_KEY'}"))
         Plataformas.Stub("POST", "https://maps.googleapis.com/_stub/places", JToken.Parse("{'place_id':'UE-PLACE1','address_components':[" &
@@ -23,8 +25,8 @@ Public Class UberEatsTests
         "'payment':{'charges':{'total':{'amount':5590,'currency_code':'BRL','formatted_amount':'R$55.90'},'sub_total':{'amount':4990,'currency_code':'BRL','formatted_amount':'R$49.90'}," &
         "'total_fee':{'amount':600,'currency_code':'BRL','formatted_amount':'R$6.00'}}}}"
 
-    Private Function Poe(Loja As String) As String
-        Return Plataformas.Stub("POST", Api & "/_stub/orders?store=" & Loja, JToken.Parse(Pedido))(0)("id").ToString
+    Private Function Poe(Loja As String, Optional Lugar As String = "UE-PLACE1") As String
+        Return Plataformas.Stub("POST", Api & "/_stub/orders?store=" & Loja, JToken.Parse(Pedido.Replace("UE-PLACE1", Lugar)))(0)("id").ToString
     End Function
 
     ' STD-IMPORT: accepted by the operator or automatically, the order is inserted with the address
@@ -44,6 +46,20 @@ Public Class UberEatsTests
         Assert.Single(Plataformas.Registros("api.uber.com", Id & Chamada, "POST"))
         Assert.Equal(If(Aceitar, "T", "R"), Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='U'", Id))
         Assert.Equal(If(Aceitar, "Rua das Flores -  123", Nothing), Programa.Valor("Select Endereco From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='U'", Id))
+        Frm.Dispose()
+    End Sub
+
+    ' An order whose place id Google Maps does not know (NOT_FOUND, no result) is still imported
+    ' and accepted.
+    <Fact>
+    Public Sub OrderWithUnknownPlaceIsImported()
+        Dim Frm = Abre("S")
+        Dim Id = Poe("UE-LOJA1", "UE-PLACE-DESCONHECIDO")
+        Frm.ProcuraPedidosPendentesUberEats(True, False, "")
+
+        Assert.Single(Plataformas.Registros("api.uber.com", Id & "/accept_pos_order", "POST"))
+        Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='U'", Id))
+        Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0 And Delivery='U'", Id)))
         Frm.Dispose()
     End Sub
 

@@ -4,10 +4,10 @@ Public Class ZenvafenTests
 
     Private Const Url As String = "https://api.ccmpedidoonline.com.br"
 
-    Private Shared Function Pedido(Nro As String, Filial As String, Optional Retira As String = "0") As String
+    Private Shared Function Pedido(Nro As String, Filial As String, Optional Retira As String = "0", Optional Agenda As String = "") As String
         Return $"<pedido><nroPedido>{Nro}</nroPedido><retira>{Retira}</retira><ValorTotal>35.90</ValorTotal><ValorTaxa>4.00</ValorTaxa>" &
                $"<TrocoPara>0.00</TrocoPara><CodPdvPagamento>DIN</CodPdvPagamento><CodigoFilial>{Filial}</CodigoFilial>" &
-               $"<DataHoraPedido>{Now:yyyy-MM-dd HH:mm:ss}</DataHoraPedido>" &
+               $"<DataHoraPedido>{Now:yyyy-MM-dd HH:mm:ss}</DataHoraPedido>{Agenda}" &
                $"<cliente><codigo>{Nro}</codigo><nome>CLIENTE {Nro}</nome><email>c@x.com</email><telefone>11999990000</telefone></cliente>" &
                "<endereco><rua>RUA A</rua><numero>10</numero><bairro>CENTRO</bairro><cidade>SAO PAULO</cidade><estado>SP</estado><cep>01000000</cep></endereco>" &
                "<itens><item><Codigo>9</Codigo><CodPdv>1</CodPdv><Descricao>X-BURGUER</Descricao><Quantidade>1</Quantidade><ValorUnit>25.90</ValorUnit><ObsItem>SEM CEBOLA</ObsItem></item>" &
@@ -15,10 +15,10 @@ Public Class ZenvafenTests
     End Function
 
     ' Form1 with a store of its own on the stand-in; the order Nro is put in for it.
-    Private Shared Function Abre(Nro As String, Optional Automatica As Boolean = False, Optional Retira As String = "0") As Form1
+    Private Shared Function Abre(Nro As String, Optional Automatica As Boolean = False, Optional Retira As String = "0", Optional Agenda As String = "") As Form1
         Dim Token = "zv" & Nro
         Plataformas.Stub("POST", Url & "/_stub/credentials", $"{{""token"":""{Token}"",""codFilial"":""F{Nro}""}}")
-        Plataformas.Stub("POST", Url & "/_stub/orders", Pedido(Nro, "F" & Nro, Retira))
+        Plataformas.Stub("POST", Url & "/_stub/orders", Pedido(Nro, "F" & Nro, Retira, Agenda))
         Return Integracoes.Principal("2", "ZENVAFENToken", Token, "CodigoFilialZENVAFEN", "F" & Nro,
                                            "AprovacaoAutomaticaIntegracaoIFoodAPI", If(Automatica, "S", "N"))
     End Function
@@ -61,6 +61,20 @@ Public Class ZenvafenTests
                 Assert.Contains(Chamadas(Nro), Function(C) C.StartsWith("GET /wsccm.php?token=zv" & Nro & "&import=" & Nro & " 200 "))
                 Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Nro)))
             End If
+        Finally
+            Integracoes.Fecha(Frm)
+        End Try
+    End Sub
+
+    ' B2: a scheduled order (a day past the 12th) is saved with that day and hour for the delivery.
+    <Fact>
+    Public Sub B2_ScheduledOrderKeepsItsDayAndHour()
+        Dim Nro = Plataformas.Novo, Mes = Today.AddMonths(1), Dia = New Date(Mes.Year, Mes.Month, 20)
+        Dim Frm = Abre(Nro, True, , $"<Agendamento>1</Agendamento><DataAgendamento>{Dia:yyyy-MM-dd}</DataAgendamento><HoraAgendamento>20:30</HoraAgendamento>")
+        Try
+            Frm.ProcuraPedidosPendentesZENVAFEN("", False)
+            Assert.Equal(Dia, CDate(Programa.Valor("Select DataEntrega From Entrega Where NumeroPedidoDelivery=@p0", Nro)).Date)
+            Assert.Equal("20:30", Programa.Valor("Select Hora From Entrega Where NumeroPedidoDelivery=@p0", Nro))
         Finally
             Integracoes.Fecha(Frm)
         End Try
