@@ -206,21 +206,21 @@ Partial Public Class Form1
                                                         ' This record marks the order with Situacao "T" and
                                                         ' TipoLcto "E", together with the delivery numbers
                                                         ' and the JSON.
-                                                        Dim WklFood As New IFood
-                                                        WklFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
-                                                        WklFood.Motivo = ""
-                                                        WklFood.NumEntrega = codigoEntrega
-                                                        WklFood.PastaLeitura = ""
-                                                        WklFood.Situacao = "T"
+                                                        Dim RegistroIFood As New IFood
+                                                        RegistroIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
+                                                        RegistroIFood.Motivo = ""
+                                                        RegistroIFood.NumEntrega = codigoEntrega
+                                                        RegistroIFood.PastaLeitura = ""
+                                                        RegistroIFood.Situacao = "T"
                                                         ' NumeroEntrega is a Long, and mCint converts it
                                                         ' with 0 as the fallback.
-                                                        WklFood.IdEntrega = mCint(NumeroEntrega, 0)
-                                                        WklFood.AppDelivery = "K"
-                                                        WklFood.IdDelivery = Order.id
-                                                        WklFood.Code = Order.id
-                                                        WklFood.TipoLcto = "E"
-                                                        WklFood.JSon = ArqJSon
-                                                        WklFood.InsereIFood(WklFood)
+                                                        RegistroIFood.IdEntrega = mCint(NumeroEntrega, 0)
+                                                        RegistroIFood.AppDelivery = "K"
+                                                        RegistroIFood.IdDelivery = Order.id
+                                                        RegistroIFood.Code = Order.id
+                                                        RegistroIFood.TipoLcto = "E"
+                                                        RegistroIFood.JSon = ArqJSon
+                                                        RegistroIFood.InsereIFood(RegistroIFood)
                                                     Else
                                                         ' A failed insert writes no IFood record, unlike the
                                                         ' approved and rejected paths.
@@ -237,20 +237,20 @@ Partial Public Class Form1
                                                     DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                                     DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                     Refresh()
-                                                    Dim WklFood As New IFood
-                                                    WklFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
-                                                    WklFood.Motivo = ""
-                                                    WklFood.NumEntrega = codigoEntrega
-                                                    WklFood.PastaLeitura = ""
+                                                    Dim RegistroIFood As New IFood
+                                                    RegistroIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
+                                                    RegistroIFood.Motivo = ""
+                                                    RegistroIFood.NumEntrega = codigoEntrega
+                                                    RegistroIFood.PastaLeitura = ""
                                                     ' This rejection is marked "R", with no reason given
                                                     ' in Motivo.
-                                                    WklFood.Situacao = "R"
-                                                    WklFood.IdEntrega = NumeroEntrega
-                                                    WklFood.AppDelivery = "K"
-                                                    WklFood.IdDelivery = Order.id.Trim
-                                                    WklFood.Code = Order.id.Trim
-                                                    WklFood.TipoLcto = " "
-                                                    WklFood.InsereIFood(WklFood)
+                                                    RegistroIFood.Situacao = "R"
+                                                    RegistroIFood.IdEntrega = NumeroEntrega
+                                                    RegistroIFood.AppDelivery = "K"
+                                                    RegistroIFood.IdDelivery = Order.id.Trim
+                                                    RegistroIFood.Code = Order.id.Trim
+                                                    RegistroIFood.TipoLcto = " "
+                                                    RegistroIFood.InsereIFood(RegistroIFood)
 
                                                     ' CancelarEntrega receives CurrentRow.Index, so it
                                                     ' depends on the rejected row having been made
@@ -268,18 +268,18 @@ Partial Public Class Form1
                                                 DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                                 DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                 Refresh()
-                                                Dim WklFood As New IFood
-                                                WklFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
-                                                WklFood.Motivo = "Pedido Rejeitado Devido Data/Hora do Pedido ser Anterior a Data/Hora Inicial de Procura de Pedidos"
-                                                WklFood.NumEntrega = 0
-                                                WklFood.PastaLeitura = ""
-                                                WklFood.Situacao = "R"
-                                                WklFood.IdEntrega = 0
-                                                WklFood.AppDelivery = "K"
-                                                WklFood.IdDelivery = Order.id.Trim
-                                                WklFood.Code = Order.id.Trim
-                                                WklFood.TipoLcto = ""
-                                                WklFood.InsereIFood(WklFood)
+                                                Dim RegistroIFood As New IFood
+                                                RegistroIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
+                                                RegistroIFood.Motivo = "Pedido Rejeitado Devido Data/Hora do Pedido ser Anterior a Data/Hora Inicial de Procura de Pedidos"
+                                                RegistroIFood.NumEntrega = 0
+                                                RegistroIFood.PastaLeitura = ""
+                                                RegistroIFood.Situacao = "R"
+                                                RegistroIFood.IdEntrega = 0
+                                                RegistroIFood.AppDelivery = "K"
+                                                RegistroIFood.IdDelivery = Order.id.Trim
+                                                RegistroIFood.Code = Order.id.Trim
+                                                RegistroIFood.TipoLcto = ""
+                                                RegistroIFood.InsereIFood(RegistroIFood)
                                             End If
                                         End If
                                     End If

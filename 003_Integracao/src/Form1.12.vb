@@ -302,27 +302,27 @@ Partial Public Class Form1
                                                                         DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                                         Refresh()
                                                                         ExibeEntrega(DataGridView1.CurrentRow.Index)
-                                                                        Dim ift = New IFood
-                                                                        ift.DataEfetivacao = Now().ToShortDateString & " " & Now().ToShortTimeString
-                                                                        ift.Motivo = ""
-                                                                        ift.NumEntrega = IdEntrega
-                                                                        ift.PastaLeitura = ""
+                                                                        Dim RegistroIFood = New IFood
+                                                                        RegistroIFood.DataEfetivacao = Now().ToShortDateString & " " & Now().ToShortTimeString
+                                                                        RegistroIFood.Motivo = ""
+                                                                        RegistroIFood.NumEntrega = IdEntrega
+                                                                        RegistroIFood.PastaLeitura = ""
                                                                         ' Situacao is "T" for accepted orders, "R" for
                                                                         ' rejected ones and "C" for cancelled ones. The
                                                                         ' cancellation branch checks for "C".
-                                                                        ift.Situacao = "T"
+                                                                        RegistroIFood.Situacao = "T"
                                                                         ' The two ids cross over here: the record's
                                                                         ' NumEntrega takes IdEntrega and its IdEntrega takes
                                                                         ' NumEntrega. The cancellation branch passes
                                                                         ' IdEntrega back to RetornaEntrega, so this mapping
                                                                         ' and that lookup must change together.
-                                                                        ift.IdEntrega = mCint(NumEntrega, 0)
-                                                                        ift.AppDelivery = "M"
-                                                                        ift.IdDelivery = pd.id.Trim
-                                                                        ift.Code = pd.code
-                                                                        ift.TipoLcto = "E"
-                                                                        ift.JSon = ArqJson
-                                                                        ift.InsereIFood(ift)
+                                                                        RegistroIFood.IdEntrega = mCint(NumEntrega, 0)
+                                                                        RegistroIFood.AppDelivery = "M"
+                                                                        RegistroIFood.IdDelivery = pd.id.Trim
+                                                                        RegistroIFood.Code = pd.code
+                                                                        RegistroIFood.TipoLcto = "E"
+                                                                        RegistroIFood.JSon = ArqJson
+                                                                        RegistroIFood.InsereIFood(RegistroIFood)
                                                                         ' The extra API insert is made only for this store
                                                                         ' code.
                                                                         If VCodLoja = 2204 Then
@@ -346,41 +346,41 @@ Partial Public Class Form1
                                                                 DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                                                 DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                                 Refresh()
-                                                                Dim ift = New IFood
-                                                                ift.DataEfetivacao = Now().ToShortDateString & " " & Now().ToShortTimeString
-                                                                ift.Motivo = ""
-                                                                ift.NumEntrega = IdEntrega
-                                                                ift.PastaLeitura = ""
-                                                                ift.Situacao = "R"
-                                                                ift.IdEntrega = mCint(NumEntrega, 0)
-                                                                ift.AppDelivery = "M"
-                                                                ift.IdDelivery = pd.id.Trim
-                                                                ift.Code = pd.code
-                                                                ift.TipoLcto = " "
-                                                                ift.InsereIFood(ift)
+                                                                Dim RegistroIFood = New IFood
+                                                                RegistroIFood.DataEfetivacao = Now().ToShortDateString & " " & Now().ToShortTimeString
+                                                                RegistroIFood.Motivo = ""
+                                                                RegistroIFood.NumEntrega = IdEntrega
+                                                                RegistroIFood.PastaLeitura = ""
+                                                                RegistroIFood.Situacao = "R"
+                                                                RegistroIFood.IdEntrega = mCint(NumEntrega, 0)
+                                                                RegistroIFood.AppDelivery = "M"
+                                                                RegistroIFood.IdDelivery = pd.id.Trim
+                                                                RegistroIFood.Code = pd.code
+                                                                RegistroIFood.TipoLcto = " "
+                                                                RegistroIFood.InsereIFood(RegistroIFood)
                                                                 ' This relies on the current cell set just above,
                                                                 ' which points at the rejection row.
                                                                 CancelarEntrega(DataGridView1.CurrentRow.Index, "Cancelado Pelo Operador Com Senha", "Delivery Much", False, False, "")
                                                             End If
                                                         End If
                                                     ElseIf pd.status = "CANCELED" And PedidoJaCancelado(pd.id.Trim, "M") = False Then
-                                                        Dim ValiCancelar = New IFood
-                                                        ValiCancelar = ValiCancelar.RetornaIFood("", pd.id.Trim, "M", "", "")
-                                                        If ValiCancelar IsNot Nothing Then
+                                                        Dim RegistroIFoodCancelado = New IFood
+                                                        RegistroIFoodCancelado = RegistroIFoodCancelado.RetornaIFood("", pd.id.Trim, "M", "", "")
+                                                        If RegistroIFoodCancelado IsNot Nothing Then
                                                             ' A local delivery is cancelled only if it exists
                                                             ' and is not already cancelled. A rejected order's
                                                             ' record has IdEntrega 0, so it is left untouched.
-                                                            If mCint(ValiCancelar.IdEntrega, 0) > 0 And ValiCancelar.Situacao <> "C" Then
+                                                            If mCint(RegistroIFoodCancelado.IdEntrega, 0) > 0 And RegistroIFoodCancelado.Situacao <> "C" Then
                                                                 Dim xEntrega As New Entrega
-                                                                xEntrega = xEntrega.RetornaEntrega(ValiCancelar.IdEntrega, 0, Nothing, "")
+                                                                xEntrega = xEntrega.RetornaEntrega(RegistroIFoodCancelado.IdEntrega, 0, Nothing, "")
                                                                 If xEntrega IsNot Nothing Then
                                                                     If mCint(xEntrega.NUMERO, 0) > 0 Then
                                                                         If xEntrega.CancelaEntrega("", "", xEntrega.NUMERO, 0, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False, False) = True Then
-                                                                            ValiCancelar.DataEfetivacao = Now().ToShortDateString & " " & Now().ToShortTimeString
-                                                                            ValiCancelar.Motivo = "Cancelado Pela Plataforma"
-                                                                            ValiCancelar.Situacao = "C"
-                                                                            ValiCancelar.AppDelivery = "M"
-                                                                            ValiCancelar.CancelarIFood(ValiCancelar)
+                                                                            RegistroIFoodCancelado.DataEfetivacao = Now().ToShortDateString & " " & Now().ToShortTimeString
+                                                                            RegistroIFoodCancelado.Motivo = "Cancelado Pela Plataforma"
+                                                                            RegistroIFoodCancelado.Situacao = "C"
+                                                                            RegistroIFoodCancelado.AppDelivery = "M"
+                                                                            RegistroIFoodCancelado.CancelarIFood(RegistroIFoodCancelado)
                                                                             DataGridView1.Rows.Add(False, "Delivery Much", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", xEntrega.NUMERO, Now().ToShortDateString & " " & Now().ToShortTimeString, pd.id.Trim, " ", pd.code, False, " ")
                                                                             DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                                                             DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
@@ -393,16 +393,16 @@ Partial Public Class Form1
                                                             ' No record means this order was never accepted or
                                                             ' rejected here. A "C" record with zero ids is
                                                             ' stored so the cancellation is still on record.
-                                                            ValiCancelar = New IFood
-                                                            ValiCancelar.DataEfetivacao = Now().ToShortDateString & " " & Now().ToShortTimeString
-                                                            ValiCancelar.Motivo = "Cancelado Pela Plataforma"
-                                                            ValiCancelar.Situacao = "C"
-                                                            ValiCancelar.AppDelivery = "M"
-                                                            ValiCancelar.IdEntrega = 0
-                                                            ValiCancelar.IdDelivery = pd.id.Trim
-                                                            ValiCancelar.NumEntrega = 0
-                                                            ValiCancelar.TipoLcto = " "
-                                                            ValiCancelar.InsereIFood(ValiCancelar)
+                                                            RegistroIFoodCancelado = New IFood
+                                                            RegistroIFoodCancelado.DataEfetivacao = Now().ToShortDateString & " " & Now().ToShortTimeString
+                                                            RegistroIFoodCancelado.Motivo = "Cancelado Pela Plataforma"
+                                                            RegistroIFoodCancelado.Situacao = "C"
+                                                            RegistroIFoodCancelado.AppDelivery = "M"
+                                                            RegistroIFoodCancelado.IdEntrega = 0
+                                                            RegistroIFoodCancelado.IdDelivery = pd.id.Trim
+                                                            RegistroIFoodCancelado.NumEntrega = 0
+                                                            RegistroIFoodCancelado.TipoLcto = " "
+                                                            RegistroIFoodCancelado.InsereIFood(RegistroIFoodCancelado)
                                                         End If
                                                     End If
                                                 Next

@@ -190,8 +190,8 @@ Partial Public Class Form1
 
                                             ExibeEntrega(DataGridView1.CurrentRow.Index)
 
-                                            Dim Funciona = New IFood()
-                                            With Funciona
+                                            Dim RegistroIFood = New IFood()
+                                            With RegistroIFood
                                                 .DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
                                                 .Motivo = ""
                                                 .NumEntrega = NumEntrega
@@ -204,7 +204,7 @@ Partial Public Class Form1
                                                 .TipoLcto = "E"
                                                 .JSon = ArqJson
 
-                                                .InsereIFood(Funciona)
+                                                .InsereIFood(RegistroIFood)
                                             End With
 
                                             ' Enviando Take
@@ -245,8 +245,8 @@ Partial Public Class Form1
                                         DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                         Me.Refresh()
 
-                                        Dim Funciona = New IFood()
-                                        With Funciona
+                                        Dim RegistroIFood = New IFood()
+                                        With RegistroIFood
                                             .DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
                                             .Motivo = ""
                                             .NumEntrega = NumEntrega
@@ -257,7 +257,7 @@ Partial Public Class Form1
                                             .IdDelivery = Pedido.order_detail.order_id
                                             .Code = Pedido.order_detail.order_id
 
-                                            .InsereIFood(Funciona)
+                                            .InsereIFood(RegistroIFood)
                                         End With
 
                                         CancelarEntrega(DataGridView1.CurrentRow.Index, "Cancelado Pelo Operador Com Senha", "Rappi", False, False, "")
@@ -304,8 +304,8 @@ Partial Public Class Form1
                                                 DataGridView1.Rows(rowItem.Index).DefaultCellStyle.BackColor = Color.Red
                                                 Me.Refresh()
 
-                                                Dim Funciona = New IFood()
-                                                With Funciona
+                                                Dim RegistroIFood = New IFood()
+                                                With RegistroIFood
                                                     .DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
                                                     .Motivo = ""
                                                     .NumEntrega = DataGridView1.Rows(rowItem.Index).Cells(8).Value
@@ -315,7 +315,7 @@ Partial Public Class Form1
                                                     .AppDelivery = "X"
                                                     .IdDelivery = DataGridView1.Rows(rowItem.Index).Cells(10).Value
                                                     .Code = DataGridView1.Rows(rowItem.Index).Cells(10).Value
-                                                    .AtualizarIFood(Funciona)
+                                                    .AtualizarIFood(RegistroIFood)
                                                 End With
 
                                                 Dim mNumEntrega As Long
@@ -337,8 +337,8 @@ Partial Public Class Form1
                                                 DataGridView1.Rows(rowItem.Index).DefaultCellStyle.BackColor = Color.Red
                                                 Me.Refresh()
 
-                                                Dim Funciona = New IFood()
-                                                With Funciona
+                                                Dim RegistroIFood = New IFood()
+                                                With RegistroIFood
                                                     .DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
                                                     .Motivo = ""
                                                     .NumEntrega = DataGridView1.Rows(rowItem.Index).Cells(8).Value
@@ -348,7 +348,7 @@ Partial Public Class Form1
                                                     .AppDelivery = "X"
                                                     .IdDelivery = DataGridView1.Rows(rowItem.Index).Cells(10).Value
                                                     .Code = DataGridView1.Rows(rowItem.Index).Cells(10).Value
-                                                    .AtualizarIFood(Funciona)
+                                                    .AtualizarIFood(RegistroIFood)
                                                 End With
                                                 'Código Interno
                                                 DataGridRequisicao.Rows.Add("Rappi", Now.ToShortDateString & " " & Now.ToShortTimeString, "Evento de Finalização do Pedido na Plataforma - " & Events.[event].ToUpper & " - " & Events.event_time)

@@ -410,20 +410,20 @@ GeraAtualizaTokenAdminVEZ2:
                                                                 ' 0, NumEntrega set to the table number and TipoLcto
                                                                 ' "T". This is how it differs from the "E" records
                                                                 ' written for deliveries.
-                                                                Dim DeFood As New IFood
-                                                                DeFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
-                                                                DeFood.Motivo = ""
-                                                                DeFood.NumEntrega = mEntrega.Mesa
-                                                                DeFood.PastaLeitura = ""
-                                                                DeFood.Situacao = "T"
-                                                                DeFood.IdEntrega = 0
-                                                                DeFood.AppDelivery = TipoEntrega
-                                                                DeFood.Code = Orders.id.Trim
-                                                                DeFood.IdDelivery = Orders.id.Trim
-                                                                DeFood.IdPedidoIFood = Orders.id.Trim
-                                                                DeFood.TipoLcto = "T"
-                                                                DeFood.JSon = ArqJson
-                                                                DeFood.InsereIFood(DeFood)
+                                                                Dim RegistroIFood As New IFood
+                                                                RegistroIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
+                                                                RegistroIFood.Motivo = ""
+                                                                RegistroIFood.NumEntrega = mEntrega.Mesa
+                                                                RegistroIFood.PastaLeitura = ""
+                                                                RegistroIFood.Situacao = "T"
+                                                                RegistroIFood.IdEntrega = 0
+                                                                RegistroIFood.AppDelivery = TipoEntrega
+                                                                RegistroIFood.Code = Orders.id.Trim
+                                                                RegistroIFood.IdDelivery = Orders.id.Trim
+                                                                RegistroIFood.IdPedidoIFood = Orders.id.Trim
+                                                                RegistroIFood.TipoLcto = "T"
+                                                                RegistroIFood.JSon = ArqJson
+                                                                RegistroIFood.InsereIFood(RegistroIFood)
                                                                 If Not (ConfirmaResponse.StatusCode >= 200 And ConfirmaResponse.StatusCode <= 205) Then
                                                                     ' When the platform rejects the status update, the
                                                                     ' failure is logged and the IFood record above
@@ -471,22 +471,22 @@ GeraAtualizaTokenAdminVEZ2:
                                                             ConfirmaRequest.AddParameter("undefined", JsonConvert.SerializeObject(PedidoConfirmado), ParameterType.RequestBody)
                                                             Dim ConfirmaResponse As IRestResponse = ConfirmaClient.Execute(ConfirmaRequest)
                                                             If ConfirmaResponse.StatusCode >= 200 And ConfirmaResponse.StatusCode <= 205 Then
-                                                                Dim DeFood As New IFood
-                                                                DeFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
-                                                                DeFood.Motivo = ""
+                                                                Dim RegistroIFood As New IFood
+                                                                RegistroIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
+                                                                RegistroIFood.Motivo = ""
                                                                 ' The IFood record links the local delivery number
                                                                 ' and id to the platform order id, with TipoLcto
                                                                 ' "E".
-                                                                DeFood.NumEntrega = mNumEntrega
-                                                                DeFood.PastaLeitura = ""
-                                                                DeFood.Situacao = "T"
-                                                                DeFood.IdEntrega = mVIdEntrega
-                                                                DeFood.AppDelivery = TipoEntrega
-                                                                DeFood.IdDelivery = Orders.id
-                                                                DeFood.Code = Orders.id
-                                                                DeFood.TipoLcto = "E"
-                                                                DeFood.JSon = ArqJson
-                                                                DeFood.InsereIFood(DeFood)
+                                                                RegistroIFood.NumEntrega = mNumEntrega
+                                                                RegistroIFood.PastaLeitura = ""
+                                                                RegistroIFood.Situacao = "T"
+                                                                RegistroIFood.IdEntrega = mVIdEntrega
+                                                                RegistroIFood.AppDelivery = TipoEntrega
+                                                                RegistroIFood.IdDelivery = Orders.id
+                                                                RegistroIFood.Code = Orders.id
+                                                                RegistroIFood.TipoLcto = "E"
+                                                                RegistroIFood.JSon = ArqJson
+                                                                RegistroIFood.InsereIFood(RegistroIFood)
                                                             Else
                                                                 InsereLogOperacional(Operador, "Integração", "Delivery Direto", "Status", 2, "Status", "", ConfirmaResponse.StatusCode.ToString & " - " & ConfirmaResponse.Content, "Status", "", "Falha Na Confirmação do Pedido - https://deliverydireto.com.br/admin-api/v1/orders/" & Orders.id & "/status", "", "", "", "", "", "", "", "", "", "Falha Na Confirmação do Pedido - https://deliverydireto.com.br/admin-api/v1/orders/" & Orders.id & "/status")
                                                                 DataGridRequisicao.Rows.Add("Delivery Direto", Now.ToShortDateString & " " & Now.ToShortTimeString, "Falha Na Confirmação do Pedido - https://deliverydireto.com.br/admin-api/v1/orders/" & Orders.id & "/status    - Status = " & ConfirmaResponse.StatusCode.ToString & "-" & ConfirmaResponse.StatusDescription & " - " & ConfirmaResponse.Content)

@@ -46,20 +46,20 @@ Partial Public Class Form1
                         ' later ticked rows are left unprocessed.
                         If DataGridView1.Rows(Linha).Cells(1).Value = "Neemo" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             ' When BuscaEntrega returns Nothing, the row gets no message and
                             ' Sucesso is left unchanged, so the order drops out of the report.
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
                                 ' Only Situacao "E" goes on to finalization. Any other value adds
                                 ' the "must be valid, dispatched and not finalized" line and marks
                                 ' the run as failed.
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     ' FinalizarEntrega gets the grid row index and the platform
-                                    ' name, not EscolheComanda, so the row must still hold that
+                                    ' name, not RegistroIFood, so the row must still hold that
                                     ' order when the call is made.
                                     If FinalizarEntrega(Linha, "Neemo") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - Neemo " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf
@@ -77,12 +77,12 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "ZENVAFEN" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     If FinalizarEntrega(Linha, "ZENVAFEN") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - ZENVAFEN " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf
@@ -101,12 +101,12 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "Wabiz" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     If FinalizarEntrega(Linha, "Wabiz") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - Wabiz " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf
@@ -124,12 +124,12 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "Delivery Direto" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     If FinalizarEntrega(Linha, "Delivery Direto") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - Delivery Direto " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf
@@ -147,12 +147,12 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "PediZap" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     If FinalizarEntrega(Linha, "PediZap") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - PediZap " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf
@@ -170,12 +170,12 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "AnotaAi" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     If FinalizarEntrega(Linha, "AnotaAi") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - AnotaAi " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf
@@ -193,12 +193,12 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "PedZap" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     If FinalizarEntrega(Linha, "PedZap") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - PedZap " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf
@@ -216,12 +216,12 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "ELREBEX" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     If FinalizarEntrega(Linha, "ELREBEX") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - ELREBEX " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf
@@ -239,12 +239,12 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "Meu Cardapio" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     If FinalizarEntrega(Linha, "Meu Cardapio") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - Meu Cardapio " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf
@@ -262,12 +262,12 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "Goomer" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     If FinalizarEntrega(Linha, "Goomer") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - Goomer " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf
@@ -285,12 +285,12 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "CardapioWeb" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim EscolheComanda As New IFood
-                            EscolheComanda = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As New IFood
+                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
-                            If EscolheComanda IsNot Nothing Then
+                            If RegistroIFood IsNot Nothing Then
 
-                                If EscolheComanda.Situacao = "E" Then
+                                If RegistroIFood.Situacao = "E" Then
 
                                     If FinalizarEntrega(Linha, "CardapioWeb") Then
                                         Texto2 = Texto2 & "Operação Efetuada Com Sucesso Na Entrega - CardapioWeb " & DataGridView1.Rows(Linha).Cells(8).Value & vbCrLf

@@ -347,19 +347,19 @@ Partial Public Class Form1
                                                                                     ' AppDelivery "J", state "T" and entry type "T".
                                                                                     ' NumEntrega holds the table number and IdEntrega
                                                                                     ' stays 0.
-                                                                                    Dim mNerr As New IFood
-                                                                                    mNerr.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
-                                                                                    mNerr.Motivo = ""
-                                                                                    mNerr.NumEntrega = XEntrega.Mesa
-                                                                                    mNerr.PastaLeitura = ""
-                                                                                    mNerr.Situacao = "T"
-                                                                                    mNerr.IdEntrega = 0
-                                                                                    mNerr.AppDelivery = "J"
-                                                                                    mNerr.IdDelivery = mCstr(PedidoEle.codigo)
-                                                                                    mNerr.Code = mCstr(PedidoEle.codigo)
-                                                                                    mNerr.TipoLcto = "T"
-                                                                                    mNerr.JSon = ArqJson
-                                                                                    mNerr.InsereIFood(mNerr)
+                                                                                    Dim RegistroIFood As New IFood
+                                                                                    RegistroIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
+                                                                                    RegistroIFood.Motivo = ""
+                                                                                    RegistroIFood.NumEntrega = XEntrega.Mesa
+                                                                                    RegistroIFood.PastaLeitura = ""
+                                                                                    RegistroIFood.Situacao = "T"
+                                                                                    RegistroIFood.IdEntrega = 0
+                                                                                    RegistroIFood.AppDelivery = "J"
+                                                                                    RegistroIFood.IdDelivery = mCstr(PedidoEle.codigo)
+                                                                                    RegistroIFood.Code = mCstr(PedidoEle.codigo)
+                                                                                    RegistroIFood.TipoLcto = "T"
+                                                                                    RegistroIFood.JSon = ArqJson
+                                                                                    RegistroIFood.InsereIFood(RegistroIFood)
 
                                                                                     ' The order is moved to emPreparacao on the platform
                                                                                     ' with a form-encoded body sent as one raw string.
@@ -406,22 +406,22 @@ Partial Public Class Form1
                                                                                 Me.Refresh()
                                                                                 Call ExibeEntrega(DataGridView1.CurrentRow.Index)
 
-                                                                                Dim mNerr As New IFood
-                                                                                mNerr.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
-                                                                                mNerr.Motivo = ""
-                                                                                mNerr.NumEntrega = INumero
-                                                                                mNerr.PastaLeitura = ""
-                                                                                mNerr.Situacao = "T"
-                                                                                mNerr.IdEntrega = mCint(INumeroPedido)
-                                                                                mNerr.AppDelivery = "J"
-                                                                                mNerr.IdDelivery = PedidoEle.codigo
-                                                                                mNerr.Code = PedidoEle.codigo
+                                                                                Dim RegistroIFood As New IFood
+                                                                                RegistroIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
+                                                                                RegistroIFood.Motivo = ""
+                                                                                RegistroIFood.NumEntrega = INumero
+                                                                                RegistroIFood.PastaLeitura = ""
+                                                                                RegistroIFood.Situacao = "T"
+                                                                                RegistroIFood.IdEntrega = mCint(INumeroPedido)
+                                                                                RegistroIFood.AppDelivery = "J"
+                                                                                RegistroIFood.IdDelivery = PedidoEle.codigo
+                                                                                RegistroIFood.Code = PedidoEle.codigo
                                                                                 ' Entry type "E" marks a delivery import, and
                                                                                 ' IdEntrega holds the new delivery id that
                                                                                 ' cancellation later reads.
-                                                                                mNerr.TipoLcto = "E"
-                                                                                mNerr.JSon = ArqJson
-                                                                                mNerr.InsereIFood(mNerr)
+                                                                                RegistroIFood.TipoLcto = "E"
+                                                                                RegistroIFood.JSon = ArqJson
+                                                                                RegistroIFood.InsereIFood(RegistroIFood)
 
                                                                                 Dim XClientStatus As New RestClient(VUrlMeuCardapio & "/api/v1/pedidos/status")
                                                                                 Dim requestStatus As New RestRequest(Method.PUT)
@@ -458,17 +458,17 @@ Partial Public Class Form1
                                                                             DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                                                             DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                                             Me.Refresh()
-                                                                            Dim mNerr As New IFood
-                                                                            mNerr.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
-                                                                            mNerr.Motivo = ""
-                                                                            mNerr.NumEntrega = INumero
-                                                                            mNerr.PastaLeitura = ""
-                                                                            mNerr.Situacao = "R"
-                                                                            mNerr.IdEntrega = INumeroPedido
-                                                                            mNerr.AppDelivery = "J"
-                                                                            mNerr.IdDelivery = PedidoEle.codigo.Trim
-                                                                            mNerr.Code = PedidoEle.codigo.Trim
-                                                                            mNerr.InsereIFood(mNerr)
+                                                                            Dim RegistroIFood As New IFood
+                                                                            RegistroIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
+                                                                            RegistroIFood.Motivo = ""
+                                                                            RegistroIFood.NumEntrega = INumero
+                                                                            RegistroIFood.PastaLeitura = ""
+                                                                            RegistroIFood.Situacao = "R"
+                                                                            RegistroIFood.IdEntrega = INumeroPedido
+                                                                            RegistroIFood.AppDelivery = "J"
+                                                                            RegistroIFood.IdDelivery = PedidoEle.codigo.Trim
+                                                                            RegistroIFood.Code = PedidoEle.codigo.Trim
+                                                                            RegistroIFood.InsereIFood(RegistroIFood)
 
                                                                             ' CancelarEntrega works on DataGridView1.CurrentRow,
                                                                             ' so it must run after the rejection row is added
@@ -487,17 +487,17 @@ Partial Public Class Form1
                                                                         DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                                                         DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                                         Me.Refresh()
-                                                                        Dim mNerr As New IFood
-                                                                        mNerr.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
-                                                                        mNerr.Motivo = "Pedido Rejeitado Devido Data/Hora do Pedido ser Anterior a Data/Hora Inicial de Procura de Pedidos"
-                                                                        mNerr.NumEntrega = 0
-                                                                        mNerr.PastaLeitura = ""
-                                                                        mNerr.Situacao = "R"
-                                                                        mNerr.IdEntrega = 0
-                                                                        mNerr.AppDelivery = "J"
-                                                                        mNerr.IdDelivery = PedidoEle.codigo.Trim
-                                                                        mNerr.Code = PedidoEle.codigo.Trim
-                                                                        mNerr.InsereIFood(mNerr)
+                                                                        Dim RegistroIFood As New IFood
+                                                                        RegistroIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
+                                                                        RegistroIFood.Motivo = "Pedido Rejeitado Devido Data/Hora do Pedido ser Anterior a Data/Hora Inicial de Procura de Pedidos"
+                                                                        RegistroIFood.NumEntrega = 0
+                                                                        RegistroIFood.PastaLeitura = ""
+                                                                        RegistroIFood.Situacao = "R"
+                                                                        RegistroIFood.IdEntrega = 0
+                                                                        RegistroIFood.AppDelivery = "J"
+                                                                        RegistroIFood.IdDelivery = PedidoEle.codigo.Trim
+                                                                        RegistroIFood.Code = PedidoEle.codigo.Trim
+                                                                        RegistroIFood.InsereIFood(RegistroIFood)
                                                                         Continue For
                                                                     End If
                                                                 End If
@@ -510,16 +510,16 @@ Partial Public Class Form1
                                                             If PedidoJaProcessado(PedidoEle.codigo, "J") = True Then
                                                                 If PedidoJaCancelado(PedidoEle.codigo, "J") = False Then
                                                                     Dim XEntrega As New Entrega
-                                                                    Dim TMnerr As New IFood
-                                                                    TMnerr = TMnerr.RetornaIFood("", PedidoEle.codigo, "J")
-                                                                    If Not TMnerr Is Nothing Then
+                                                                    Dim RegistroIFoodCancelado As New IFood
+                                                                    RegistroIFoodCancelado = RegistroIFoodCancelado.RetornaIFood("", PedidoEle.codigo, "J")
+                                                                    If Not RegistroIFoodCancelado Is Nothing Then
                                                                         ' Only records with a positive IdEntrega and a state
                                                                         ' other than "C" are cancelled. Tab imports are
                                                                         ' logged with IdEntrega 0, so a platform
                                                                         ' cancellation of a table order changes nothing
                                                                         ' locally.
-                                                                        If mCint(TMnerr.IdEntrega) > 0 And TMnerr.Situacao <> "C" Then
-                                                                            XEntrega = XEntrega.RetornaEntrega(TMnerr.IdEntrega, 0, Nothing)
+                                                                        If mCint(RegistroIFoodCancelado.IdEntrega) > 0 And RegistroIFoodCancelado.Situacao <> "C" Then
+                                                                            XEntrega = XEntrega.RetornaEntrega(RegistroIFoodCancelado.IdEntrega, 0, Nothing)
                                                                             If Not XEntrega Is Nothing Then
                                                                                 If mCint(XEntrega.NUMERO) > 0 Then
                                                                                     ' The log record is marked "C" only when the local
@@ -527,11 +527,11 @@ Partial Public Class Form1
                                                                                     ' and the order is looked at again only if a later
                                                                                     ' poll lists it again.
                                                                                     If XEntrega.CancelaEntrega("", "", XEntrega.NUMERO, 0, False, False, False, False, False, False, False, False, False, False, False, False, MeuCardapio:=True) = True Then
-                                                                                        TMnerr.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
-                                                                                        TMnerr.Motivo = "Cancelado Pela Plataforma"
-                                                                                        TMnerr.Situacao = "C"
-                                                                                        TMnerr.AppDelivery = "J"
-                                                                                        TMnerr.CancelarIFood(TMnerr)
+                                                                                        RegistroIFoodCancelado.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
+                                                                                        RegistroIFoodCancelado.Motivo = "Cancelado Pela Plataforma"
+                                                                                        RegistroIFoodCancelado.Situacao = "C"
+                                                                                        RegistroIFoodCancelado.AppDelivery = "J"
+                                                                                        RegistroIFoodCancelado.CancelarIFood(RegistroIFoodCancelado)
                                                                                         DataGridView1.Rows.Add(False, "Meu Cardapio", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", XEntrega.NUMERO, Now.ToShortDateString & " " & Now.ToShortTimeString, PedidoEle.codigo, " ", PedidoEle.codigo, False, " ")
                                                                                         DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                                                                         DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
