@@ -150,14 +150,14 @@ Partial Public Class Form1
                                             Dim statusA = wabk.status = "1"
                                             Dim PedidoA As String = CStr(wabk.orderNumber)
                                             Dim AppdeliveryA As String = "W"
-                                            Dim codigoebanA = ""
-                                            Dim ifoodExistentN As IFood = Nothing
+                                            Dim NumeroPedidoDeliveryA = ""
+                                            Dim RegistroExistente As IFood = Nothing
                                             ' A new order is inserted only when all three hold:
                                             ' its status is "1", PedidoJaProcessado does not find
                                             ' it under app "W", and at least one of document,
                                             ' email, phone or name is present. Orders that fail
                                             ' this test fall through to the branches below.
-                                            If statusA And Not PedidoJaProcessado(PedidoA, AppdeliveryA, codigoebanA, ifoodExistentN) And (mCstr(wabk.customer.document).Length > 0 Or mCstr(wabk.customer.email).Length > 0 Or mCstr(wabk.customer.phoneNumber).Length > 0 Or mCstr(wabk.customer.name).Length > 0) Then
+                                            If statusA And Not PedidoJaProcessado(PedidoA, AppdeliveryA, NumeroPedidoDeliveryA, RegistroExistente) And (mCstr(wabk.customer.document).Length > 0 Or mCstr(wabk.customer.email).Length > 0 Or mCstr(wabk.customer.phoneNumber).Length > 0 Or mCstr(wabk.customer.name).Length > 0) Then
 
                                                 PedidoNumero = wabk.orderNumber
 
@@ -332,9 +332,9 @@ Partial Public Class Form1
                                                 Dim statusB = wabk.status = "1"
                                                 Dim PedidoB As String = CStr(wabk.orderNumber)
                                                 Dim AppdeliveryB As String = "W"
-                                                Dim codigoebanB = ""
-                                                ifoodExistentN = Nothing
-                                                If statusB And PedidoJaProcessado(PedidoB, AppdeliveryB, codigoebanB, ifoodExistentN) Then
+                                                Dim NumeroPedidoDeliveryB = ""
+                                                RegistroExistente = Nothing
+                                                If statusB And PedidoJaProcessado(PedidoB, AppdeliveryB, NumeroPedidoDeliveryB, RegistroExistente) Then
 
 
                                                     Dim client1 = New RestClient()
@@ -359,9 +359,9 @@ Partial Public Class Form1
                                                     Dim statusC = wabk.status = "2" Or wabk.status = "3" Or wabk.status = "4"
                                                     Dim PedidoC As String = CStr(wabk.orderNumber)
                                                     Dim AppdeliveryC As String = "W"
-                                                    Dim codigoebanC = ""
-                                                    ifoodExistentN = Nothing
-                                                    If statusC And PedidoJaProcessado(PedidoC, AppdeliveryC, codigoebanC, ifoodExistentN) Then
+                                                    Dim NumeroPedidoDeliveryC = ""
+                                                    RegistroExistente = Nothing
+                                                    If statusC And PedidoJaProcessado(PedidoC, AppdeliveryC, NumeroPedidoDeliveryC, RegistroExistente) Then
 
                                                         Rem saiu pra viagem
 
@@ -378,14 +378,14 @@ Partial Public Class Form1
 
                                                         Dim Xentrega As New Entrega
                                                         Dim BCancel As Boolean = False
-                                                        Dim transwaba As Long
+                                                        Dim NumeroEntregaCancelada As Long
 
 
-                                                        ' transwaba is passed ByRef and is shown in the
+                                                        ' NumeroEntregaCancelada is passed ByRef and is shown in the
                                                         ' grid's delivery number column when the
                                                         ' cancellation succeeds. On failure no grid row or
                                                         ' IFood record is written.
-                                                        BCancel = Xentrega.CancelaEntrega("", CStr(wabk.orderNumber), 0, transwaba, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False)
+                                                        BCancel = Xentrega.CancelaEntrega("", CStr(wabk.orderNumber), 0, NumeroEntregaCancelada, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False)
                                                         If BCancel Then
                                                             Dim ifood As New IFood
                                                             ifood.DataEfetivacao = Now.ToShortDateString + " " + Now.ToShortTimeString
@@ -397,7 +397,7 @@ Partial Public Class Form1
                                                             ifood.AppDelivery = "W"
                                                             ifood.CancelarIFood(ifood)
 
-                                                            DataGridView1.Rows.Add(False, "Wabiz", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", transwaba, Now.ToShortDateString + " " + Now.ToShortTimeString, wabk.orderNumber, " ", wabk.orderNumber, False, " ")
+                                                            DataGridView1.Rows.Add(False, "Wabiz", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", NumeroEntregaCancelada, Now.ToShortDateString + " " + Now.ToShortTimeString, wabk.orderNumber, " ", wabk.orderNumber, False, " ")
                                                             DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                                             DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                             Me.Refresh()

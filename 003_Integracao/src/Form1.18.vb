@@ -173,7 +173,7 @@ Partial Public Class Form1
 
                             Dim Ent As New Entrega
                             Dim XMovEntra As New List(Of MovEntra)
-                            Dim poupar As Boolean = False
+                            Dim PedidoPago As Boolean = False
 
                             Ent.Aplicacao = "I"
                             Ent.Plataforma = "ZENVAFEN"
@@ -268,7 +268,7 @@ Partial Public Class Form1
                             Dim DescricaoFinalizadora As String = ""
                             If item.CodPdvPagamento.Length > 0 Then
 
-                                CodigoFinalizadora = PegaCodigoFinalizadora(item.CodPdvPagamento, DescricaoFinalizadora, "ZENVAFEN", 0, 0, poupar, "", "", "", False)
+                                CodigoFinalizadora = PegaCodigoFinalizadora(item.CodPdvPagamento, DescricaoFinalizadora, "ZENVAFEN", 0, 0, PedidoPago, "", "", "", False)
                                 If Ent.TROCO > 0 Then
                                     ' FORMA is the finalizer code followed by the amount
                                     ' right-aligned in 8 characters. For example, code "01" with
@@ -283,7 +283,7 @@ Partial Public Class Form1
                                 Ent.FORMACARTAO = Ent.FORMACARTAO + DescricaoFinalizadora
 
                             End If
-                            Ent.SITUACAOPGTO = IIf(poupar, "S", "N")
+                            Ent.SITUACAOPGTO = IIf(PedidoPago, "S", "N")
 
 
                             Dim PesquisaCliente As New Clientes

@@ -11,7 +11,7 @@ Partial Public Class Form1
     Function ProcuraPedidosPendentesValvonex()
         Dim x As Integer
         Dim UltimoPedido As String = ""
-        Dim minden As Long
+        Dim NumeroEntregaCancelada As Long
 
         Try
             ' Without a token nothing is requested and no row is added.
@@ -313,7 +313,7 @@ Partial Public Class Form1
                                                                 .reasonDescriptor = deu})
                                     Dim response3 As RestSharp.IRestResponse = client3.Execute(request3)
                                     If response3.StatusCode = Net.HttpStatusCode.OK Or response3.StatusCode = Net.HttpStatusCode.Created Then
-                                        If (New Entrega).CancelaEntrega("", Pedido.orderId, 0, minden, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False) = True Then
+                                        If (New Entrega).CancelaEntrega("", Pedido.orderId, 0, NumeroEntregaCancelada, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False) = True Then
                                             Dim registroIFood As New IFood
                                             registroIFood.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
                                             registroIFood.Motivo = ""
@@ -324,7 +324,7 @@ Partial Public Class Form1
                                             registroIFood.AppDelivery = "O"
                                             registroIFood.Code = Pedido.orderId
                                             registroIFood.CancelarIFood(registroIFood)
-                                            DataGridView1.Rows.Add(False, "FoodCrowd", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", minden, Now.ToShortDateString & " " & Now.ToShortTimeString, Pedido.orderId, " ", Pedido.orderId, False, " ")
+                                            DataGridView1.Rows.Add(False, "FoodCrowd", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", NumeroEntregaCancelada, Now.ToShortDateString & " " & Now.ToShortTimeString, Pedido.orderId, " ", Pedido.orderId, False, " ")
                                             DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                             DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                             Me.Refresh()

@@ -71,7 +71,7 @@ Public Class Funcoes
 
             Dim Recebimento As String = ""
             Dim NomeRecebimento As String = ""
-            Dim TefPendent As Boolean = False
+            Dim PedidoPago As Boolean = False
 
             XEntrega.OBS = mCstr(XPedido.OBSERVACAO)
 
@@ -129,7 +129,7 @@ Public Class Funcoes
 
 
 
-            Recebimento = PegaCodigoFinalizadora(XPedido.FORMAPAGAMENTO, NomeRecebimento, "ELREBEX", mCdec(RetornaValorFormatado(XPedido.TOTALCONTA, False)), 0, TefPendent, "", "", "", False)
+            Recebimento = PegaCodigoFinalizadora(XPedido.FORMAPAGAMENTO, NomeRecebimento, "ELREBEX", mCdec(RetornaValorFormatado(XPedido.TOTALCONTA, False)), 0, PedidoPago, "", "", "", False)
 
             ' When change is requested, FORMA shows the amount tendered; otherwise it shows the
             ' order total. A negative total leaves FORMA unset.
