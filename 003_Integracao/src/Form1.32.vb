@@ -46,7 +46,7 @@ Partial Public Class Form1
 
 
     Public Function BuscaTempoPooling()
-        Dim aewwr As SqlCommand = New SqlCommand
+        Dim Cmd As SqlCommand = New SqlCommand
         ' Any failure leaves Timer1.Interval as it was.
         Try
             Dim NumeroLojas As Integer = RetornaSomenteNumeroLetra(FonteDeIntegracao).Length
@@ -54,10 +54,10 @@ Partial Public Class Form1
             ' below from dividing by zero.
             If NumeroLojas > 0 Then
 
-                aewwr.CommandText = "Select TempoPoolingIntegracao From Config"
-                aewwr.Connection = New SqlConnection(cnmySQL)
-                aewwr.Connection.Open()
-                Using reader As SqlDataReader = aewwr.ExecuteReader
+                Cmd.CommandText = "Select TempoPoolingIntegracao From Config"
+                Cmd.Connection = New SqlConnection(cnmySQL)
+                Cmd.Connection.Open()
+                Using reader As SqlDataReader = Cmd.ExecuteReader
                     If reader.HasRows Then
 
                         reader.Read()
@@ -117,8 +117,8 @@ Partial Public Class Form1
         Catch ex As Exception
 
         Finally
-            If aewwr.Connection IsNot Nothing Then
-                aewwr.Connection.Close()
+            If Cmd.Connection IsNot Nothing Then
+                Cmd.Connection.Close()
             End If
         End Try
 

@@ -206,22 +206,22 @@ Public Class FrmLogin
             DbCommand.CommandText = "select Senha,Nome,CodLoja From Vendas where Codigo=" & mCint(TxLogin.Text, 0)
 
             'Precisa disso para somente apos fechar o dataread de dentro, aqui poder fechar a conexao...conforme documentacao do sql
-            Using Boneco As SqlDataReader = DbCommand.ExecuteReader
+            Using ReaderOperador As SqlDataReader = DbCommand.ExecuteReader
 
-                If Boneco.HasRows = True Then
-                    Boneco.Read()
+                If ReaderOperador.HasRows = True Then
+                    ReaderOperador.Read()
 
-                    If IsDBNull(Boneco("Senha")) OrElse mCstr(Boneco("Senha")).Trim <> TxSenha.Text.Trim() Then
+                    If IsDBNull(ReaderOperador("Senha")) OrElse mCstr(ReaderOperador("Senha")).Trim <> TxSenha.Text.Trim() Then
                         MsgBox("Senha Incorreta", MsgBoxStyle.Critical, "Login")
                         TxLogin.Focus()
-                        Boneco.Close()
+                        ReaderOperador.Close()
                         Exit Sub
                     End If
                     Operador = TxLogin.Text
-                    NomeOperador = mCstr(Boneco("Nome"))
-                    VCodLoja = mCint(Boneco("Codloja"), 0)
+                    NomeOperador = mCstr(ReaderOperador("Nome"))
+                    VCodLoja = mCint(ReaderOperador("Codloja"), 0)
 
-                    Boneco.Close()
+                    ReaderOperador.Close()
 
                     If VCodLoja >= 5 Then
                         DbCommand.CommandText = "Select Substring(SqlServer,17,1) From Config"
@@ -423,14 +423,14 @@ Public Class FrmLogin
             DbCommand.Parameters.AddWithValue("@Mac", VMacAddress)
             DbCommand.Connection.Open()
 
-            Using Boneco0 = DbCommand.ExecuteReader
-                If Boneco0.HasRows Then
-                    Boneco0.Read()
+            Using ReaderMaquina = DbCommand.ExecuteReader
+                If ReaderMaquina.HasRows Then
+                    ReaderMaquina.Read()
                     If VMaquina.Trim.Length = 0 Then
-                        VMaquina = mCstr(Boneco0("NroMaquina"))
+                        VMaquina = mCstr(ReaderMaquina("NroMaquina"))
                     End If
                 End If
-                Boneco0.Close()
+                ReaderMaquina.Close()
             End Using
             DbCommand.Parameters.Clear()
 
@@ -709,9 +709,9 @@ Public Class FrmLogin
 
             DbCommand.CommandText = "Select Numero, Nome, Pediaki From Impresso Where Status='A'"
 
-            Using Boneco2 As SqlDataReader = DbCommand.ExecuteReader
-                Do While Boneco2.Read
-                    ComboBox2.Items.Add(mCstr(Boneco2("Numero")) & " - " & mCstr(Boneco2("Nome")))
+            Using ReaderImpressoras As SqlDataReader = DbCommand.ExecuteReader
+                Do While ReaderImpressoras.Read
+                    ComboBox2.Items.Add(mCstr(ReaderImpressoras("Numero")) & " - " & mCstr(ReaderImpressoras("Nome")))
                 Loop
             End Using
 

@@ -244,22 +244,22 @@ Public Class Funcoes
     ''' With no rows it returns Nothing.
     ''' </summary>
     Function RetornaRefreshToken() As String
-        Dim xsqlcomand2 As New SqlClient.SqlCommand
+        Dim Cmd As New SqlClient.SqlCommand
         Try
-            xsqlcomand2.Connection = New SqlClient.SqlConnection(cnmySQL)
-            xsqlcomand2.Connection.Open()
-            xsqlcomand2.CommandText = "Select RefreshTokenGoomer From Config"
-            Using xxmdr2 As SqlClient.SqlDataReader = xsqlcomand2.ExecuteReader
-                If xxmdr2.HasRows Then
-                    xxmdr2.Read()
-                    Return xxmdr2("RefreshTokenGoomer")
+            Cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            Cmd.Connection.Open()
+            Cmd.CommandText = "Select RefreshTokenGoomer From Config"
+            Using Reader As SqlClient.SqlDataReader = Cmd.ExecuteReader
+                If Reader.HasRows Then
+                    Reader.Read()
+                    Return Reader("RefreshTokenGoomer")
                 End If
             End Using
         Catch ex As Exception
             Return ""
         Finally
             ' Runs on every path, including the early Return.
-            xsqlcomand2.Connection.Close()
+            Cmd.Connection.Close()
         End Try
 
     End Function
@@ -268,14 +268,14 @@ Public Class Funcoes
     ''' returns False. Errors are shown in a message box.
     ''' </summary>
     Function GravaRefreshToken(refreshToken) As Boolean
-        Dim xsqlcomand2 As New SqlClient.SqlCommand
+        Dim Cmd As New SqlClient.SqlCommand
         Try
-            xsqlcomand2.Connection = New SqlClient.SqlConnection(cnmySQL)
-            xsqlcomand2.Connection.Open()
-            xsqlcomand2.CommandText = "Update Config Set RefreshTokenGoomer=@RefreshTokenGoomer"
-            xsqlcomand2.Parameters.Clear()
-            xsqlcomand2.Parameters.Add("@RefreshTokenGoomer", SqlDbType.VarChar).Value = refreshToken
-            Dim vRet As Integer = xsqlcomand2.ExecuteNonQuery
+            Cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            Cmd.Connection.Open()
+            Cmd.CommandText = "Update Config Set RefreshTokenGoomer=@RefreshTokenGoomer"
+            Cmd.Parameters.Clear()
+            Cmd.Parameters.Add("@RefreshTokenGoomer", SqlDbType.VarChar).Value = refreshToken
+            Dim vRet As Integer = Cmd.ExecuteNonQuery
             If vRet > 0 Then
                 Return True
             End If
@@ -283,7 +283,7 @@ Public Class Funcoes
         Catch ex As Exception
             MsgBox(ex.Message)
         Finally
-            xsqlcomand2.Connection.Close()
+            Cmd.Connection.Close()
         End Try
     End Function
 

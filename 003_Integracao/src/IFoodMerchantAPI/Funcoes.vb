@@ -933,7 +933,7 @@ Namespace IFoodMerchantAPI
                     ' ServicePointManager.SecurityProtocol is process-wide, so this also applies
                     ' to every other HTTP connection made afterwards.
                     Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
-                    Dim mmMoip As New RestClient("https://merchant-api.ifood.com.br/authentication/v1.0/oauth/userCode")
+                    Dim ClientUserCode As New RestClient("https://merchant-api.ifood.com.br/authentication/v1.0/oauth/userCode")
                     Dim Rqt As New RestRequest(Method.POST)
 
                     Rqt.AddHeader("Content-Type", "application/x-www-form-urlencoded")
@@ -941,7 +941,7 @@ Namespace IFoodMerchantAPI
                     ' so they must not contain "&", "=" or other characters that need URL
                     ' encoding.
                     Rqt.AddParameter("undefined", "clientId=" & VClientIdIFoodMerchant & "&undefined=", ParameterType.RequestBody)
-                    response = mmMoip.Execute(Rqt)
+                    response = ClientUserCode.Execute(Rqt)
 
                     ' Only status codes 200 to 205 count as success. A transport failure reports
                     ' status 0 and takes the error branch.
@@ -1013,12 +1013,12 @@ Namespace IFoodMerchantAPI
                 If VBuscarNovoToken = True And ErroExecutarCodigoComando = False Then
 
                     Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
-                    Dim mmMoip As New RestClient("https://merchant-api.ifood.com.br/authentication/v1.0/oauth/token")
+                    Dim ClientToken As New RestClient("https://merchant-api.ifood.com.br/authentication/v1.0/oauth/token")
                     Dim Rqt As New RestRequest(Method.POST)
 
                     Rqt.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                     Rqt.AddParameter("undefined", "grantType=refresh_token&clientId=" & VClientIdIFoodMerchant & "&clientSecret=" & VClientSecretIFoodMerchant & "&authorizationCode=" & VCodigoAutorizacaoIFoodMerchant & "&authorizationCodeVerifier=" & VAuthorizationCodeVerifierIFoodMerchant & "&refreshToken=" & VRefreshTokenIFoodMerchant & "&undefined=", ParameterType.RequestBody)
-                    response = mmMoip.Execute(Rqt)
+                    response = ClientToken.Execute(Rqt)
 
                     If response.StatusCode >= 200 And response.StatusCode <= 205 Then 'GERENCIAR O SUCCESS
 
