@@ -87,9 +87,9 @@ Partial Public Class Form1
                     XPedido.orderTotal = XEntrega.TOTAL
 
                     XPedido.orderDetails = ""
-                    For Each itarte As MovEntra In XEntrega.ListaMoventra
+                    For Each Mov As MovEntra In XEntrega.ListaMoventra
                         ' One line per item: "quantity x product | value", each ending in CRLF.
-                        XPedido.orderDetails = XPedido.orderDetails & itarte.QUANT.ToString.Trim() & " x " & itarte.NOMEPROD & " | " & itarte.VALOR.ToString.Trim() & vbCrLf
+                        XPedido.orderDetails = XPedido.orderDetails & Mov.QUANT.ToString.Trim() & " x " & Mov.NOMEPROD & " | " & Mov.VALOR.ToString.Trim() & vbCrLf
                     Next
 
                     Dim deliveryPoint As New FoodyDelivery.deliveryPoint()

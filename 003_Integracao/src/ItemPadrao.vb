@@ -888,21 +888,21 @@ Public Class ItemPadrao
                 ' Each entry of RelacaoObsLancada that has a numeric, found product code becomes
                 ' its own record, sharing the current NUMERO.
                 If reg.RelacaoObsLancada IsNot Nothing Then
-                    For Each regCarne In reg.RelacaoObsLancada
+                    For Each ObsItem In reg.RelacaoObsLancada
                         Dim ProdutoSub2 As New ProdutoTaltatix
 
-                        If RetornaSomenteNumero(mCstr(regCarne.CodigoPDV)).Length > 0 AndAlso ProdutoSub2.RetornaProduto(regCarne.CodigoPDV, 1, regCarne.Nome, regCarne.PrecoUnitario, "", ProdutoSub2, False, False).CODIGO > 0 Then
+                        If RetornaSomenteNumero(mCstr(ObsItem.CodigoPDV)).Length > 0 AndAlso ProdutoSub2.RetornaProduto(ObsItem.CodigoPDV, 1, ObsItem.Nome, ObsItem.PrecoUnitario, "", ProdutoSub2, False, False).CODIGO > 0 Then
                             Dim MovCorrenteSub = New MovEntra
-                            MovCorrenteSub.idvinculo = regCarne.IdVinculo
+                            MovCorrenteSub.idvinculo = ObsItem.IdVinculo
                             MovCorrenteSub.NUMERO = Contador
-                            If mCdec(RetornaValorFormatado(regCarne.Quantidade, False)) > 0 Then
-                                MovCorrenteSub.VALOR = mCdec(RetornaValorFormatado(regCarne.ValorTotal, False)) / mCdec(RetornaValorFormatado(regCarne.Quantidade, False))
+                            If mCdec(RetornaValorFormatado(ObsItem.Quantidade, False)) > 0 Then
+                                MovCorrenteSub.VALOR = mCdec(RetornaValorFormatado(ObsItem.ValorTotal, False)) / mCdec(RetornaValorFormatado(ObsItem.Quantidade, False))
                             Else
-                                MovCorrenteSub.VALOR = mCdec(RetornaValorFormatado(regCarne.PrecoUnitario, False))
+                                MovCorrenteSub.VALOR = mCdec(RetornaValorFormatado(ObsItem.PrecoUnitario, False))
                             End If
                             MovCorrenteSub.VALORREAL = MovCorrenteSub.VALOR
                             MovCorrenteSub.PRODUTO = ProdutoSub2.CODIGO
-                            MovCorrenteSub.QUANT = mCdec(regCarne.Quantidade)
+                            MovCorrenteSub.QUANT = mCdec(ObsItem.Quantidade)
                             MovCorrenteSub.Aplicacao = "I"
                             MovCorrenteSub.CLIENTE = Cliente
                             MovCorrenteSub.DATAC = Now().ToShortDateString & " " & Mid(Now().ToShortTimeString, 1, 8)
@@ -913,11 +913,11 @@ Public Class ItemPadrao
                             If ObsCorrente.Trim.Length > 0 Then
                                 MovCorrenteSub.OBS = ObsCorrente.Trim
                             End If
-                            If mCstr(regCarne.Obs).Trim.Length > 0 Then
+                            If mCstr(ObsItem.Obs).Trim.Length > 0 Then
                                 If mCstr(MovCorrenteSub.OBS).Trim.Length > 0 Then
-                                    MovCorrenteSub.OBS += "\" & regCarne.Obs
+                                    MovCorrenteSub.OBS += "\" & ObsItem.Obs
                                 Else
-                                    MovCorrenteSub.OBS = regCarne.Obs
+                                    MovCorrenteSub.OBS = ObsItem.Obs
                                 End If
                             End If
                             MovCorrenteSub.PROCESSADO = "N"
@@ -941,15 +941,15 @@ Public Class ItemPadrao
                             MovCorrenteSub.MAIOR = ProdutoSub2.Maior
                             MovCorrenteSub.MAQUINO = VMaquina
                             If PegarNomeProdutoTaltatix = False Then
-                                MovCorrenteSub.NOMEPROD = regCarne.Nome
+                                MovCorrenteSub.NOMEPROD = ObsItem.Nome
                             Else
                                 MovCorrenteSub.NOMEPROD = ProdutoSub2.NOME
                             End If
                             MovCorrenteSub.TIPO = "0"
                             MovCorrenteSub.WINVIDEO = ""
                             MovCorrenteSub.DESCRITIVO = ""
-                            MovCorrenteSub.INDICEAGRU = regCarne.IndiceAgru
-                            RelacaoIndiceBaixado.Add(regCarne.IndiceAgru)
+                            MovCorrenteSub.INDICEAGRU = ObsItem.IndiceAgru
+                            RelacaoIndiceBaixado.Add(ObsItem.IndiceAgru)
 
                             RelacaoMovEntra.Add(MovCorrenteSub)
                         End If

@@ -420,8 +420,8 @@ Public Class Termin1
                                     End If
                                 End Using
 
-                                Dim trr As New Termin1
-                                With trr
+                                Dim NovoTermin1 As New Termin1
+                                With NovoTermin1
                                     ' InsereTermin1 always writes "I" to aplicacao, so this value
                                     ' is not stored.
                                     .aplicacao = LA.Aplicacao
@@ -481,7 +481,7 @@ Public Class Termin1
                                     ' both again. A return of 0 stops the loop and rolls back both
                                     ' transactions; an exception from InsereTermin1 goes to the
                                     ' Catch instead.
-                                    If .InsereTermin1(trr, cmm, False) = 0 Then
+                                    If .InsereTermin1(NovoTermin1, cmm, False) = 0 Then
                                         SucessoGravaTermin1 = False
                                         Exit For
                                     End If

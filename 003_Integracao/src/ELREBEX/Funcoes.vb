@@ -449,7 +449,7 @@ Public Class Funcoes
 
                         Dim ListaObLancada As New List(Of ObsLancada)
 
-                        Dim temmate As Boolean = False
+                        Dim TemAcompanhamento As Boolean = False
 
 
                         Dim ListaMovAgrupa As New List(Of MovEntra)
@@ -501,61 +501,61 @@ Public Class Funcoes
                                     If Prodacomp.CODIGO > 0 Then
 
 
-                                        Dim MovAqui As New MovEntra
+                                        Dim MovAcompanhamento As New MovEntra
 
 
-                                        MovAqui.idvinculo = XItem.IdVinculo
+                                        MovAcompanhamento.idvinculo = XItem.IdVinculo
 
 
-                                        MovAqui.NUMERO = NumeroReal
-                                        MovAqui.PRODUTO = Prodacomp.CODIGO
+                                        MovAcompanhamento.NUMERO = NumeroReal
+                                        MovAcompanhamento.PRODUTO = Prodacomp.CODIGO
 
                                         If mCdec(RetornaValorFormatado(XItem.QUANTIDADE, False)) > 0 And mCdec(RetornaValorFormatado(Xacompanhamentos.VALOR, False)) > 0 Then
-                                            MovAqui.VALOR = mCdec(RetornaValorFormatado(Xacompanhamentos.VALOR, False)) / 1
+                                            MovAcompanhamento.VALOR = mCdec(RetornaValorFormatado(Xacompanhamentos.VALOR, False)) / 1
                                         Else
-                                            MovAqui.VALOR = mCdec(RetornaValorFormatado(Xacompanhamentos.VALOR, False))
+                                            MovAcompanhamento.VALOR = mCdec(RetornaValorFormatado(Xacompanhamentos.VALOR, False))
                                         End If
 
-                                        MovAqui.VALORREAL = MovAqui.VALOR
+                                        MovAcompanhamento.VALORREAL = MovAcompanhamento.VALOR
 
                                         ' The add-on line takes the item's QUANTIDADE, not the
                                         ' flavour share.
-                                        MovAqui.QUANT = mCdec(RetornaValorFormatado(XItem.QUANTIDADE, False))
-                                        MovAqui.Aplicacao = "I"
-                                        MovAqui.CLIENTE = XEntrega.CLIENTE
-                                        MovAqui.DATAC = XEntrega.DATAC
-                                        MovAqui.EMPRESA = "1"
-                                        MovAqui.FUNCIONAR = Operador
-                                        MovAqui.HORA = Mid((Now.TimeOfDay).ToString, 1, 5)
-                                        MovAqui.NomeVended = NomeOperador
+                                        MovAcompanhamento.QUANT = mCdec(RetornaValorFormatado(XItem.QUANTIDADE, False))
+                                        MovAcompanhamento.Aplicacao = "I"
+                                        MovAcompanhamento.CLIENTE = XEntrega.CLIENTE
+                                        MovAcompanhamento.DATAC = XEntrega.DATAC
+                                        MovAcompanhamento.EMPRESA = "1"
+                                        MovAcompanhamento.FUNCIONAR = Operador
+                                        MovAcompanhamento.HORA = Mid((Now.TimeOfDay).ToString, 1, 5)
+                                        MovAcompanhamento.NomeVended = NomeOperador
 
-                                        MovAqui.PROCESSADO = "N"
-                                        MovAqui.CANCELA = ""
-                                        MovAqui.CODOBS = ""
-                                        MovAqui.COMBO = ""
-                                        MovAqui.COZA = mCstr(Prodacomp.COZINHA)
-                                        MovAqui.COZB = mCstr(Prodacomp.COZINHE)
-                                        MovAqui.DEPART = mCstr(Prodacomp.DEPART)
-                                        MovAqui.FISCAL = mCstr(Prodacomp.FISCAL)
-                                        MovAqui.GRUPO = ""
-                                        MovAqui.IMPRA = mCstr(Prodacomp.IMPRESSO)
-                                        MovAqui.IMPRB = mCstr(Prodacomp.IMPRESSE)
-                                        MovAqui.IMPRESSE = "X"
-                                        MovAqui.IMPRESSO = "X"
-                                        MovAqui.impresseWinVideo = "X"
-                                        MovAqui.impressoWinVideo = "X"
-                                        MovAqui.MAIOR = Prodacomp.Maior
-                                        MovAqui.MAQUINO = VMaquina
-                                        MovAqui.NOMEPROD = Prodacomp.NOME
-                                        MovAqui.TIPO = "0"
+                                        MovAcompanhamento.PROCESSADO = "N"
+                                        MovAcompanhamento.CANCELA = ""
+                                        MovAcompanhamento.CODOBS = ""
+                                        MovAcompanhamento.COMBO = ""
+                                        MovAcompanhamento.COZA = mCstr(Prodacomp.COZINHA)
+                                        MovAcompanhamento.COZB = mCstr(Prodacomp.COZINHE)
+                                        MovAcompanhamento.DEPART = mCstr(Prodacomp.DEPART)
+                                        MovAcompanhamento.FISCAL = mCstr(Prodacomp.FISCAL)
+                                        MovAcompanhamento.GRUPO = ""
+                                        MovAcompanhamento.IMPRA = mCstr(Prodacomp.IMPRESSO)
+                                        MovAcompanhamento.IMPRB = mCstr(Prodacomp.IMPRESSE)
+                                        MovAcompanhamento.IMPRESSE = "X"
+                                        MovAcompanhamento.IMPRESSO = "X"
+                                        MovAcompanhamento.impresseWinVideo = "X"
+                                        MovAcompanhamento.impressoWinVideo = "X"
+                                        MovAcompanhamento.MAIOR = Prodacomp.Maior
+                                        MovAcompanhamento.MAQUINO = VMaquina
+                                        MovAcompanhamento.NOMEPROD = Prodacomp.NOME
+                                        MovAcompanhamento.TIPO = "0"
 
-                                        MovAqui.WINVIDEO = ""
-                                        MovAqui.DESCRITIVO = ""
+                                        MovAcompanhamento.WINVIDEO = ""
+                                        MovAcompanhamento.DESCRITIVO = ""
 
-                                        MovAqui.INDICEAGRU = Chr(Letra)
-                                        temmate = True
+                                        MovAcompanhamento.INDICEAGRU = Chr(Letra)
+                                        TemAcompanhamento = True
 
-                                        ListaMovAgrupa.Add(MovAqui)
+                                        ListaMovAgrupa.Add(MovAcompanhamento)
 
                                     Else
                                         Mov.OBS += "\" & Xacompanhamentos.DESCRICAO
@@ -592,7 +592,7 @@ Public Class Funcoes
 
                         End If
 
-                        If temmate = True Then
+                        If TemAcompanhamento = True Then
                             For Each prods In ListaMovAgrupa
                                 TMoventra.Add(prods)
                             Next
@@ -630,14 +630,14 @@ Public Class Funcoes
 
                                     If Prodacomp.CODIGO > 0 Then
 
-                                        Dim MovAqui As New MovEntra
+                                        Dim MovAcompanhamento As New MovEntra
 
-                                        MovAqui.idvinculo = Xacompanhamentos.IdVinculo
+                                        MovAcompanhamento.idvinculo = Xacompanhamentos.IdVinculo
 
 
-                                        MovAqui.NUMERO = NumeroReal
-                                        MovAqui.PRODUTO = Prodacomp.CODIGO
-                                        MovAqui.MAIOR = Prodacomp.Maior
+                                        MovAcompanhamento.NUMERO = NumeroReal
+                                        MovAcompanhamento.PRODUTO = Prodacomp.CODIGO
+                                        MovAcompanhamento.MAIOR = Prodacomp.Maior
 
                                         If VConsumacao > 0 Then
 
@@ -649,68 +649,68 @@ Public Class Funcoes
                                                 ' QUANT 0.5.
                                                 If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5))) >= 0 Then
                                                     If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/2" Then
-                                                        MovAqui.QUANT = 0.5
+                                                        MovAcompanhamento.QUANT = 0.5
                                                     ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/3" Then
                                                         ' The first third of an item (NumeroReal still 0) is
                                                         ' booked as 0.334 and later thirds as 0.333, so
                                                         ' three thirds add up to exactly 1.000.
                                                         If NumeroReal = 0 Then
-                                                            MovAqui.QUANT = 0.334
+                                                            MovAcompanhamento.QUANT = 0.334
                                                         Else
-                                                            MovAqui.QUANT = 0.333
+                                                            MovAcompanhamento.QUANT = 0.333
                                                         End If
                                                     ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/4" Then
-                                                        MovAqui.QUANT = 0.25
+                                                        MovAcompanhamento.QUANT = 0.25
 
                                                     ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/5" Then
-                                                        MovAqui.QUANT = 0.2
+                                                        MovAcompanhamento.QUANT = 0.2
                                                     ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "3/4" Then
-                                                        MovAqui.QUANT = 0.75
+                                                        MovAcompanhamento.QUANT = 0.75
                                                     End If
 
 
                                                     ' Each fractional flavour line carries the item's
                                                     ' whole PRECOTOTAL as its value, not a share of it.
-                                                    MovAqui.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
-                                                    MovAqui.VALORREAL = MovAqui.VALOR
+                                                    MovAcompanhamento.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
+                                                    MovAcompanhamento.VALORREAL = MovAcompanhamento.VALOR
                                                     ' NUMERO was copied before this increment, so the
                                                     ' flavour lines of an item are numbered 0, 1, 2 in
                                                     ' order.
                                                     NumeroReal += 1
 
                                                 Else
-                                                    MovAqui.QUANT = 1
-                                                    MovAqui.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
-                                                    MovAqui.VALORREAL = MovAqui.VALOR
+                                                    MovAcompanhamento.QUANT = 1
+                                                    MovAcompanhamento.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
+                                                    MovAcompanhamento.VALORREAL = MovAcompanhamento.VALOR
                                                 End If
                                             Else
 
                                                 If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5))) >= 0 Then
                                                     If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/2" Then
-                                                        MovAqui.QUANT = 0.5
+                                                        MovAcompanhamento.QUANT = 0.5
                                                     ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/3" Then
                                                         If NumeroReal = 0 Then
-                                                            MovAqui.QUANT = 0.334
+                                                            MovAcompanhamento.QUANT = 0.334
                                                         Else
-                                                            MovAqui.QUANT = 0.333
+                                                            MovAcompanhamento.QUANT = 0.333
                                                         End If
                                                     ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/4" Then
-                                                        MovAqui.QUANT = 0.25
+                                                        MovAcompanhamento.QUANT = 0.25
 
                                                     ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/5" Then
-                                                        MovAqui.QUANT = 0.2
+                                                        MovAcompanhamento.QUANT = 0.2
                                                     ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "3/4" Then
-                                                        MovAqui.QUANT = 0.75
+                                                        MovAcompanhamento.QUANT = 0.75
                                                     End If
 
-                                                    MovAqui.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
-                                                    MovAqui.VALORREAL = MovAqui.VALOR
+                                                    MovAcompanhamento.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
+                                                    MovAcompanhamento.VALORREAL = MovAcompanhamento.VALOR
                                                     NumeroReal += 1
 
                                                 Else
-                                                    MovAqui.QUANT = 1
-                                                    MovAqui.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
-                                                    MovAqui.VALORREAL = MovAqui.VALOR
+                                                    MovAcompanhamento.QUANT = 1
+                                                    MovAcompanhamento.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
+                                                    MovAcompanhamento.VALORREAL = MovAcompanhamento.VALOR
                                                 End If
 
                                             End If
@@ -719,90 +719,90 @@ Public Class Funcoes
                                             ' Without a flavour share, a line starts at quantity
                                             ' 1, and only a fraction in the description changes
                                             ' it.
-                                            MovAqui.QUANT = 1
+                                            MovAcompanhamento.QUANT = 1
 
 
                                             If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5))) >= 0 Then
                                                 If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/2" Then
-                                                    MovAqui.QUANT = 0.5
+                                                    MovAcompanhamento.QUANT = 0.5
                                                 ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/3" Then
                                                     If NumeroReal = 0 Then
-                                                        MovAqui.QUANT = 0.334
+                                                        MovAcompanhamento.QUANT = 0.334
                                                     Else
-                                                        MovAqui.QUANT = 0.333
+                                                        MovAcompanhamento.QUANT = 0.333
                                                     End If
                                                 ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/4" Then
-                                                    MovAqui.QUANT = 0.25
+                                                    MovAcompanhamento.QUANT = 0.25
 
                                                 ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/5" Then
-                                                    MovAqui.QUANT = 0.2
+                                                    MovAcompanhamento.QUANT = 0.2
                                                 ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "3/4" Then
-                                                    MovAqui.QUANT = 0.75
+                                                    MovAcompanhamento.QUANT = 0.75
                                                 End If
 
                                                 NumeroReal += 1
-                                                MovAqui.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
-                                                MovAqui.VALORREAL = MovAqui.VALOR
+                                                MovAcompanhamento.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
+                                                MovAcompanhamento.VALORREAL = MovAcompanhamento.VALOR
                                             Else
-                                                MovAqui.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
-                                                MovAqui.VALORREAL = MovAqui.VALOR
+                                                MovAcompanhamento.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
+                                                MovAcompanhamento.VALORREAL = MovAcompanhamento.VALOR
                                             End If
 
 
-                                            MovAqui.MAIOR = mCstr(Prodacomp.Maior)
-                                            If MovAqui.MAIOR = "S" And (MovAqui.QUANT >= 1 Or MovAqui.QUANT = 0) Then
-                                                MovAqui.MAIOR = "N"
+                                            MovAcompanhamento.MAIOR = mCstr(Prodacomp.Maior)
+                                            If MovAcompanhamento.MAIOR = "S" And (MovAcompanhamento.QUANT >= 1 Or MovAcompanhamento.QUANT = 0) Then
+                                                MovAcompanhamento.MAIOR = "N"
                                             End If
                                         End If
-                                        MovAqui.Aplicacao = "I"
-                                    MovAqui.CLIENTE = XEntrega.CLIENTE
-                                    MovAqui.DATAC = XEntrega.DATAC
-                                    MovAqui.EMPRESA = "1"
-                                    MovAqui.FUNCIONAR = Operador
-                                    MovAqui.HORA = Mid((Now.TimeOfDay).ToString, 1, 5)
-                                    MovAqui.NomeVended = NomeOperador
-                                    MovAqui.OBS = NumeroRealChar
+                                        MovAcompanhamento.Aplicacao = "I"
+                                    MovAcompanhamento.CLIENTE = XEntrega.CLIENTE
+                                    MovAcompanhamento.DATAC = XEntrega.DATAC
+                                    MovAcompanhamento.EMPRESA = "1"
+                                    MovAcompanhamento.FUNCIONAR = Operador
+                                    MovAcompanhamento.HORA = Mid((Now.TimeOfDay).ToString, 1, 5)
+                                    MovAcompanhamento.NomeVended = NomeOperador
+                                    MovAcompanhamento.OBS = NumeroRealChar
                                     ' Counter pickups (RETIRARBALCAO "S") and OBSCLI notes
                                     ' containing "Vem Buscar" add "Vem Buscar\" to the end of the
                                     ' line note.
                                     If XEntrega.OBSCLI.IndexOf("Vem Buscar") >= 0 Or XEntrega.RETIRARBALCAO = "S" Then
-                                        MovAqui.OBS += "Vem Buscar\"
+                                        MovAcompanhamento.OBS += "Vem Buscar\"
                                     End If
-                                    MovAqui.PROCESSADO = "N"
-                                    MovAqui.CANCELA = ""
-                                    MovAqui.CODOBS = ""
-                                    MovAqui.COMBO = ""
-                                    MovAqui.COZA = mCstr(Prodacomp.COZINHA)
-                                    MovAqui.COZB = mCstr(Prodacomp.COZINHE)
-                                    MovAqui.COZC = mCstr(Prodacomp.COZINHI)
-                                    MovAqui.DEPART = mCstr(Prodacomp.DEPART)
-                                    MovAqui.FISCAL = mCstr(Prodacomp.FISCAL)
-                                    MovAqui.GRUPO = ""
-                                    MovAqui.IMPRA = mCstr(Prodacomp.IMPRESSO)
-                                    MovAqui.IMPRB = mCstr(Prodacomp.IMPRESSE)
-                                    MovAqui.IMPRC = mCstr(Prodacomp.IMPRESSI)
-                                    MovAqui.IMPRESSE = "X"
-                                    MovAqui.IMPRESSO = "X"
-                                    MovAqui.IMPRESSI = "X"
-                                    MovAqui.impresseWinVideo = "X"
-                                    MovAqui.impressoWinVideo = "X"
-                                    MovAqui.MAIOR = Prodacomp.Maior
-                                    If MovAqui.MAIOR = "S" And (MovAqui.QUANT >= 1 Or MovAqui.QUANT = 0) Then
-                                        MovAqui.MAIOR = "N"
+                                    MovAcompanhamento.PROCESSADO = "N"
+                                    MovAcompanhamento.CANCELA = ""
+                                    MovAcompanhamento.CODOBS = ""
+                                    MovAcompanhamento.COMBO = ""
+                                    MovAcompanhamento.COZA = mCstr(Prodacomp.COZINHA)
+                                    MovAcompanhamento.COZB = mCstr(Prodacomp.COZINHE)
+                                    MovAcompanhamento.COZC = mCstr(Prodacomp.COZINHI)
+                                    MovAcompanhamento.DEPART = mCstr(Prodacomp.DEPART)
+                                    MovAcompanhamento.FISCAL = mCstr(Prodacomp.FISCAL)
+                                    MovAcompanhamento.GRUPO = ""
+                                    MovAcompanhamento.IMPRA = mCstr(Prodacomp.IMPRESSO)
+                                    MovAcompanhamento.IMPRB = mCstr(Prodacomp.IMPRESSE)
+                                    MovAcompanhamento.IMPRC = mCstr(Prodacomp.IMPRESSI)
+                                    MovAcompanhamento.IMPRESSE = "X"
+                                    MovAcompanhamento.IMPRESSO = "X"
+                                    MovAcompanhamento.IMPRESSI = "X"
+                                    MovAcompanhamento.impresseWinVideo = "X"
+                                    MovAcompanhamento.impressoWinVideo = "X"
+                                    MovAcompanhamento.MAIOR = Prodacomp.Maior
+                                    If MovAcompanhamento.MAIOR = "S" And (MovAcompanhamento.QUANT >= 1 Or MovAcompanhamento.QUANT = 0) Then
+                                        MovAcompanhamento.MAIOR = "N"
                                     End If
-                                    MovAqui.MAQUINO = VMaquina
-                                    MovAqui.NOMEPROD = mCstr(Prodacomp.NOME)
-                                    MovAqui.TIPO = "0"
+                                    MovAcompanhamento.MAQUINO = VMaquina
+                                    MovAcompanhamento.NOMEPROD = mCstr(Prodacomp.NOME)
+                                    MovAcompanhamento.TIPO = "0"
 
-                                    MovAqui.WINVIDEO = ""
-                                    MovAqui.DESCRITIVO = Prodacomp.NOME
+                                    MovAcompanhamento.WINVIDEO = ""
+                                    MovAcompanhamento.DESCRITIVO = Prodacomp.NOME
 
-                                    MovAqui.INDICEAGRU = Chr(Letra)
+                                    MovAcompanhamento.INDICEAGRU = Chr(Letra)
 
 
-                                    MovAqui.VALOBS = 0
+                                    MovAcompanhamento.VALOBS = 0
 
-                                    TMoventra.Add(MovAqui)
+                                    TMoventra.Add(MovAcompanhamento)
 
 
                                     End If
@@ -835,106 +835,106 @@ Public Class Funcoes
 
                                     If Prodacomp.CODIGO > 0 Then
 
-                                        Dim MovAqui As New MovEntra
+                                        Dim MovAcompanhamento As New MovEntra
 
                                         ' The add-on IdVinculo was set to the item counter in the
                                         ' first add-on loop, so these lines share the item's link
                                         ' id.
-                                        MovAqui.idvinculo = Xacompanhamentos.IdVinculo
+                                        MovAcompanhamento.idvinculo = Xacompanhamentos.IdVinculo
 
 
-                                        MovAqui.NUMERO = NumeroReal
-                                        MovAqui.PRODUTO = Prodacomp.CODIGO
-                                        MovAqui.MAIOR = Prodacomp.Maior
+                                        MovAcompanhamento.NUMERO = NumeroReal
+                                        MovAcompanhamento.PRODUTO = Prodacomp.CODIGO
+                                        MovAcompanhamento.MAIOR = Prodacomp.Maior
 
 
                                         ' The quantity starts at the item quantity, and a fraction
                                         ' in the description replaces it.
-                                        MovAqui.QUANT = mCdec(XItem.QUANTIDADE)
+                                        MovAcompanhamento.QUANT = mCdec(XItem.QUANTIDADE)
 
                                         If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5))) >= 0 Then
                                             If RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/2" Then
-                                                MovAqui.QUANT = 0.5
+                                                MovAcompanhamento.QUANT = 0.5
                                             ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/3" Then
                                                 If NumeroReal = 0 Then
-                                                    MovAqui.QUANT = 0.334
+                                                    MovAcompanhamento.QUANT = 0.334
                                                 Else
-                                                    MovAqui.QUANT = 0.333
+                                                    MovAcompanhamento.QUANT = 0.333
                                                 End If
                                             ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/4" Then
-                                                MovAqui.QUANT = 0.25
+                                                MovAcompanhamento.QUANT = 0.25
 
                                             ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "1/5" Then
-                                                MovAqui.QUANT = 0.2
+                                                MovAcompanhamento.QUANT = 0.2
                                             ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(Xacompanhamentos.DESCRICAO), 1, 5)) = "3/4" Then
-                                                MovAqui.QUANT = 0.75
+                                                MovAcompanhamento.QUANT = 0.75
                                             End If
 
                                             NumeroReal += 1
 
 
-                                            MovAqui.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
-                                            MovAqui.VALORREAL = MovAqui.VALOR
+                                            MovAcompanhamento.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
+                                            MovAcompanhamento.VALORREAL = MovAcompanhamento.VALOR
                                         Else
-                                            MovAqui.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
-                                            MovAqui.VALORREAL = MovAqui.VALOR
+                                            MovAcompanhamento.VALOR = mCdec(RetornaValorFormatado(XItem.PRECOTOTAL, False))
+                                            MovAcompanhamento.VALORREAL = MovAcompanhamento.VALOR
                                         End If
 
 
-                                        MovAqui.MAIOR = mCstr(Prodacomp.Maior)
-                                        If MovAqui.MAIOR = "S" And (MovAqui.QUANT >= 1 Or MovAqui.QUANT = 0) Then
-                                            MovAqui.MAIOR = "N"
+                                        MovAcompanhamento.MAIOR = mCstr(Prodacomp.Maior)
+                                        If MovAcompanhamento.MAIOR = "S" And (MovAcompanhamento.QUANT >= 1 Or MovAcompanhamento.QUANT = 0) Then
+                                            MovAcompanhamento.MAIOR = "N"
                                         End If
-                                        MovAqui.Aplicacao = "I"
-                                        MovAqui.CLIENTE = XEntrega.CLIENTE
-                                        MovAqui.DATAC = XEntrega.DATAC
-                                        MovAqui.EMPRESA = "1"
-                                        MovAqui.FUNCIONAR = Operador
-                                        MovAqui.HORA = Mid((Now.TimeOfDay).ToString, 1, 5)
-                                        MovAqui.NomeVended = NomeOperador
-                                        MovAqui.OBS = NumeroRealChar
+                                        MovAcompanhamento.Aplicacao = "I"
+                                        MovAcompanhamento.CLIENTE = XEntrega.CLIENTE
+                                        MovAcompanhamento.DATAC = XEntrega.DATAC
+                                        MovAcompanhamento.EMPRESA = "1"
+                                        MovAcompanhamento.FUNCIONAR = Operador
+                                        MovAcompanhamento.HORA = Mid((Now.TimeOfDay).ToString, 1, 5)
+                                        MovAcompanhamento.NomeVended = NomeOperador
+                                        MovAcompanhamento.OBS = NumeroRealChar
                                         If XEntrega.OBSCLI.IndexOf("Vem Buscar") >= 0 Or XEntrega.RETIRARBALCAO = "S" Then
                                             If NumeroRealChar.Length > 0 Then
-                                                MovAqui.OBS = NumeroRealChar & "\Vem Buscar\"
+                                                MovAcompanhamento.OBS = NumeroRealChar & "\Vem Buscar\"
                                             Else
-                                                MovAqui.OBS = "Vem Buscar\"
+                                                MovAcompanhamento.OBS = "Vem Buscar\"
                                             End If
                                         End If
-                                        MovAqui.PROCESSADO = "N"
-                                        MovAqui.CANCELA = ""
-                                        MovAqui.CODOBS = ""
-                                        MovAqui.COMBO = ""
-                                        MovAqui.COZA = mCstr(Prodacomp.COZINHA)
-                                        MovAqui.COZB = mCstr(Prodacomp.COZINHE)
-                                        MovAqui.COZC = mCstr(Prodacomp.COZINHI)
-                                        MovAqui.DEPART = mCstr(Prodacomp.DEPART)
-                                        MovAqui.FISCAL = mCstr(Prodacomp.FISCAL)
-                                        MovAqui.GRUPO = ""
-                                        MovAqui.IMPRA = mCstr(Prodacomp.IMPRESSO)
-                                        MovAqui.IMPRB = mCstr(Prodacomp.IMPRESSE)
-                                        MovAqui.IMPRC = mCstr(Prodacomp.IMPRESSI)
-                                        MovAqui.IMPRESSE = "X"
-                                        MovAqui.IMPRESSO = "X"
-                                        MovAqui.IMPRESSI = "X"
-                                        MovAqui.impresseWinVideo = "X"
-                                        MovAqui.impressoWinVideo = "X"
-                                        MovAqui.MAIOR = Prodacomp.Maior
-                                        If MovAqui.MAIOR = "S" And (MovAqui.QUANT >= 1 Or MovAqui.QUANT = 0) Then
-                                            MovAqui.MAIOR = "N"
+                                        MovAcompanhamento.PROCESSADO = "N"
+                                        MovAcompanhamento.CANCELA = ""
+                                        MovAcompanhamento.CODOBS = ""
+                                        MovAcompanhamento.COMBO = ""
+                                        MovAcompanhamento.COZA = mCstr(Prodacomp.COZINHA)
+                                        MovAcompanhamento.COZB = mCstr(Prodacomp.COZINHE)
+                                        MovAcompanhamento.COZC = mCstr(Prodacomp.COZINHI)
+                                        MovAcompanhamento.DEPART = mCstr(Prodacomp.DEPART)
+                                        MovAcompanhamento.FISCAL = mCstr(Prodacomp.FISCAL)
+                                        MovAcompanhamento.GRUPO = ""
+                                        MovAcompanhamento.IMPRA = mCstr(Prodacomp.IMPRESSO)
+                                        MovAcompanhamento.IMPRB = mCstr(Prodacomp.IMPRESSE)
+                                        MovAcompanhamento.IMPRC = mCstr(Prodacomp.IMPRESSI)
+                                        MovAcompanhamento.IMPRESSE = "X"
+                                        MovAcompanhamento.IMPRESSO = "X"
+                                        MovAcompanhamento.IMPRESSI = "X"
+                                        MovAcompanhamento.impresseWinVideo = "X"
+                                        MovAcompanhamento.impressoWinVideo = "X"
+                                        MovAcompanhamento.MAIOR = Prodacomp.Maior
+                                        If MovAcompanhamento.MAIOR = "S" And (MovAcompanhamento.QUANT >= 1 Or MovAcompanhamento.QUANT = 0) Then
+                                            MovAcompanhamento.MAIOR = "N"
                                         End If
-                                        MovAqui.MAQUINO = VMaquina
-                                        MovAqui.NOMEPROD = mCstr(Prodacomp.NOME)
-                                        MovAqui.TIPO = "0"
+                                        MovAcompanhamento.MAQUINO = VMaquina
+                                        MovAcompanhamento.NOMEPROD = mCstr(Prodacomp.NOME)
+                                        MovAcompanhamento.TIPO = "0"
 
-                                        MovAqui.WINVIDEO = ""
-                                        MovAqui.DESCRITIVO = Prodacomp.NOME
+                                        MovAcompanhamento.WINVIDEO = ""
+                                        MovAcompanhamento.DESCRITIVO = Prodacomp.NOME
 
-                                        MovAqui.INDICEAGRU = Chr(Letra)
+                                        MovAcompanhamento.INDICEAGRU = Chr(Letra)
 
 
-                                        MovAqui.VALOBS = 0
+                                        MovAcompanhamento.VALOBS = 0
 
-                                        TMoventra.Add(MovAqui)
+                                        TMoventra.Add(MovAcompanhamento)
 
 
                                     End If

@@ -659,7 +659,7 @@ Namespace IFoodMerchantAPI
 
                                             ' One subitem is created per unit of the option
                                             ' quantity, each with Quantidade 1.
-                                            For Sund As Integer = 1 To mCdec(Opt.quantity) Step 1
+                                            For Unidade As Integer = 1 To mCdec(Opt.quantity) Step 1
 
                                                 Dim SubItemPadrao As New SubItemPadrao
 

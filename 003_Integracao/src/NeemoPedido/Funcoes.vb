@@ -307,7 +307,7 @@ Public Class Funcoes
 
                             ' Items whose ref or variation ref resolves to a registered product
                             ' follow this branch. The Else branch gives the item no line of its
-                            ' own and records its complements, priced from precospom.
+                            ' own and records its complements, priced from PrecoUnitarioItem.
                             If (RetornaSomenteNumero(item.ref).Length > 0 And ProdTaltaTix.RetornaProduto(RetornaSomenteNumero(item.ref), 1, "", 0, "", Nothing, False, False).CODIGO > 0) Or (RetornaSomenteNumero(item.variacao_ref).Length > 0 And ProdTaltaTix.RetornaProduto(RetornaSomenteNumero(item.variacao_ref), 1, "", 0, "", Nothing, False, False).CODIGO > 0) Then
                                 Dim XRefProd As String = ""
                                 If RetornaSomenteNumero(item.ref).Length > 0 Then
@@ -545,16 +545,16 @@ Public Class Funcoes
                                 End If
 
                             Else
-                                Dim precospom As Double = 0
-                                ' precospom is the unit price of an item without a product. It is
+                                Dim PrecoUnitarioItem As Double = 0
+                                ' PrecoUnitarioItem is the unit price of an item without a product. It is
                                 ' the item total, or the sum of the complement totals when that
                                 ' total is 0.
-                                precospom = mCdec(item.total.Replace(",", "").Replace(".", ","))
+                                PrecoUnitarioItem = mCdec(item.total.Replace(",", "").Replace(".", ","))
 
-                                If precospom = 0 Then
+                                If PrecoUnitarioItem = 0 Then
                                     If item.ComplementCategories IsNot Nothing Then
                                         If item.ComplementCategories.Count > 0 Then
-                                            precospom = item.ComplementCategories.Sum(Function(e) e.Complements.Sum(Function(z) mCdec(z.total)))
+                                            PrecoUnitarioItem = item.ComplementCategories.Sum(Function(e) e.Complements.Sum(Function(z) mCdec(z.total)))
                                         End If
                                     End If
                                 End If
@@ -621,7 +621,7 @@ Public Class Funcoes
                                                                 XItemC.IdVinculo = ContVinculo
                                                                 XItemC.ref = mCstr(compl.ref)
                                                                 XItemC.name = mCstr(compl.title)
-                                                                If precospom > 0 Then
+                                                                If PrecoUnitarioItem > 0 Then
 
                                                                     ' A fraction in the flavour title takes priority
                                                                     ' over the part count: "1/2" → 0.5, "1/3" → 0.33,
@@ -645,10 +645,10 @@ Public Class Funcoes
                                                                     End If
 
                                                                     ' With a unit price, every flavour line carries the
-                                                                    ' whole precospom as both price and total. The share
+                                                                    ' whole PrecoUnitarioItem as both price and total. The share
                                                                     ' is carried only in the quantity.
-                                                                    XItemC.total = precospom
-                                                                    XItemC.price = precospom
+                                                                    XItemC.total = PrecoUnitarioItem
+                                                                    XItemC.price = PrecoUnitarioItem
                                                                 Else
                                                                     ' Without a unit price, the flavour keeps its own
                                                                     ' price, quantity and total as received.
@@ -670,27 +670,27 @@ Public Class Funcoes
                                                                     XItemC.price = 0
                                                                     XItemC.total = 0
                                                                 Else
-                                                                    If precospom > 0 Then
+                                                                    If PrecoUnitarioItem > 0 Then
                                                                         ' If this unit's lines collected so far already reach
-                                                                        ' precospom, within a 0.05 tolerance for rounding,
+                                                                        ' PrecoUnitarioItem, within a 0.05 tolerance for rounding,
                                                                         ' the complement keeps its own prices. Otherwise
-                                                                        ' precospom is spread evenly over the item's
-                                                                        ' referenced complements: total = precospom ÷ count
-                                                                        ' and price = total ÷ quantity. Example: precospom
+                                                                        ' PrecoUnitarioItem is spread evenly over the item's
+                                                                        ' referenced complements: total = PrecoUnitarioItem ÷ count
+                                                                        ' and price = total ÷ quantity. Example: PrecoUnitarioItem
                                                                         ' 30.00, three referenced complements and quantity 2
                                                                         ' give a total of 10.00 and a price of 5.00.
-                                                                        If listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + 0.05 >= precospom Then
+                                                                        If listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + 0.05 >= PrecoUnitarioItem Then
                                                                             XItemC.price = mCdec(compl.price_un.Replace(".", ","))
                                                                             XItemC.total = mCdec(compl.total.Replace(".", ","))
                                                                         Else
                                                                             If mCint(item.ComplementCategories.Sum(Function(e) e.Complements.Where(Function(z) z.ref.Trim.Length > 0).Count), 0) > 0 And mCdec(compl.quantity.Replace(".", ",")) > 0 Then
-                                                                                XItemC.price = precospom / item.ComplementCategories.Sum(Function(e) e.Complements.Where(Function(z) z.ref.Trim.Length > 0).Count) / mCdec(compl.quantity.Replace(".", ","))
-                                                                                XItemC.total = precospom / item.ComplementCategories.Sum(Function(e) e.Complements.Where(Function(z) z.ref.Trim.Length > 0).Count)
+                                                                                XItemC.price = PrecoUnitarioItem / item.ComplementCategories.Sum(Function(e) e.Complements.Where(Function(z) z.ref.Trim.Length > 0).Count) / mCdec(compl.quantity.Replace(".", ","))
+                                                                                XItemC.total = PrecoUnitarioItem / item.ComplementCategories.Sum(Function(e) e.Complements.Where(Function(z) z.ref.Trim.Length > 0).Count)
 
                                                                             Else
                                                                                 If mCdec(compl.quantity.Replace(".", ",")) > 0 Then
-                                                                                    XItemC.price = precospom / mCdec(compl.quantity.Replace(".", ","))
-                                                                                    XItemC.total = precospom
+                                                                                    XItemC.price = PrecoUnitarioItem / mCdec(compl.quantity.Replace(".", ","))
+                                                                                    XItemC.total = PrecoUnitarioItem
 
                                                                                 End If
 
@@ -703,15 +703,15 @@ Public Class Funcoes
                                                                     End If
 
                                                                     ' If this line would push the running sum past
-                                                                    ' precospom, its total is cut by the excess and its
+                                                                    ' PrecoUnitarioItem, its total is cut by the excess and its
                                                                     ' price recomputed. Example: lines summing 25.00,
-                                                                    ' this total 10.00 and precospom 30.00 give an
+                                                                    ' this total 10.00 and PrecoUnitarioItem 30.00 give an
                                                                     ' excess of 5.00, so the total becomes 5.00.
-                                                                    If listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + 0.05 < precospom Then
+                                                                    If listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + 0.05 < PrecoUnitarioItem Then
 
-                                                                        If listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + CDbl(XItemC.total) > precospom Then
+                                                                        If listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + CDbl(XItemC.total) > PrecoUnitarioItem Then
 
-                                                                            Dim valresto As Double = listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + mCdec(XItemC.total) - precospom
+                                                                            Dim valresto As Double = listaItem.Where(Function(e) e.IdVinculo = ContVinculo).Sum(Function(e) Math.Round(CDbl(e.total), 2)) + mCdec(XItemC.total) - PrecoUnitarioItem
 
                                                                             XItemC.total = CDbl(XItemC.total) - valresto
 
@@ -1338,7 +1338,7 @@ Public Class Funcoes
                             For J As Integer = 1 To CInt(mCdec(RetornaValorFormatado(itemProdPromo.quantity, False)))
                                 Dim ProdTaltaTixPromo As New ProdutoTaltatix
 
-                                Dim precosubin As Decimal = CDec(item.Products.Count(Function(u) TemNumeroESomenteNumero(mCstr(u.ref)) AndAlso mCint(RetornaSomenteNumero(mCstr(u.ref)), 0) > 0 AndAlso ProdTaltaTixPromo.RetornaProduto(RetornaSomenteNumero(mCstr(u.ref)), 1, "", 0, "", ProdTaltaTixPromo, False, False).CODIGO > 0 AndAlso ProdTaltaTixPromo.Vinculo.Trim.ToUpper = "PIZZAS"))
+                                Dim QtdeSabores As Decimal = CDec(item.Products.Count(Function(u) TemNumeroESomenteNumero(mCstr(u.ref)) AndAlso mCint(RetornaSomenteNumero(mCstr(u.ref)), 0) > 0 AndAlso ProdTaltaTixPromo.RetornaProduto(RetornaSomenteNumero(mCstr(u.ref)), 1, "", 0, "", ProdTaltaTixPromo, False, False).CODIGO > 0 AndAlso ProdTaltaTixPromo.Vinculo.Trim.ToUpper = "PIZZAS"))
                                 ProdTaltaTixPromo = New ProdutoTaltatix
 
                                 If TemNumeroESomenteNumero(mCstr(itemProdPromo.ref)) Then
@@ -1357,13 +1357,13 @@ Public Class Funcoes
 
                                     xMoventraPROMOCAO.VALORREAL = xMoventraPROMOCAO.VALOR
                                     xMoventraPROMOCAO.PRODUTO = ProdTaltaTixPromo.CODIGO
-                                    If precosubin = 2 Then
+                                    If QtdeSabores = 2 Then
                                         xMoventraPROMOCAO.QUANT = 0.5
-                                    ElseIf precosubin = 3 Then
+                                    ElseIf QtdeSabores = 3 Then
                                         xMoventraPROMOCAO.QUANT = 0.333
-                                    ElseIf precosubin = 4 Then
+                                    ElseIf QtdeSabores = 4 Then
                                         xMoventraPROMOCAO.QUANT = 0.25
-                                    ElseIf precosubin = 5 Then
+                                    ElseIf QtdeSabores = 5 Then
                                         xMoventraPROMOCAO.QUANT = 0.2
                                     Else
                                         xMoventraPROMOCAO.QUANT = 1

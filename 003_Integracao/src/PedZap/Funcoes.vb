@@ -171,7 +171,7 @@ Public Class Funcoes
                 ' One line is built per unit, and Quantidade holds the fraction rather than the
                 ' platform quantity. A quantity of 0 or below builds no line; 1.5 runs once (1 to
                 ' 1.5, step 1).
-                For jjx As Decimal = 1 To mCdec(RetornaValorFormatado(p.ite_quantidade, False))
+                For Unidade As Decimal = 1 To mCdec(RetornaValorFormatado(p.ite_quantidade, False))
                     Dim TProduto As New ProdutoTaltatix
                     If TemNumeroESomenteNumero(mCstr(p.ite_sku).Trim()) = True AndAlso RetornaSomenteNumero(mCstr(p.ite_sku)).Length > 0 Then
                         TProduto = TProduto.RetornaProduto(RetornaSomenteNumero(p.ite_sku), 1, "", 0, "FORM1", Nothing, False, False)
@@ -185,31 +185,31 @@ Public Class Funcoes
                         Dim xsublist = New List(Of SubItemPadrao)
                         j += 1
                         'Se não tiver perguntas ou se for cada resposta vira item
-                        Dim ivbmm As Integer = 0
-                        ' ivbmm is the fraction divisor (2 to 5) taken from the first answer that
+                        Dim FatorDivisao As Integer = 0
+                        ' FatorDivisao is the fraction divisor (2 to 5) taken from the first answer that
                         ' has one; it stays 0 when no answer gives one. The check after the inner
                         ' loop also stops the outer loop once a divisor is found.
                         If Not p.perguntas Is Nothing Then
                         For Each pp In p.perguntas
                             If Not pp.respostas Is Nothing Then
 
-                                For Each jh In pp.respostas
-                                    If mCstr(jh.res_fatordivisao) = "2" Then
-                                        ivbmm = 2
+                                For Each RespostaPergunta In pp.respostas
+                                    If mCstr(RespostaPergunta.res_fatordivisao) = "2" Then
+                                        FatorDivisao = 2
                                         Exit For
-                                    ElseIf mCstr(jh.res_fatordivisao) = "3" Then
-                                        ivbmm = 3
+                                    ElseIf mCstr(RespostaPergunta.res_fatordivisao) = "3" Then
+                                        FatorDivisao = 3
                                         Exit For
-                                    ElseIf mCstr(jh.res_fatordivisao) = "4" Then
-                                        ivbmm = 4
+                                    ElseIf mCstr(RespostaPergunta.res_fatordivisao) = "4" Then
+                                        FatorDivisao = 4
                                         Exit For
-                                    ElseIf mCstr(jh.res_fatordivisao) = "5" Then
-                                        ivbmm = 5
+                                    ElseIf mCstr(RespostaPergunta.res_fatordivisao) = "5" Then
+                                        FatorDivisao = 5
                                         Exit For
                                     End If
                                 Next
                             End If
-                            If ivbmm > 0 Then Exit For
+                            If FatorDivisao > 0 Then Exit For
                         Next
                         End If
 
@@ -218,19 +218,19 @@ Public Class Funcoes
                         ' A pizza fraction comes from the title prefix ("1/2" to "1/5") or from
                         ' the divisor when the product is a pizza. Thirds use 0.333, so three
                         ' thirds of a 60.00 pizza total 3 × 0.333 × 60.00 = 59.94.
-                        If mid(mCstr(p.ite_titulo).Trim(), 1, 3) = "1/2" Or (ivbmm = 2 And TProduto.Vinculo.Trim.ToUpper = "PIZZAS") Then
+                        If mid(mCstr(p.ite_titulo).Trim(), 1, 3) = "1/2" Or (FatorDivisao = 2 And TProduto.Vinculo.Trim.ToUpper = "PIZZAS") Then
                             vitem.Quantidade = 0.5
                             vitem.Vinculo = "PIZZAS"
                             vitem.EhPizza = True
-                        ElseIf mid(mCstr(p.ite_titulo).Trim(), 1, 3) = "1/3" Or (ivbmm = 3 And TProduto.Vinculo.Trim.ToUpper = "PIZZAS") Then
+                        ElseIf mid(mCstr(p.ite_titulo).Trim(), 1, 3) = "1/3" Or (FatorDivisao = 3 And TProduto.Vinculo.Trim.ToUpper = "PIZZAS") Then
                             vitem.Quantidade = 0.333
                             vitem.Vinculo = "PIZZAS"
                             vitem.EhPizza = True
-                        ElseIf mid(mCstr(p.ite_titulo).Trim(), 1, 3) = "1/4" Or (ivbmm = 4 And TProduto.Vinculo.Trim.ToUpper = "PIZZAS") Then
+                        ElseIf mid(mCstr(p.ite_titulo).Trim(), 1, 3) = "1/4" Or (FatorDivisao = 4 And TProduto.Vinculo.Trim.ToUpper = "PIZZAS") Then
                             vitem.Quantidade = 0.25
                             vitem.Vinculo = "PIZZAS"
                             vitem.EhPizza = True
-                        ElseIf mid(mCstr(p.ite_titulo).Trim(), 1, 3) = "1/5" Or (ivbmm = 5 And TProduto.Vinculo.Trim.ToUpper = "PIZZAS") Then
+                        ElseIf mid(mCstr(p.ite_titulo).Trim(), 1, 3) = "1/5" Or (FatorDivisao = 5 And TProduto.Vinculo.Trim.ToUpper = "PIZZAS") Then
                             vitem.Quantidade = 0.2
                             vitem.Vinculo = "PIZZAS"
                             vitem.EhPizza = True
@@ -260,31 +260,31 @@ Public Class Funcoes
                         If Not p.perguntas Is Nothing Then
                             For Each pp In p.perguntas
                                 If Not pp.respostas Is Nothing Then
-                                    For Each jh In pp.respostas
+                                    For Each RespostaPergunta In pp.respostas
                                         ' For a pizza in this branch, the very first answer is not
                                         ' added as a sub-item: its price becomes the item's unit
                                         ' price. ValorTotal keeps the value computed from
                                         ' ite_preco unless the highest-price pass below recomputes
                                         ' it.
                                         If Entrou = True And vitem.EhPizza Then
-                                            vitem.PrecoUnitario = mCdec(RetornaValorFormatado(jh.res_preco, False))
+                                            vitem.PrecoUnitario = mCdec(RetornaValorFormatado(RespostaPergunta.res_preco, False))
                                         Else
                                             Dim TProdutoGramatura As New ProdutoTaltatix
-                                            If TemNumeroESomenteNumero(mCstr(jh.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(jh.res_sku).Length > 0 Then
-                                                TProdutoGramatura = TProdutoGramatura.RetornaProduto(RetornaSomenteNumero(jh.res_sku), 1, "", 0, "FORM1", Nothing, False, False)
+                                            If TemNumeroESomenteNumero(mCstr(RespostaPergunta.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(RespostaPergunta.res_sku).Length > 0 Then
+                                                TProdutoGramatura = TProdutoGramatura.RetornaProduto(RetornaSomenteNumero(RespostaPergunta.res_sku), 1, "", 0, "FORM1", Nothing, False, False)
                                             End If
 
-                                            If TemNumeroESomenteNumero(mCstr(jh.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(mCstr(jh.res_sku)).Length > 0 AndAlso TProdutoGramatura.CODIGO > 0 Then 'Item Normal (Sem pergunta e não é uma letra O)
+                                            If TemNumeroESomenteNumero(mCstr(RespostaPergunta.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(mCstr(RespostaPergunta.res_sku)).Length > 0 AndAlso TProdutoGramatura.CODIGO > 0 Then 'Item Normal (Sem pergunta e não é uma letra O)
                                                 Dim subSubItem As New SubItemPadrao
                                                 If XEntrega.RETIRARBALCAO = "S" Then
                                                     subSubItem.Obs = "Vem Buscar" 'Para Aparecer na Cozinha
                                                 End If
-                                                subSubItem.CodigoPDV = RetornaSomenteNumero(mCstr(jh.res_sku))
+                                                subSubItem.CodigoPDV = RetornaSomenteNumero(mCstr(RespostaPergunta.res_sku))
                                                 subSubItem.IndiceAgru = Chr(j)
                                                 ' Answers get a fraction only when their own product
                                                 ' is a pizza. Other answers, such as extras, fall
                                                 ' through to quantity 1.
-                                                If ivbmm = 2 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
+                                                If FatorDivisao = 2 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
                                                     subSubItem.Quantidade = 0.5
                                                     subSubItem.Vinculo = "PIZZAS"
                                                     subSubItem.EhPizza = True
@@ -293,21 +293,21 @@ Public Class Funcoes
                                                     If pp.per_mediaponderada = False Then
                                                         subSubItem.CobrarPrecoDaMaior = True
                                                     End If
-                                                ElseIf ivbmm = 3 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
+                                                ElseIf FatorDivisao = 3 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
                                                     subSubItem.Quantidade = 0.333
                                                     subSubItem.Vinculo = "PIZZAS"
                                                     subSubItem.EhPizza = True
                                                     If pp.per_mediaponderada = False Then
                                                         subSubItem.CobrarPrecoDaMaior = True
                                                     End If
-                                                ElseIf ivbmm = 4 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
+                                                ElseIf FatorDivisao = 4 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
                                                     subSubItem.Quantidade = 0.25
                                                     subSubItem.Vinculo = "PIZZAS"
                                                     subSubItem.EhPizza = True
                                                     If pp.per_mediaponderada = False Then
                                                         subSubItem.CobrarPrecoDaMaior = True
                                                     End If
-                                                ElseIf ivbmm = 5 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
+                                                ElseIf FatorDivisao = 5 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
                                                     subSubItem.Quantidade = 0.2
                                                     subSubItem.Vinculo = "PIZZAS"
                                                     subSubItem.EhPizza = True
@@ -322,11 +322,11 @@ Public Class Funcoes
                                                     subSubItem.Quantidade = 1
                                                 End If
 
-                                                subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(jh.res_preco, False))
+                                                subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(RespostaPergunta.res_preco, False))
                                                 subSubItem.ValorTotal = subSubItem.PrecoUnitario * subSubItem.Quantidade
                                                 subSubItem.IdVinculo = IdAgrupador
-                                                subSubItem.Nome = mCstr(jh.res_titulo)
-                                                subSubItem.Descricao = mCstr(jh.res_titulo)
+                                                subSubItem.Nome = mCstr(RespostaPergunta.res_titulo)
+                                                subSubItem.Descricao = mCstr(RespostaPergunta.res_titulo)
                                                 ' The item's own flag is added here to whatever the
                                                 ' per-question checks above set, so in this branch a
                                                 ' sub-item is charged at the highest price when the
@@ -340,17 +340,17 @@ Public Class Funcoes
                                                 ' quantity 1, no PDV code, and its price only when
                                                 ' positive.
                                                 Dim subSubItem As New SubItemPadrao
-                                                subSubItem.Nome = mCstr(jh.res_titulo)
+                                                subSubItem.Nome = mCstr(RespostaPergunta.res_titulo)
                                                 subSubItem.CodigoPDV = ""
                                                 subSubItem.IndiceAgru = Chr(j)
                                                 subSubItem.Quantidade = 1
-                                                If mCdec(RetornaValorFormatado(jh.res_preco, False)) > 0 Then
-                                                    subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(jh.res_preco, False))
+                                                If mCdec(RetornaValorFormatado(RespostaPergunta.res_preco, False)) > 0 Then
+                                                    subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(RespostaPergunta.res_preco, False))
                                                 End If
                                                 subSubItem.ValorTotal = subSubItem.PrecoUnitario * subSubItem.Quantidade
                                                 subSubItem.IdVinculo = IdAgrupador
-                                                subSubItem.Nome = mCstr(jh.res_titulo)
-                                                subSubItem.Descricao = mCstr(jh.res_titulo)
+                                                subSubItem.Nome = mCstr(RespostaPergunta.res_titulo)
+                                                subSubItem.Descricao = mCstr(RespostaPergunta.res_titulo)
 
                                                 xsublist.Add(subSubItem)
                                             End If
@@ -371,27 +371,27 @@ Public Class Funcoes
                         Dim xsublist = New List(Of SubItemPadrao)
                         j += 1
                         'Se não tiver perguntas ou se for cada resposta vira item
-                        Dim ivbmm As Integer = 0
+                        Dim FatorDivisao As Integer = 0
                         If Not p.perguntas Is Nothing Then
                         For Each pp In p.perguntas
                             If Not pp.respostas Is Nothing Then
-                                For Each jh In pp.respostas
-                                    If mCstr(jh.res_fatordivisao) = "2" Then
-                                        ivbmm = 2
+                                For Each RespostaPergunta In pp.respostas
+                                    If mCstr(RespostaPergunta.res_fatordivisao) = "2" Then
+                                        FatorDivisao = 2
                                         Exit For
-                                    ElseIf mCstr(jh.res_fatordivisao) = "3" Then
-                                        ivbmm = 3
+                                    ElseIf mCstr(RespostaPergunta.res_fatordivisao) = "3" Then
+                                        FatorDivisao = 3
                                         Exit For
-                                    ElseIf mCstr(jh.res_fatordivisao) = "4" Then
-                                        ivbmm = 4
+                                    ElseIf mCstr(RespostaPergunta.res_fatordivisao) = "4" Then
+                                        FatorDivisao = 4
                                         Exit For
-                                    ElseIf mCstr(jh.res_fatordivisao) = "5" Then
-                                        ivbmm = 5
+                                    ElseIf mCstr(RespostaPergunta.res_fatordivisao) = "5" Then
+                                        FatorDivisao = 5
                                         Exit For
                                     End If
                                 Next
                             End If
-                            If ivbmm > 0 Then Exit For
+                            If FatorDivisao > 0 Then Exit For
                         Next
                         End If
 
@@ -427,51 +427,51 @@ Public Class Funcoes
                             For Each pp In p.perguntas
                                 If Not pp.respostas Is Nothing Then
 
-                                    For Each jh In pp.respostas
+                                    For Each RespostaPergunta In pp.respostas
                                         Dim TProdutoGramatura As New ProdutoTaltatix
-                                        If TemNumeroESomenteNumero(mCstr(jh.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(jh.res_sku).Length > 0 Then
-                                            TProdutoGramatura = TProdutoGramatura.RetornaProduto(RetornaSomenteNumero(jh.res_sku), 1, "", 0, "FORM1", Nothing, False, False)
+                                        If TemNumeroESomenteNumero(mCstr(RespostaPergunta.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(RespostaPergunta.res_sku).Length > 0 Then
+                                            TProdutoGramatura = TProdutoGramatura.RetornaProduto(RetornaSomenteNumero(RespostaPergunta.res_sku), 1, "", 0, "FORM1", Nothing, False, False)
                                         End If
 
-                                        If TemNumeroESomenteNumero(mCstr(jh.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(mCstr(jh.res_sku)).Length > 0 AndAlso TProdutoGramatura.CODIGO > 0 Then 'Item Normal (Sem pergunta e não é uma letra O)
+                                        If TemNumeroESomenteNumero(mCstr(RespostaPergunta.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(mCstr(RespostaPergunta.res_sku)).Length > 0 AndAlso TProdutoGramatura.CODIGO > 0 Then 'Item Normal (Sem pergunta e não é uma letra O)
                                             Dim subSubItem As New SubItemPadrao
                                             If XEntrega.RETIRARBALCAO = "S" Then
                                                 subSubItem.Obs = "Vem Buscar" 'Para Aparecer na Cozinha
                                             End If
-                                            subSubItem.CodigoPDV = RetornaSomenteNumero(mCstr(jh.res_sku))
+                                            subSubItem.CodigoPDV = RetornaSomenteNumero(mCstr(RespostaPergunta.res_sku))
                                             subSubItem.IndiceAgru = Chr(j)
-                                            If ivbmm = 2 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
+                                            If FatorDivisao = 2 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
                                                 subSubItem.Quantidade = 0.5
-                                            ElseIf ivbmm = 3 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
+                                            ElseIf FatorDivisao = 3 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
                                                 subSubItem.Quantidade = 0.333
-                                            ElseIf ivbmm = 4 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
+                                            ElseIf FatorDivisao = 4 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
                                                 subSubItem.Quantidade = 0.25
-                                            ElseIf ivbmm = 5 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
+                                            ElseIf FatorDivisao = 5 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" Then
                                                 subSubItem.Quantidade = 0.2
                                             Else
                                                 subSubItem.Quantidade = 1
                                             End If
 
-                                            subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(jh.res_preco, False))
+                                            subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(RespostaPergunta.res_preco, False))
                                             subSubItem.ValorTotal = subSubItem.PrecoUnitario * subSubItem.Quantidade
                                             subSubItem.IdVinculo = IdAgrupador
-                                            subSubItem.Nome = mCstr(jh.res_titulo)
-                                            subSubItem.Descricao = mCstr(jh.res_titulo)
+                                            subSubItem.Nome = mCstr(RespostaPergunta.res_titulo)
+                                            subSubItem.Descricao = mCstr(RespostaPergunta.res_titulo)
                                             xsublist.Add(subSubItem)
                                         Else
                                             Dim subSubItem As New SubItemPadrao
-                                            subSubItem.Nome = mCstr(jh.res_titulo)
+                                            subSubItem.Nome = mCstr(RespostaPergunta.res_titulo)
                                             subSubItem.CodigoPDV = ""
                                             subSubItem.IndiceAgru = Chr(j)
                                             subSubItem.Quantidade = 1
-                                            If mCdec(RetornaValorFormatado(jh.res_preco, False)) > 0 Then
-                                                subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(jh.res_preco, False))
+                                            If mCdec(RetornaValorFormatado(RespostaPergunta.res_preco, False)) > 0 Then
+                                                subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(RespostaPergunta.res_preco, False))
                                             End If
                                             subSubItem.ValorTotal = subSubItem.PrecoUnitario * subSubItem.Quantidade
                                             subSubItem.IdVinculo = IdAgrupador
 
-                                            subSubItem.Nome = mCstr(jh.res_titulo)
-                                            subSubItem.Descricao = mCstr(jh.res_titulo)
+                                            subSubItem.Nome = mCstr(RespostaPergunta.res_titulo)
+                                            subSubItem.Descricao = mCstr(RespostaPergunta.res_titulo)
                                             xsublist.Add(subSubItem)
                                         End If
                                     Next
@@ -483,27 +483,27 @@ Public Class Funcoes
                         Dim xsublist = New List(Of SubItemPadrao)
                         j += 1
                         'Se não tiver perguntas ou se for cada resposta vira item
-                        Dim ivbmm As Integer = 0
+                        Dim FatorDivisao As Integer = 0
                         If Not p.perguntas Is Nothing Then
                         For Each pp In p.perguntas
                             If Not pp.respostas Is Nothing Then
-                                For Each jh In pp.respostas
-                                    If mCstr(jh.res_fatordivisao) = "2" Then
-                                        ivbmm = 2
+                                For Each RespostaPergunta In pp.respostas
+                                    If mCstr(RespostaPergunta.res_fatordivisao) = "2" Then
+                                        FatorDivisao = 2
                                         Exit For
-                                    ElseIf mCstr(jh.res_fatordivisao) = "3" Then
-                                        ivbmm = 3
+                                    ElseIf mCstr(RespostaPergunta.res_fatordivisao) = "3" Then
+                                        FatorDivisao = 3
                                         Exit For
-                                    ElseIf mCstr(jh.res_fatordivisao) = "4" Then
-                                        ivbmm = 4
+                                    ElseIf mCstr(RespostaPergunta.res_fatordivisao) = "4" Then
+                                        FatorDivisao = 4
                                         Exit For
-                                    ElseIf mCstr(jh.res_fatordivisao) = "5" Then
-                                        ivbmm = 5
+                                    ElseIf mCstr(RespostaPergunta.res_fatordivisao) = "5" Then
+                                        FatorDivisao = 5
                                         Exit For
                                     End If
                                 Next
                             End If
-                            If ivbmm > 0 Then Exit For
+                            If FatorDivisao > 0 Then Exit For
                         Next
                         End If
 
@@ -542,40 +542,40 @@ Public Class Funcoes
                             For Each pp In p.perguntas
                                 If Not pp.respostas Is Nothing Then
 
-                                    For Each jh In pp.respostas
+                                    For Each RespostaPergunta In pp.respostas
                                         Dim TProdutoGramatura As New ProdutoTaltatix
-                                        If TemNumeroESomenteNumero(mCstr(jh.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(jh.res_sku).Length > 0 Then
-                                            TProdutoGramatura = TProdutoGramatura.RetornaProduto(RetornaSomenteNumero(jh.res_sku), 1, "", 0, "FORM1", Nothing, False, False)
+                                        If TemNumeroESomenteNumero(mCstr(RespostaPergunta.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(RespostaPergunta.res_sku).Length > 0 Then
+                                            TProdutoGramatura = TProdutoGramatura.RetornaProduto(RetornaSomenteNumero(RespostaPergunta.res_sku), 1, "", 0, "FORM1", Nothing, False, False)
                                         End If
 
-                                        If TemNumeroESomenteNumero(mCstr(jh.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(mCstr(jh.res_sku)).Length > 0 AndAlso TProdutoGramatura.CODIGO > 0 Then 'Item Normal (Sem pergunta e não é uma letra O)
+                                        If TemNumeroESomenteNumero(mCstr(RespostaPergunta.res_sku).Trim()) = True AndAlso RetornaSomenteNumero(mCstr(RespostaPergunta.res_sku)).Length > 0 AndAlso TProdutoGramatura.CODIGO > 0 Then 'Item Normal (Sem pergunta e não é uma letra O)
                                             Dim subSubItem As New SubItemPadrao
                                             If XEntrega.RETIRARBALCAO = "S" Then
                                                 subSubItem.Obs = "Vem Buscar" 'Para Aparecer na Cozinha
                                             End If
-                                            subSubItem.CodigoPDV = RetornaSomenteNumero(mCstr(jh.res_sku))
+                                            subSubItem.CodigoPDV = RetornaSomenteNumero(mCstr(RespostaPergunta.res_sku))
                                             subSubItem.IndiceAgru = Chr(j)
                                             ' In this branch the answer's own divisor must also
-                                            ' match ivbmm, and Vinculo is not set on the sub-item.
-                                            If ivbmm = 2 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" And mCstr(jh.res_fatordivisao) = "2" Then
+                                            ' match FatorDivisao, and Vinculo is not set on the sub-item.
+                                            If FatorDivisao = 2 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" And mCstr(RespostaPergunta.res_fatordivisao) = "2" Then
                                                 subSubItem.Quantidade = 0.5
                                                 subSubItem.EhPizza = True
                                                 If pp.per_mediaponderada = False Then
                                                     subSubItem.CobrarPrecoDaMaior = True
                                                 End If
-                                            ElseIf ivbmm = 3 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" And mCstr(jh.res_fatordivisao) = "3" Then
+                                            ElseIf FatorDivisao = 3 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" And mCstr(RespostaPergunta.res_fatordivisao) = "3" Then
                                                 subSubItem.Quantidade = 0.333
                                                 subSubItem.EhPizza = True
                                                 If pp.per_mediaponderada = False Then
                                                     subSubItem.CobrarPrecoDaMaior = True
                                                 End If
-                                            ElseIf ivbmm = 4 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" And mCstr(jh.res_fatordivisao) = "4" Then
+                                            ElseIf FatorDivisao = 4 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" And mCstr(RespostaPergunta.res_fatordivisao) = "4" Then
                                                 subSubItem.Quantidade = 0.25
                                                 subSubItem.EhPizza = True
                                                 If pp.per_mediaponderada = False Then
                                                     subSubItem.CobrarPrecoDaMaior = True
                                                 End If
-                                            ElseIf ivbmm = 5 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" And mCstr(jh.res_fatordivisao) = "5" Then
+                                            ElseIf FatorDivisao = 5 And TProdutoGramatura.Vinculo.Trim.ToUpper = "PIZZAS" And mCstr(RespostaPergunta.res_fatordivisao) = "5" Then
                                                 subSubItem.Quantidade = 0.2
                                                 subSubItem.EhPizza = True
                                                 If pp.per_mediaponderada = False Then
@@ -585,26 +585,26 @@ Public Class Funcoes
                                                 subSubItem.Quantidade = 1
                                             End If
 
-                                            subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(jh.res_preco, False))
+                                            subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(RespostaPergunta.res_preco, False))
                                             subSubItem.ValorTotal = subSubItem.PrecoUnitario * subSubItem.Quantidade
                                             subSubItem.IdVinculo = IdAgrupador
-                                            subSubItem.Nome = mCstr(jh.res_titulo)
-                                            subSubItem.Descricao = mCstr(jh.res_titulo)
+                                            subSubItem.Nome = mCstr(RespostaPergunta.res_titulo)
+                                            subSubItem.Descricao = mCstr(RespostaPergunta.res_titulo)
                                             xsublist.Add(subSubItem)
                                         Else
                                             Dim subSubItem As New SubItemPadrao
-                                            subSubItem.Nome = mCstr(jh.res_titulo)
+                                            subSubItem.Nome = mCstr(RespostaPergunta.res_titulo)
                                             subSubItem.CodigoPDV = ""
                                             subSubItem.IndiceAgru = Chr(j)
                                             subSubItem.Quantidade = 1
-                                            If mCdec(RetornaValorFormatado(jh.res_preco, False)) > 0 Then
-                                                subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(jh.res_preco, False))
+                                            If mCdec(RetornaValorFormatado(RespostaPergunta.res_preco, False)) > 0 Then
+                                                subSubItem.PrecoUnitario = mCdec(RetornaValorFormatado(RespostaPergunta.res_preco, False))
                                             End If
                                             subSubItem.ValorTotal = subSubItem.PrecoUnitario * subSubItem.Quantidade
                                             subSubItem.IdVinculo = IdAgrupador
 
-                                            subSubItem.Nome = mCstr(jh.res_titulo)
-                                            subSubItem.Descricao = mCstr(jh.res_titulo)
+                                            subSubItem.Nome = mCstr(RespostaPergunta.res_titulo)
+                                            subSubItem.Descricao = mCstr(RespostaPergunta.res_titulo)
                                             xsublist.Add(subSubItem)
                                         End If
                                     Next

@@ -181,7 +181,7 @@ Public Class Funcoes
             If XOrder.order_detail.items IsNot Nothing Then
 
                 For Each Item As items In XOrder.order_detail.items
-                    Dim XCapeante As Integer = 0
+                    Dim QtdeSabores As Integer = 0
                     If Item.subitems IsNot Nothing Then
 
                     For Each subitem As subitems In Item.subitems
@@ -195,7 +195,7 @@ Public Class Funcoes
                             XProd = XProd.RetornaProduto(mCstr(subitem.sku).Trim, 1)
 
                             If XProd.CODIGO > 0 AndAlso XProd.Vinculo.Trim.ToUpper = "PIZZAS" Then
-                                XCapeante += 1
+                                QtdeSabores += 1
                             End If
 
                         End If
@@ -206,7 +206,7 @@ Public Class Funcoes
                     ' With two to five flavours, each flavour name gets "1/N " in front so the
                     ' later passes can read its share from the name. Above five, Vinculo is set
                     ' but no fraction is added.
-                    If XCapeante > 1 Then
+                    If QtdeSabores > 1 Then
                         For Each subitem As subitems In Item.subitems
 
                             Dim XProd As New ProdutoTaltatix
@@ -220,13 +220,13 @@ Public Class Funcoes
                                 If XProd.CODIGO > 0 AndAlso XProd.Vinculo.Trim.ToUpper = "PIZZAS" Then
 
 
-                                    If XCapeante = 2 Then
+                                    If QtdeSabores = 2 Then
                                         subitem.name = "1/2 " & subitem.name
-                                    ElseIf XCapeante = 3 Then
+                                    ElseIf QtdeSabores = 3 Then
                                         subitem.name = "1/3 " & subitem.name
-                                    ElseIf XCapeante = 4 Then
+                                    ElseIf QtdeSabores = 4 Then
                                         subitem.name = "1/4 " & subitem.name
-                                    ElseIf XCapeante = 5 Then
+                                    ElseIf QtdeSabores = 5 Then
                                         subitem.name = "1/5 " & subitem.name
                                     End If
 
@@ -242,13 +242,13 @@ Public Class Funcoes
 
                 Next
 
-                For Each itemafi As items In XOrder.order_detail.items
+                For Each ItemPedido As items In XOrder.order_detail.items
                     ' Each unit of the ordered quantity gets its own set of lines. For a quantity
                     ' of 2 the body runs twice. For 0 it does not run. For 2.5 it runs twice,
                     ' because the counter stops at the last whole value not above the quantity.
-                    Dim tcapeante As Decimal = mCdec(RetornaValorFormatado(itemafi.quantity))
+                    Dim QuantidadeItem As Decimal = mCdec(RetornaValorFormatado(ItemPedido.quantity))
 
-                    For i As Decimal = 1 To tcapeante
+                    For i As Decimal = 1 To QuantidadeItem
 
                         ' Totals and the fraction counter restart for every unit, so each unit's
                         ' flavours are split on their own.
@@ -256,12 +256,12 @@ Public Class Funcoes
                         VContMoventra = 0
                         Dim xcontobs As Integer = 0
                         Dim llXProd As New ProdutoTaltatix
-                        If (llXProd.RetornaProduto(CStr(mCint(RetornaSomenteNumero(mCstr(itemafi.sku)), 0)), 1).CODIGO > 0) And xcontobs = 0 Then
-                            llXProd.NOME = itemafi.name
-                            llXProd.PVENDA = mCdec(RetornaValorFormatado(itemafi.unit_price_without_discount)) / mCdec(RetornaValorFormatado(itemafi.quantity))
+                        If (llXProd.RetornaProduto(CStr(mCint(RetornaSomenteNumero(mCstr(ItemPedido.sku)), 0)), 1).CODIGO > 0) And xcontobs = 0 Then
+                            llXProd.NOME = ItemPedido.name
+                            llXProd.PVENDA = mCdec(RetornaValorFormatado(ItemPedido.unit_price_without_discount)) / mCdec(RetornaValorFormatado(ItemPedido.quantity))
 
                         End If
-                        llXProd = llXProd.RetornaProduto(CStr(mCint(RetornaSomenteNumero(mCstr(itemafi.sku)), 0)), 1)
+                        llXProd = llXProd.RetornaProduto(CStr(mCint(RetornaSomenteNumero(mCstr(ItemPedido.sku)), 0)), 1)
 
                         ' When the item's sku matches a catalogue product, the item becomes the
                         ' main line and its subitems become observations, extra product lines or
@@ -270,19 +270,19 @@ Public Class Funcoes
                         If llXProd.CODIGO > 0 Then
                             TListIdVinculoElemento.Add(VContMoventra)
                             Dim v1 As New MovEntra
-                            v1.idvinculo = itemafi.IdVinculo
-                            v1.VALOR = mCdec(RetornaValorFormatado(itemafi.unit_price_with_discount))
+                            v1.idvinculo = ItemPedido.IdVinculo
+                            v1.VALOR = mCdec(RetornaValorFormatado(ItemPedido.unit_price_with_discount))
                             v1.VALORREAL = v1.VALOR
 
                             v1.PRODUTO = llXProd.CODIGO
                             ' The fraction is read from the digits and slashes in the first five
                             ' characters of the name, so "1/2 " prefixes added above are picked up
                             ' here.
-                            If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5))) >= 0 Then
+                            If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(ItemPedido.name), 1, 5))) >= 0 Then
 
-                                If RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5)) = "1/2" Then
+                                If RetornaSomenteNumeroeBarra(Mid(mCstr(ItemPedido.name), 1, 5)) = "1/2" Then
                                     v1.QUANT = 0.5
-                                ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5)) = "1/3" Then
+                                ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(ItemPedido.name), 1, 5)) = "1/3" Then
                                     ' The first third is 0.334 and the others are 0.333, so three
                                     ' thirds add up to exactly 1.000 rather than 0.999.
                                     If VContMoventra = 0 Then
@@ -290,11 +290,11 @@ Public Class Funcoes
                                     Else
                                         v1.QUANT = 0.333
                                     End If
-                                ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5)) = "1/4" Then
+                                ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(ItemPedido.name), 1, 5)) = "1/4" Then
                                     v1.QUANT = 0.25
-                                ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5)) = "1/5" Then
+                                ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(ItemPedido.name), 1, 5)) = "1/5" Then
                                     v1.QUANT = 0.2
-                                ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(itemafi.name), 1, 5)) = "3/4" Then
+                                ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(ItemPedido.name), 1, 5)) = "3/4" Then
                                     v1.QUANT = 0.75
                                 End If
                                 VContMoventra += 1
@@ -315,7 +315,7 @@ Public Class Funcoes
                             v1.NomeVended = NomeOperador
                             ' The item comment ends with "/". Subitem names that match nothing are
                             ' appended after it, each preceded by "\".
-                            v1.OBS = mCstr(itemafi.comments).Trim & "/"
+                            v1.OBS = mCstr(ItemPedido.comments).Trim & "/"
                             v1.PROCESSADO = "N"
                             v1.CANCELA = ""
                             v1.CODOBS = ""
@@ -339,23 +339,23 @@ Public Class Funcoes
                             If VCodLoja = 761 Or VCodLoja = 1173 Then
                                 v1.NOMEPROD = llXProd.NOME
                             Else
-                                v1.NOMEPROD = mCstr(itemafi.name)
+                                v1.NOMEPROD = mCstr(ItemPedido.name)
                             End If
 
                             v1.TIPO = "0"
                             v1.WINVIDEO = ""
-                            v1.DESCRITIVO = itemafi.name
+                            v1.DESCRITIVO = ItemPedido.name
                             v1.INDICEAGRU = Chr(dElemento)
 
                             vtotMoventra += v1.QUANT
-                            If itemafi.subitems IsNot Nothing Then
+                            If ItemPedido.subitems IsNot Nothing Then
                                 ' The fraction counter restarts for the subitem list, so the 0.334
                                 ' first-third rule applies again to its first fraction.
                                 VContMoventra = 0
-                                For Each subitem As subitems In itemafi.subitems
+                                For Each subitem As subitems In ItemPedido.subitems
 
 
-                                    Dim xproto As New ProdutoTaltatix
+                                    Dim ProdutoSubItem As New ProdutoTaltatix
                                     Dim objlancadoforitem = New ObsLancada
                                     ' A sku made of the letter "O" plus more than one digit refers
                                     ' to a registered observation. RetornaObsLancada fills
@@ -374,84 +374,84 @@ Public Class Funcoes
                                         v1.ListaObsLancada.Add(objlancado)
 
 
-                                    ElseIf RetornaSomenteNaoNumero(mCstr((subitem.sku))).Length = 0 And RetornaSomenteNumero(mCstr((subitem.sku))).Length > 0 AndAlso xproto.RetornaProduto(RetornaSomenteNumero(mCstr((subitem.sku))), 1, "", 0, "", xproto, False, False).CODIGO > 0 Then
+                                    ElseIf RetornaSomenteNaoNumero(mCstr((subitem.sku))).Length = 0 And RetornaSomenteNumero(mCstr((subitem.sku))).Length > 0 AndAlso ProdutoSubItem.RetornaProduto(RetornaSomenteNumero(mCstr((subitem.sku))), 1, "", 0, "", ProdutoSubItem, False, False).CODIGO > 0 Then
 
                                         TListIdVinculoElemento.Add(VContMoventra)
-                                        Dim v1xproto As New MovEntra
+                                        Dim MovSubItem As New MovEntra
 
-                                        v1xproto.idvinculo = subitem.IdVinculo
-                                        v1xproto.NUMERO = VContMoventra
+                                        MovSubItem.idvinculo = subitem.IdVinculo
+                                        MovSubItem.NUMERO = VContMoventra
 
-                                        v1xproto.VALOR = 0
+                                        MovSubItem.VALOR = 0
 
-                                        v1xproto.VALORREAL = 0
+                                        MovSubItem.VALORREAL = 0
 
-                                        v1xproto.PRODUTO = xproto.CODIGO
+                                        MovSubItem.PRODUTO = ProdutoSubItem.CODIGO
                                         If Array.IndexOf({"1/2", "1/3", "1/4", "1/5", "3/4"}, RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5))) >= 0 Then
 
                                             If RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)) = "1/2" Then
-                                                v1xproto.QUANT = 0.5
+                                                MovSubItem.QUANT = 0.5
                                             ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)) = "1/3" Then
                                                 If VContMoventra = 0 Then
-                                                    v1xproto.QUANT = 0.334
+                                                    MovSubItem.QUANT = 0.334
                                                 Else
-                                                    v1xproto.QUANT = 0.333
+                                                    MovSubItem.QUANT = 0.333
                                                 End If
                                             ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)) = "1/4" Then
-                                                v1xproto.QUANT = 0.25
+                                                MovSubItem.QUANT = 0.25
                                             ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)) = "1/5" Then
-                                                v1xproto.QUANT = 0.2
+                                                MovSubItem.QUANT = 0.2
                                             ElseIf RetornaSomenteNumeroeBarra(Mid(mCstr(subitem.name), 1, 5)) = "3/4" Then
-                                                v1xproto.QUANT = 0.75
+                                                MovSubItem.QUANT = 0.75
                                             End If
 
                                             VContMoventra += 1
                                         Else
-                                            v1xproto.QUANT = 1
+                                            MovSubItem.QUANT = 1
                                         End If
 
-                                        v1xproto.Aplicacao = "I"
-                                        v1xproto.CLIENTE = XEntrega.CLIENTE
-                                        v1xproto.DATAC = XEntrega.DATAC
-                                        v1xproto.EMPRESA = "1"
-                                        v1xproto.FUNCIONAR = Operador
+                                        MovSubItem.Aplicacao = "I"
+                                        MovSubItem.CLIENTE = XEntrega.CLIENTE
+                                        MovSubItem.DATAC = XEntrega.DATAC
+                                        MovSubItem.EMPRESA = "1"
+                                        MovSubItem.FUNCIONAR = Operador
 
-                                        v1xproto.HORA = Mid(Now.TimeOfDay.ToString, 1, 5)
-                                        v1xproto.NomeVended = NomeOperador
-                                        v1xproto.PROCESSADO = "N"
-                                        v1xproto.CANCELA = ""
-                                        v1xproto.CODOBS = ""
-                                        v1xproto.COMBO = ""
-                                        v1xproto.COZA = mCstr(xproto.COZINHA)
-                                        v1xproto.COZB = mCstr(xproto.COZINHE)
-                                        v1xproto.COZC = mCstr(xproto.COZINHI)
-                                        v1xproto.DEPART = mCstr(xproto.DEPART)
-                                        v1xproto.FISCAL = mCstr(xproto.FISCAL)
-                                        v1xproto.GRUPO = ""
-                                        v1xproto.IMPRA = mCstr(xproto.IMPRESSO)
-                                        v1xproto.IMPRB = mCstr(xproto.IMPRESSE)
-                                        v1xproto.IMPRC = mCstr(xproto.IMPRESSI)
-                                        v1xproto.IMPRESSE = "X"
-                                        v1xproto.IMPRESSO = "X"
-                                        v1xproto.IMPRESSI = "X"
-                                        v1xproto.impresseWinVideo = "X"
-                                        v1xproto.impressoWinVideo = "X"
-                                        v1xproto.MAIOR = llXProd.Maior
+                                        MovSubItem.HORA = Mid(Now.TimeOfDay.ToString, 1, 5)
+                                        MovSubItem.NomeVended = NomeOperador
+                                        MovSubItem.PROCESSADO = "N"
+                                        MovSubItem.CANCELA = ""
+                                        MovSubItem.CODOBS = ""
+                                        MovSubItem.COMBO = ""
+                                        MovSubItem.COZA = mCstr(ProdutoSubItem.COZINHA)
+                                        MovSubItem.COZB = mCstr(ProdutoSubItem.COZINHE)
+                                        MovSubItem.COZC = mCstr(ProdutoSubItem.COZINHI)
+                                        MovSubItem.DEPART = mCstr(ProdutoSubItem.DEPART)
+                                        MovSubItem.FISCAL = mCstr(ProdutoSubItem.FISCAL)
+                                        MovSubItem.GRUPO = ""
+                                        MovSubItem.IMPRA = mCstr(ProdutoSubItem.IMPRESSO)
+                                        MovSubItem.IMPRB = mCstr(ProdutoSubItem.IMPRESSE)
+                                        MovSubItem.IMPRC = mCstr(ProdutoSubItem.IMPRESSI)
+                                        MovSubItem.IMPRESSE = "X"
+                                        MovSubItem.IMPRESSO = "X"
+                                        MovSubItem.IMPRESSI = "X"
+                                        MovSubItem.impresseWinVideo = "X"
+                                        MovSubItem.impressoWinVideo = "X"
+                                        MovSubItem.MAIOR = llXProd.Maior
 
-                                        v1xproto.MAQUINO = VMaquina
+                                        MovSubItem.MAQUINO = VMaquina
                                         If VCodLoja = 761 Or VCodLoja = 1173 Then
-                                            v1xproto.NOMEPROD = mCstr(xproto.NOME)
+                                            MovSubItem.NOMEPROD = mCstr(ProdutoSubItem.NOME)
                                         Else
-                                            v1xproto.NOMEPROD = mCstr(subitem.name)
+                                            MovSubItem.NOMEPROD = mCstr(subitem.name)
                                         End If
 
 
-                                        v1xproto.TIPO = "0"
-                                        v1xproto.WINVIDEO = ""
-                                        v1xproto.DESCRITIVO = subitem.name
-                                        v1xproto.INDICEAGRU = Chr(dElemento)
-                                        vtotMoventra += v1xproto.QUANT
-                                        TMoventra.Add(v1xproto)
+                                        MovSubItem.TIPO = "0"
+                                        MovSubItem.WINVIDEO = ""
+                                        MovSubItem.DESCRITIVO = subitem.name
+                                        MovSubItem.INDICEAGRU = Chr(dElemento)
+                                        vtotMoventra += MovSubItem.QUANT
+                                        TMoventra.Add(MovSubItem)
                                         ' The threshold is 0.96 rather than 1 so fraction sums
                                         ' close the group even if they fall a little short of 1.
                                         If vtotMoventra >= 0.96 Then
@@ -483,13 +483,13 @@ Public Class Funcoes
                             ' When the item has no matching product, subitem names that match
                             ' nothing build up here. The text is carried onto the next product
                             ' line created from this list.
-                            Dim obsanterior As String = itemafi.comments
-                            If itemafi.subitems IsNot Nothing AndAlso itemafi.subitems.Count > 0 Then
+                            Dim obsanterior As String = ItemPedido.comments
+                            If ItemPedido.subitems IsNot Nothing AndAlso ItemPedido.subitems.Count > 0 Then
                                 VContMoventra = 0
                                 Dim TObjLancadonoProduto As New List(Of ObsLancada)
-                                For Each subitem As subitems In itemafi.subitems
+                                For Each subitem As subitems In ItemPedido.subitems
                                     Dim EntrouProdutosSemplu As Boolean = False
-                                    Dim xproto As New ProdutoTaltatix
+                                    Dim ProdutoSubItem As New ProdutoTaltatix
                                     Dim objlancadoforitem = New ObsLancada
 
 
@@ -509,93 +509,93 @@ Public Class Funcoes
 
                                     ElseIf RetornaSomenteNumero(mCstr((subitem.sku))).Length > 0 Then
 
-                                        If xproto.RetornaProduto(CStr(mCint(RetornaSomenteNumero(mCstr(subitem.sku)), 0)), 1, "", 0, "", xproto, False, False).CODIGO > 0 Then
+                                        If ProdutoSubItem.RetornaProduto(CStr(mCint(RetornaSomenteNumero(mCstr(subitem.sku)), 0)), 1, "", 0, "", ProdutoSubItem, False, False).CODIGO > 0 Then
 
-                                            Dim v1xproto As New MovEntra
-                                            v1xproto.idvinculo = subitem.IdVinculo
-                                            v1xproto.NUMERO = VContMoventra
+                                            Dim MovSubItem As New MovEntra
+                                            MovSubItem.idvinculo = subitem.IdVinculo
+                                            MovSubItem.NUMERO = VContMoventra
 
-                                            v1xproto.PRODUTO = xproto.CODIGO
-                                            v1xproto.MAIOR = xproto.Maior
+                                            MovSubItem.PRODUTO = ProdutoSubItem.CODIGO
+                                            MovSubItem.MAIOR = ProdutoSubItem.Maior
                                             ' Here the fraction has to be the first three
                                             ' characters of the trimmed name. Subitems without one
                                             ' take their own quantity instead of 1.
                                             If (Mid(mCstr(subitem.name).Trim, 1, 3) = "1/2" Or Mid(mCstr(subitem.name).Trim, 1, 3) = "1/3" Or Mid(mCstr(subitem.name).Trim, 1, 3) = "1/4" Or Mid(mCstr(subitem.name).Trim, 1, 3) = "1/5" Or Mid(mCstr(subitem.name).Trim, 1, 3) = "3/4") Then
 
                                                 If Mid(subitem.name.Trim, 1, 3) = "1/2" Then
-                                                    v1xproto.QUANT = 0.5
+                                                    MovSubItem.QUANT = 0.5
                                                 ElseIf Mid(subitem.name.Trim, 1, 3) = "1/3" Then
                                                     If VContMoventra = 0 Then
-                                                        v1xproto.QUANT = 0.334
+                                                        MovSubItem.QUANT = 0.334
                                                     Else
-                                                        v1xproto.QUANT = 0.333
+                                                        MovSubItem.QUANT = 0.333
                                                     End If
                                                 ElseIf Mid(subitem.name.Trim, 1, 3) = "1/4" Then
-                                                    v1xproto.QUANT = 0.25
+                                                    MovSubItem.QUANT = 0.25
                                                 ElseIf Mid(subitem.name.Trim, 1, 3) = "1/5" Then
-                                                    v1xproto.QUANT = 0.2
+                                                    MovSubItem.QUANT = 0.2
                                                 ElseIf Mid(subitem.name.Trim, 1, 3) = "3/4" Then
-                                                    v1xproto.QUANT = 0.75
+                                                    MovSubItem.QUANT = 0.75
                                                 End If
                                                 VContMoventra += 1
                                             Else
-                                                v1xproto.QUANT = mCdec(RetornaValorFormatado(subitem.quantity))
+                                                MovSubItem.QUANT = mCdec(RetornaValorFormatado(subitem.quantity))
                                             End If
-                                            v1xproto.VALOR = mCdec(subitem.unit_price_with_discount)
-                                            v1xproto.VALORREAL = v1xproto.VALOR
-                                            v1xproto.Aplicacao = "I"
-                                            v1xproto.CLIENTE = XEntrega.CLIENTE
-                                            v1xproto.DATAC = XEntrega.DATAC
-                                            v1xproto.EMPRESA = "1"
-                                            v1xproto.FUNCIONAR = Operador
-                                            v1xproto.HORA = Mid(Now.TimeOfDay.ToString, 1, 5)
-                                            v1xproto.NomeVended = NomeOperador
+                                            MovSubItem.VALOR = mCdec(subitem.unit_price_with_discount)
+                                            MovSubItem.VALORREAL = MovSubItem.VALOR
+                                            MovSubItem.Aplicacao = "I"
+                                            MovSubItem.CLIENTE = XEntrega.CLIENTE
+                                            MovSubItem.DATAC = XEntrega.DATAC
+                                            MovSubItem.EMPRESA = "1"
+                                            MovSubItem.FUNCIONAR = Operador
+                                            MovSubItem.HORA = Mid(Now.TimeOfDay.ToString, 1, 5)
+                                            MovSubItem.NomeVended = NomeOperador
 
                                             Dim xObs As String = obsanterior
                                             ' Pickup orders get "\Vem Buscar" appended, so the
                                             ' kitchen line shows that the customer will collect
                                             ' the order.
                                             If XEntrega.OBSCLI.IndexOf("Vem Buscar") >= 0 Or XEntrega.RETIRARBALCAO = "S" Then xObs = xObs & "\Vem Buscar"
-                                            v1xproto.OBS = xObs
-                                            v1xproto.PROCESSADO = "N"
-                                            v1xproto.CANCELA = ""
-                                            v1xproto.CODOBS = ""
-                                            v1xproto.COMBO = ""
-                                            v1xproto.COZA = mCstr(xproto.COZINHA)
-                                            v1xproto.COZB = mCstr(xproto.COZINHE)
-                                            v1xproto.COZC = mCstr(xproto.COZINHI)
-                                            v1xproto.DEPART = mCstr(xproto.DEPART)
-                                            v1xproto.FISCAL = mCstr(xproto.FISCAL)
-                                            v1xproto.GRUPO = ""
-                                            v1xproto.IMPRA = mCstr(xproto.IMPRESSO)
-                                            v1xproto.IMPRB = mCstr(xproto.IMPRESSE)
-                                            v1xproto.IMPRC = mCstr(xproto.IMPRESSI)
-                                            v1xproto.IMPRESSE = "X"
-                                            v1xproto.IMPRESSO = "X"
-                                            v1xproto.IMPRESSI = "X"
-                                            v1xproto.impresseWinVideo = "X"
-                                            v1xproto.impressoWinVideo = "X"
-                                            v1xproto.MAIOR = xproto.Maior
+                                            MovSubItem.OBS = xObs
+                                            MovSubItem.PROCESSADO = "N"
+                                            MovSubItem.CANCELA = ""
+                                            MovSubItem.CODOBS = ""
+                                            MovSubItem.COMBO = ""
+                                            MovSubItem.COZA = mCstr(ProdutoSubItem.COZINHA)
+                                            MovSubItem.COZB = mCstr(ProdutoSubItem.COZINHE)
+                                            MovSubItem.COZC = mCstr(ProdutoSubItem.COZINHI)
+                                            MovSubItem.DEPART = mCstr(ProdutoSubItem.DEPART)
+                                            MovSubItem.FISCAL = mCstr(ProdutoSubItem.FISCAL)
+                                            MovSubItem.GRUPO = ""
+                                            MovSubItem.IMPRA = mCstr(ProdutoSubItem.IMPRESSO)
+                                            MovSubItem.IMPRB = mCstr(ProdutoSubItem.IMPRESSE)
+                                            MovSubItem.IMPRC = mCstr(ProdutoSubItem.IMPRESSI)
+                                            MovSubItem.IMPRESSE = "X"
+                                            MovSubItem.IMPRESSO = "X"
+                                            MovSubItem.IMPRESSI = "X"
+                                            MovSubItem.impresseWinVideo = "X"
+                                            MovSubItem.impressoWinVideo = "X"
+                                            MovSubItem.MAIOR = ProdutoSubItem.Maior
 
-                                            v1xproto.MAQUINO = VMaquina
+                                            MovSubItem.MAQUINO = VMaquina
                                             If VCodLoja = 761 Or VCodLoja = 1173 Then
-                                                v1xproto.NOMEPROD = mCstr(xproto.NOME)
+                                                MovSubItem.NOMEPROD = mCstr(ProdutoSubItem.NOME)
                                             Else
-                                                v1xproto.NOMEPROD = mCstr(subitem.name)
+                                                MovSubItem.NOMEPROD = mCstr(subitem.name)
                                             End If
 
-                                            v1xproto.TIPO = "0"
-                                            v1xproto.WINVIDEO = ""
-                                            v1xproto.DESCRITIVO = mCstr(subitem.name)
-                                            v1xproto.INDICEAGRU = Chr(dElemento)
-                                            v1xproto.VALOBS = 0
-                                            v1xproto.InserirListaObsLancada = True
+                                            MovSubItem.TIPO = "0"
+                                            MovSubItem.WINVIDEO = ""
+                                            MovSubItem.DESCRITIVO = mCstr(subitem.name)
+                                            MovSubItem.INDICEAGRU = Chr(dElemento)
+                                            MovSubItem.VALOBS = 0
+                                            MovSubItem.InserirListaObsLancada = True
                                             If TObjLancadonoProduto.Count > 0 Then
-                                                v1xproto.ListaObsLancada = New List(Of ObsLancada)(TObjLancadonoProduto)
-                                                v1xproto.InserirListaObsLancada = False
+                                                MovSubItem.ListaObsLancada = New List(Of ObsLancada)(TObjLancadonoProduto)
+                                                MovSubItem.InserirListaObsLancada = False
                                                 TObjLancadonoProduto.Clear()
                                             End If
-                                            TMoventra.Add(v1xproto)
+                                            TMoventra.Add(MovSubItem)
                                             ' Accumulated note text goes only onto the first
                                             ' product line that follows it, then starts over.
                                             obsanterior = ""
