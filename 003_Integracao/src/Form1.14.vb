@@ -24,31 +24,31 @@ Partial Public Class Form1
             ' PedidoJaProcessado check, no operator review and no status update sent to the
             ' platform. The list is still filtered by status "1" and at least one customer field.
             If ArqJson.Length > 0 Then
-                Dim wp As New List(Of Wabiz.Pedido)
-                wp = JsonConvert.DeserializeObject(Of List(Of Wabiz.Pedido))(ArqJson)
-                If wp IsNot Nothing Then
-                    If wp.Count > 0 Then
-                        For Each wabk In wp
-                            If wabk.status = "1" And (mCstr(wabk.customer.document).Length > 0 Or mCstr(wabk.customer.email).Length > 0 Or mCstr(wabk.customer.phoneNumber).Length > 0 Or mCstr(wabk.customer.name).Length > 0) Then
-                                PedidoNumero = wabk.orderNumber
+                Dim PedidosWabiz As New List(Of Wabiz.Pedido)
+                PedidosWabiz = JsonConvert.DeserializeObject(Of List(Of Wabiz.Pedido))(ArqJson)
+                If PedidosWabiz IsNot Nothing Then
+                    If PedidosWabiz.Count > 0 Then
+                        For Each PedWabiz In PedidosWabiz
+                            If PedWabiz.status = "1" And (mCstr(PedWabiz.customer.document).Length > 0 Or mCstr(PedWabiz.customer.email).Length > 0 Or mCstr(PedWabiz.customer.phoneNumber).Length > 0 Or mCstr(PedWabiz.customer.name).Length > 0) Then
+                                PedidoNumero = PedWabiz.orderNumber
                                 Dim Xentrega1 As New Entrega
                                 Dim TMoventra1 As New List(Of MovEntra)
-                                vwabiz.RetornaEntregaWabiz(wabk, Xentrega1, TMoventra1)
+                                vwabiz.RetornaEntregaWabiz(PedWabiz, Xentrega1, TMoventra1)
                                 Dim numentre As Long = 0
                                 Dim identrega1 As Long = 0
                                 identrega1 = Xentrega1.InsereEntrega(Xentrega1, numentre, TMoventra1, True, False, False, False, False, Nothing, True, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False)
                                 If numentre > 0 Then
-                                    DataGridView1.Rows.Add(False, "Wabiz", "Integrada", identrega1, "OK", " ", " ", "OK", numentre, Now.ToShortDateString + " " + Now.ToShortTimeString, wabk.orderNumber, " ", "Integração Manual - " & wabk.orderNumber, IIf(Xentrega1.RETIRARBALCAO = "S", True, False), "E")
+                                    DataGridView1.Rows.Add(False, "Wabiz", "Integrada", identrega1, "OK", " ", " ", "OK", numentre, Now.ToShortDateString + " " + Now.ToShortTimeString, PedWabiz.orderNumber, " ", "Integração Manual - " & PedWabiz.orderNumber, IIf(Xentrega1.RETIRARBALCAO = "S", True, False), "E")
                                     ' The new row is made current so that ExibeEntrega receives
                                     ' its index. Refresh runs first so the row is already painted.
                                     DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                     Me.Refresh()
                                     ExibeEntrega(DataGridView1.CurrentRow.Index)
                                 End If
-                            ElseIf mCstr(wabk.customer.document).Length = 0 Then
+                            ElseIf mCstr(PedWabiz.customer.document).Length = 0 Then
                                 ' In manual mode an order with no customer document is only shown
                                 ' in red. Nothing is sent to the platform.
-                                DataGridView1.Rows.Add(False, "Wabiz", "Não Integrada", "0", "Pedido Cancelado", " ", " ", "OK", " ", Now.ToShortDateString + " " + Now.ToShortTimeString, wabk.orderNumber, "Pedido Sem CPF. Não há como identificar o Cliente", wabk.orderNumber, False, " ")
+                                DataGridView1.Rows.Add(False, "Wabiz", "Não Integrada", "0", "Pedido Cancelado", " ", " ", "OK", " ", Now.ToShortDateString + " " + Now.ToShortTimeString, PedWabiz.orderNumber, "Pedido Sem CPF. Não há como identificar o Cliente", PedWabiz.orderNumber, False, " ")
                                 DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                 DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                 Me.Refresh()
@@ -115,20 +115,20 @@ Partial Public Class Form1
                             ' are logged in red, and no order is touched.
                             If CInt(response2.StatusCode) >= 200 And CInt(response2.StatusCode) <= 205 Then
                                 'atualiza controle
-                                Dim wp As New List(Of Wabiz.Pedido)
-                                wp = JsonConvert.DeserializeObject(Of List(Of Wabiz.Pedido))(response2.Content)
-                                Dim objsref As String = ""
-                                objsref = "OK - "
-                                If wp IsNot Nothing AndAlso wp.Count > 0 Then
-                                    For Each wabk In wp
+                                Dim PedidosWabiz As New List(Of Wabiz.Pedido)
+                                PedidosWabiz = JsonConvert.DeserializeObject(Of List(Of Wabiz.Pedido))(response2.Content)
+                                Dim LinhaPedidos As String = ""
+                                LinhaPedidos = "OK - "
+                                If PedidosWabiz IsNot Nothing AndAlso PedidosWabiz.Count > 0 Then
+                                    For Each PedWabiz In PedidosWabiz
                                         ' The log line lists every returned order, including the
                                         ' ones skipped or cancelled below.
-                                        objsref = objsref + wabk.orderNumber.ToString + " - " + wabk.customer.name + "   -   "
+                                        LinhaPedidos = LinhaPedidos + PedWabiz.orderNumber.ToString + " - " + PedWabiz.customer.name + "   -   "
                                     Next
                                 Else
-                                    objsref = objsref + "Nenhum Pedido Retornado"
+                                    LinhaPedidos = LinhaPedidos + "Nenhum Pedido Retornado"
                                 End If
-                                DataGridRequisicao.Rows.Add("Wabiz", Now.ToShortDateString + " " + Now.ToShortTimeString, objsref)
+                                DataGridRequisicao.Rows.Add("Wabiz", Now.ToShortDateString + " " + Now.ToShortTimeString, LinhaPedidos)
                                 DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                                 Me.Refresh()
                                 'salva arquivo da requisição
@@ -144,11 +144,11 @@ Partial Public Class Form1
                                         sw.Close()
                                     End Using
                                 End If
-                                If wp IsNot Nothing Then
-                                    If wp.Count > 0 Then
-                                        For Each wabk In wp
-                                            Dim statusA = wabk.status = "1"
-                                            Dim PedidoA As String = CStr(wabk.orderNumber)
+                                If PedidosWabiz IsNot Nothing Then
+                                    If PedidosWabiz.Count > 0 Then
+                                        For Each PedWabiz In PedidosWabiz
+                                            Dim statusA = PedWabiz.status = "1"
+                                            Dim PedidoA As String = CStr(PedWabiz.orderNumber)
                                             Dim AppdeliveryA As String = "W"
                                             Dim NumeroPedidoDeliveryA = ""
                                             Dim RegistroExistente As IFood = Nothing
@@ -157,13 +157,13 @@ Partial Public Class Form1
                                             ' it under app "W", and at least one of document,
                                             ' email, phone or name is present. Orders that fail
                                             ' this test fall through to the branches below.
-                                            If statusA And Not PedidoJaProcessado(PedidoA, AppdeliveryA, NumeroPedidoDeliveryA, RegistroExistente) And (mCstr(wabk.customer.document).Length > 0 Or mCstr(wabk.customer.email).Length > 0 Or mCstr(wabk.customer.phoneNumber).Length > 0 Or mCstr(wabk.customer.name).Length > 0) Then
+                                            If statusA And Not PedidoJaProcessado(PedidoA, AppdeliveryA, NumeroPedidoDeliveryA, RegistroExistente) And (mCstr(PedWabiz.customer.document).Length > 0 Or mCstr(PedWabiz.customer.email).Length > 0 Or mCstr(PedWabiz.customer.phoneNumber).Length > 0 Or mCstr(PedWabiz.customer.name).Length > 0) Then
 
-                                                PedidoNumero = wabk.orderNumber
+                                                PedidoNumero = PedWabiz.orderNumber
 
                                                 Dim Xentrega1 As New Entrega
                                                 Dim TMoventra1 As New List(Of MovEntra)
-                                                vwabiz.RetornaEntregaWabiz(wabk, Xentrega1, TMoventra1)
+                                                vwabiz.RetornaEntregaWabiz(PedWabiz, Xentrega1, TMoventra1)
                                                 Dim numentre As Long = 0
                                                 Dim identrega1 As Long = 0
 
@@ -228,7 +228,7 @@ Partial Public Class Form1
                                                     CExibe.XEntrega = Xentrega1
                                                     CExibe.TMoventra = TMoventra1
                                                     CExibe.XCliente = cliente
-                                                    CExibe.PedidoWabiz = wabk
+                                                    CExibe.PedidoWabiz = PedWabiz
 
                                                     ' For these two store codes the review dialog opens
                                                     ' minimized and without an owner window. Every other
@@ -251,7 +251,7 @@ Partial Public Class Form1
                                                     ' chosen above, because that test has already run.
                                                     ' From now on it holds only this order's JSON, which
                                                     ' goes into the grid row and the IFood record.
-                                                    ArqJson = Newtonsoft.Json.JsonConvert.SerializeObject(wabk)
+                                                    ArqJson = Newtonsoft.Json.JsonConvert.SerializeObject(PedWabiz)
                                                     identrega1 = Xentrega1.InsereEntrega(Xentrega1, numentre, TMoventra1, False, False, False, False, False, Nothing, True, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False)
                                                     ' numentre is filled by InsereEntrega. Status 2 is
                                                     ' posted to the platform only when a delivery number
@@ -268,14 +268,14 @@ Partial Public Class Form1
                                                         ' The whole form body is one hand-built string, sent
                                                         ' as the request body. The values of internalKey and
                                                         ' the message go out exactly as concatenated.
-                                                        request1.AddParameter("undefined", "internalKey=" + wabk.internalKey + "&newOrderStatus=2&sendNotification=true&additionalMessage=Nº Entrega No Estabelecimento: " + numentre.ToString.Trim + "&isProcessed=true", ParameterType.RequestBody)
+                                                        request1.AddParameter("undefined", "internalKey=" + PedWabiz.internalKey + "&newOrderStatus=2&sendNotification=true&additionalMessage=Nº Entrega No Estabelecimento: " + numentre.ToString.Trim + "&isProcessed=true", ParameterType.RequestBody)
                                                         Dim response1 As IRestResponse = client1.Execute(request1)
                                                         ' The grid row and the "T" IFood record are written
                                                         ' only when the platform accepts the status change.
                                                         ' If the local insert or the post fails, neither is
                                                         ' written for this order.
                                                         If CInt(response1.StatusCode) >= 200 And CInt(response1.StatusCode) <= 205 Then
-                                                            DataGridView1.Rows.Add(False, "Wabiz", "Integrada", identrega1, "OK", " ", " ", "OK", numentre, Now.ToShortDateString + " " + Now.ToShortTimeString, wabk.orderNumber, " ", wabk.orderNumber, IIf(Xentrega1.RETIRARBALCAO = "S", True, False), "E", ArqJson)
+                                                            DataGridView1.Rows.Add(False, "Wabiz", "Integrada", identrega1, "OK", " ", " ", "OK", numentre, Now.ToShortDateString + " " + Now.ToShortTimeString, PedWabiz.orderNumber, " ", PedWabiz.orderNumber, IIf(Xentrega1.RETIRARBALCAO = "S", True, False), "E", ArqJson)
                                                             DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                             Me.Refresh()
                                                             ExibeEntrega(DataGridView1.CurrentRow.Index)
@@ -286,11 +286,11 @@ Partial Public Class Form1
                                                             ifood.Situacao = "T"
                                                             ifood.IdEntrega = identrega1
                                                             ifood.AppDelivery = "W"
-                                                            ifood.Code = wabk.orderNumber
-                                                            ifood.IdDelivery = CStr(wabk.orderNumber)
+                                                            ifood.Code = PedWabiz.orderNumber
+                                                            ifood.IdDelivery = CStr(PedWabiz.orderNumber)
                                                             ' PastaLeitura keeps the internalKey, which the
                                                             ' orders/status calls identify the order by.
-                                                            ifood.PastaLeitura = wabk.internalKey
+                                                            ifood.PastaLeitura = PedWabiz.internalKey
                                                             ifood.TipoLcto = "E"
                                                             ifood.JSon = ArqJson
                                                             ifood.InsereIFood(ifood)
@@ -301,7 +301,7 @@ Partial Public Class Form1
                                                     ' a grid row, an "R" IFood record with delivery
                                                     ' number and ID 0, and then the cancellation through
                                                     ' CancelarEntrega.
-                                                    DataGridView1.Rows.Add(False, "Wabiz", "Rejeitada", "", "OK", " ", " ", "OK", "", Now.ToShortDateString + " " + Now.ToShortTimeString, wabk.orderNumber, "Pedido Rejeitado Com Senha Pelo Operador", wabk.orderNumber, False, " ")
+                                                    DataGridView1.Rows.Add(False, "Wabiz", "Rejeitada", "", "OK", " ", " ", "OK", "", Now.ToShortDateString + " " + Now.ToShortTimeString, PedWabiz.orderNumber, "Pedido Rejeitado Com Senha Pelo Operador", PedWabiz.orderNumber, False, " ")
                                                     DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.PaleVioletRed
                                                     DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                     Me.Refresh()
@@ -312,9 +312,9 @@ Partial Public Class Form1
                                                     ifoodrej.Situacao = "R"
                                                     ifoodrej.IdEntrega = 0
                                                     ifoodrej.AppDelivery = "W"
-                                                    ifoodrej.IdDelivery = CStr(wabk.orderNumber)
-                                                    ifoodrej.Code = CStr(wabk.orderNumber)
-                                                    ifoodrej.PastaLeitura = wabk.internalKey
+                                                    ifoodrej.IdDelivery = CStr(PedWabiz.orderNumber)
+                                                    ifoodrej.Code = CStr(PedWabiz.orderNumber)
+                                                    ifoodrej.PastaLeitura = PedWabiz.internalKey
                                                     ifoodrej.InsereIFood(ifoodrej)
                                                     ' The rejected row has to be added and made current
                                                     ' first, because CancelarEntrega receives the
@@ -329,8 +329,8 @@ Partial Public Class Form1
                                                 ' customer notification. The response is not
                                                 ' checked, and nothing is added to the grid or the
                                                 ' log.
-                                                Dim statusB = wabk.status = "1"
-                                                Dim PedidoB As String = CStr(wabk.orderNumber)
+                                                Dim statusB = PedWabiz.status = "1"
+                                                Dim PedidoB As String = CStr(PedWabiz.orderNumber)
                                                 Dim AppdeliveryB As String = "W"
                                                 Dim NumeroPedidoDeliveryB = ""
                                                 RegistroExistente = Nothing
@@ -344,7 +344,7 @@ Partial Public Class Form1
                                                     request1.AddHeader("content-type", "application/x-www-form-urlencoded")
                                                     request1.AddHeader("Authorization", "Bearer " + TokenWabiz)
                                                     request1.AddHeader("accept", "application/json")
-                                                    request1.AddParameter("undefined", "internalKey=" + wabk.internalKey + "&newOrderStatus=2&sendNotification=false&additionalMessage=&isProcessed=true", ParameterType.RequestBody)
+                                                    request1.AddParameter("undefined", "internalKey=" + PedWabiz.internalKey + "&newOrderStatus=2&sendNotification=false&additionalMessage=&isProcessed=true", ParameterType.RequestBody)
                                                     Dim response1 As IRestResponse = client1.Execute(request1)
                                                     If CInt(response1.StatusCode) >= 200 And CInt(response1.StatusCode) <= 205 Then
 
@@ -356,8 +356,8 @@ Partial Public Class Form1
                                                     ' delivery. The delivery is rebuilt from the
                                                     ' platform data each time, so local edits to the
                                                     ' same fields are replaced.
-                                                    Dim statusC = wabk.status = "2" Or wabk.status = "3" Or wabk.status = "4"
-                                                    Dim PedidoC As String = CStr(wabk.orderNumber)
+                                                    Dim statusC = PedWabiz.status = "2" Or PedWabiz.status = "3" Or PedWabiz.status = "4"
+                                                    Dim PedidoC As String = CStr(PedWabiz.orderNumber)
                                                     Dim AppdeliveryC As String = "W"
                                                     Dim NumeroPedidoDeliveryC = ""
                                                     RegistroExistente = Nothing
@@ -367,14 +367,14 @@ Partial Public Class Form1
 
                                                         Dim Xentrega11 As New Entrega
                                                         Dim TMoventra11 As New List(Of MovEntra)
-                                                        vwabiz.RetornaEntregaWabiz(wabk, Xentrega11, TMoventra11)
+                                                        vwabiz.RetornaEntregaWabiz(PedWabiz, Xentrega11, TMoventra11)
                                                         ' This is the only call here that changes an
                                                         ' existing delivery. The insert paths use
                                                         ' InsereEntrega instead.
                                                         Xentrega11.AlteraEntrega(Xentrega11, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False, False)
 
 
-                                                    ElseIf wabk.status = "7" And Not PedidoJaCancelado(CStr(wabk.orderNumber), "W") Then
+                                                    ElseIf PedWabiz.status = "7" And Not PedidoJaCancelado(CStr(PedWabiz.orderNumber), "W") Then
 
                                                         Dim Xentrega As New Entrega
                                                         Dim BCancel As Boolean = False
@@ -385,7 +385,7 @@ Partial Public Class Form1
                                                         ' grid's delivery number column when the
                                                         ' cancellation succeeds. On failure no grid row or
                                                         ' IFood record is written.
-                                                        BCancel = Xentrega.CancelaEntrega("", CStr(wabk.orderNumber), 0, NumeroEntregaCancelada, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False)
+                                                        BCancel = Xentrega.CancelaEntrega("", CStr(PedWabiz.orderNumber), 0, NumeroEntregaCancelada, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False)
                                                         If BCancel Then
                                                             Dim ifood As New IFood
                                                             ifood.DataEfetivacao = Now.ToShortDateString + " " + Now.ToShortTimeString
@@ -393,16 +393,16 @@ Partial Public Class Form1
                                                             ifood.NumEntrega = 0
                                                             ifood.PastaLeitura = ""
                                                             ifood.Situacao = "C"
-                                                            ifood.IdEntrega = mCint(wabk.orderNumber, 0)
+                                                            ifood.IdEntrega = mCint(PedWabiz.orderNumber, 0)
                                                             ifood.AppDelivery = "W"
                                                             ifood.CancelarIFood(ifood)
 
-                                                            DataGridView1.Rows.Add(False, "Wabiz", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", NumeroEntregaCancelada, Now.ToShortDateString + " " + Now.ToShortTimeString, wabk.orderNumber, " ", wabk.orderNumber, False, " ")
+                                                            DataGridView1.Rows.Add(False, "Wabiz", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", NumeroEntregaCancelada, Now.ToShortDateString + " " + Now.ToShortTimeString, PedWabiz.orderNumber, " ", PedWabiz.orderNumber, False, " ")
                                                             DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                                             DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                             Me.Refresh()
                                                         End If
-                                                    ElseIf mCstr(wabk.customer.document).Length = 0 Then
+                                                    ElseIf mCstr(PedWabiz.customer.document).Length = 0 Then
 
                                                         Dim client1 = New RestClient()
                                                         client1.BaseUrl = New Uri("https://delivery.wabiz.com.br/api/v1/")
@@ -415,7 +415,7 @@ Partial Public Class Form1
                                                         ' on the platform. The local "C" record and the red
                                                         ' row are written only after a 2xx answer in the
                                                         ' range 200 to 205.
-                                                        request1.AddParameter("application/x-www-form-urlencoded", "orderNumber=" + wabk.orderNumber.ToString.Trim + "&internalKey=" + wabk.internalKey + "&newOrderStatus=7&sendNotification=false&additionalMessage=Cancelada&isProcessed=true", ParameterType.RequestBody)
+                                                        request1.AddParameter("application/x-www-form-urlencoded", "orderNumber=" + PedWabiz.orderNumber.ToString.Trim + "&internalKey=" + PedWabiz.internalKey + "&newOrderStatus=7&sendNotification=false&additionalMessage=Cancelada&isProcessed=true", ParameterType.RequestBody)
                                                         Dim response11 As IRestResponse = client1.Execute(request1)
                                                         If CInt(response11.StatusCode) >= 200 And CInt(response11.StatusCode) <= 205 Then
                                                             Dim ifood As New IFood
@@ -426,11 +426,11 @@ Partial Public Class Form1
                                                             ifood.Situacao = "C"
                                                             ' Here IdEntrega holds the platform order number,
                                                             ' because no local delivery exists for this order.
-                                                            ifood.IdEntrega = mCint(wabk.orderNumber, 0)
+                                                            ifood.IdEntrega = mCint(PedWabiz.orderNumber, 0)
                                                             ifood.AppDelivery = "W"
                                                             ifood.CancelarIFood(ifood)
 
-                                                            DataGridView1.Rows.Add(False, "Wabiz", "Não Integrada", "0", "Pedido Cancelado", " ", " ", "OK", " ", Now.ToShortDateString + " " + Now.ToShortTimeString, wabk.orderNumber, "Pedido Sem CPF. Não há como identificar o Cliente", " ", False, " ")
+                                                            DataGridView1.Rows.Add(False, "Wabiz", "Não Integrada", "0", "Pedido Cancelado", " ", " ", "OK", " ", Now.ToShortDateString + " " + Now.ToShortTimeString, PedWabiz.orderNumber, "Pedido Sem CPF. Não há como identificar o Cliente", " ", False, " ")
                                                             DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
                                                             DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                             Me.Refresh()

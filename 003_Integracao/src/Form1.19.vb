@@ -25,7 +25,7 @@ Partial Public Class Form1
 
         Try
 
-            Dim fob As New NeemoPedido.Funcoes
+            Dim FuncoesNeemo As New NeemoPedido.Funcoes
             If VNeemoToken.Length > 0 And NeemoToken = 1 Then
                 VarToken = VNeemoToken
                 If VNeemoToken2.Length > 0 Then
@@ -80,7 +80,7 @@ Partial Public Class Form1
                                         ' The manual path shows no approval dialog and sends no
                                         ' confirmation back to the marketplace. Orders already
                                         ' recorded are skipped.
-                                        If Not PedidoJaProcessado(idRegistro, AppDelivery, NumeroEntrega, XIfoodEnviado) AndAlso fob.RetornaEntregaNeemo(pedido, XEntrega, TMoventra, DatahoraPedido, XCliente) = True Then
+                                        If Not PedidoJaProcessado(idRegistro, AppDelivery, NumeroEntrega, XIfoodEnviado) AndAlso FuncoesNeemo.RetornaEntregaNeemo(pedido, XEntrega, TMoventra, DatahoraPedido, XCliente) = True Then
 
                                             Dim NumeroPedido As Long = 0
                                             Dim Res As Long = 0
@@ -151,7 +151,7 @@ Partial Public Class Form1
                     Dim XCliente As New Clientes
 
 
-                    If fob.RetornaEntregaNeemo(pedido, XEntrega, TMoventra, DatahoraPedido, XCliente) = True Then
+                    If FuncoesNeemo.RetornaEntregaNeemo(pedido, XEntrega, TMoventra, DatahoraPedido, XCliente) = True Then
 
                         Dim NumeroPedido As Long = 0
                         Dim Res As Long = 0
@@ -217,8 +217,8 @@ Partial Public Class Form1
                         If pedidos.code = "200" AndAlso pedidos.Orders.Count > 0 Then
 
                             Dim LstPedidos As String = ""
-                            For Each Pndteneemo In pedidos.Orders
-                                LstPedidos = LstPedidos & Pndteneemo.id.ToString & " - " & mCstr(Pndteneemo.order_number) & "  #  "
+                            For Each PedidoNeemo In pedidos.Orders
+                                LstPedidos = LstPedidos & PedidoNeemo.id.ToString & " - " & mCstr(PedidoNeemo.order_number) & "  #  "
                             Next
 
                             InsereLogOperacional(Operador, "Integração", "Neemo", "Status", 2, "Status", "", LstPedidos, "Status", "", response.StatusCode.ToString & " - " & response.Content, "", "", "", "", "", "", "", "", "", "")
@@ -294,7 +294,7 @@ Partial Public Class Form1
                                     Dim TMoventra As New List(Of MovEntra)
                                     Dim XCliente As New Clientes
 
-                                    fob.RetornaEntregaNeemo(pedido2, XEntrega, TMoventra, DatahoraPedido, XCliente)
+                                    FuncoesNeemo.RetornaEntregaNeemo(pedido2, XEntrega, TMoventra, DatahoraPedido, XCliente)
 
                                     If IO.File.Exists(Application.StartupPath & "\sino.wav") Then
                                         ' The sound loops until Audio.Stop after the approval

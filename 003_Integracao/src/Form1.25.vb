@@ -122,21 +122,21 @@ Partial Public Class Form1
                                             If AprovacaoAutomaticaIntegracao Then
                                                 Confirma = 1
                                             Else
-                                                Dim FrmExiste02 As New FrmExibePedido
-                                                FrmExiste02.Text = "Pedido " & "PedZap"
-                                                FrmExiste02.XEntrega = MovEntrega
-                                                FrmExiste02.TMoventra = TMoventrega
-                                                FrmExiste02.XCliente = Clientes
-                                                FrmExiste02.NomePlataforma = "PedZap"
+                                                Dim FrmExibe As New FrmExibePedido
+                                                FrmExibe.Text = "Pedido " & "PedZap"
+                                                FrmExibe.XEntrega = MovEntrega
+                                                FrmExibe.TMoventra = TMoventrega
+                                                FrmExibe.XCliente = Clientes
+                                                FrmExibe.NomePlataforma = "PedZap"
                                                 ' For these two VCodLoja values the dialog opens
                                                 ' minimized and without an owner form.
                                                 If VCodLoja = 2296 Or VCodLoja = 2367 Then
-                                                    FrmExiste02.WindowState = FormWindowState.Minimized
-                                                    Confirma = FrmExiste02.ShowDialog()
+                                                    FrmExibe.WindowState = FormWindowState.Minimized
+                                                    Confirma = FrmExibe.ShowDialog()
                                                 Else
-                                                    Confirma = FrmExiste02.ShowDialog(Me)
+                                                    Confirma = FrmExibe.ShowDialog(Me)
                                                 End If
-                                                FrmExiste02.Dispose()
+                                                FrmExibe.Dispose()
                                             End If
                                             ' Runs on every path, whether the order is approved or
                                             ' rejected.

@@ -313,26 +313,26 @@ ProcessaStatus:
                                             End Using
                                         End If
                                     End If
-                                    Dim LinhaEvest As String = ""
-                                    LinhaEvest = "OK - "
+                                    Dim LinhaEventos As String = ""
+                                    LinhaEventos = "OK - "
                                     If xT IsNot Nothing AndAlso xT.Count > 0 Then
                                         For Each x In xT
 
                                             If merchants.Where(Function(Q) Q.id = x.merchantId).ToList.Count > 0 Then
-                                                LinhaEvest = LinhaEvest & mCstr(x.code) & " - " & mCstr(x.id) & "  |  "
+                                                LinhaEventos = LinhaEventos & mCstr(x.code) & " - " & mCstr(x.id) & "  |  "
                                             End If
                                         Next
                                     Else
-                                        LinhaEvest = LinhaEvest & "Nenhum Evento Retornado"
+                                        LinhaEventos = LinhaEventos & "Nenhum Evento Retornado"
                                     End If
                                     Dim ListaIds As New List(Of IFoodMerchantAPI.Events)
                                     For Each r In If(xT, New List(Of IFoodMerchantAPI.Events))
                                         If r.metadata IsNot Nothing Then
-                                            InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Polling v1.0-  " & QT.ToString.Trim & " Loja(s)", 2, "Eventos", "", LinhaEvest, "Status", "", "Evento: " & mCstr(r.code) & "-" & mCstr(r.fullCode) & " - CreatedAt: " & mCstr(r.createdAt) & " - IdEvento: " & mCstr(r.id) & " - IdMerchant: " & mCstr(r.merchantId) & " - OrderId: " & mCstr(r.orderId) & " - MetaData: - ClientId: " & mCstr(r.metadata.CLIENT_ID) & " - Details: " & mCstr(r.metadata.details) & " - Origem: " & mCstr(r.metadata.ORIGIN) & " - Cancel_Code: " & mCstr(r.metadata.CANCEL_CODE) & " - Reason_Code: " & mCstr(r.metadata.reason_code) & " - CANCEL_Reason: " & mCstr(r.metadata.CANCEL_reason), "", "", "", "", "", "", "", "", "", mCstr(r.orderId))
+                                            InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Polling v1.0-  " & QT.ToString.Trim & " Loja(s)", 2, "Eventos", "", LinhaEventos, "Status", "", "Evento: " & mCstr(r.code) & "-" & mCstr(r.fullCode) & " - CreatedAt: " & mCstr(r.createdAt) & " - IdEvento: " & mCstr(r.id) & " - IdMerchant: " & mCstr(r.merchantId) & " - OrderId: " & mCstr(r.orderId) & " - MetaData: - ClientId: " & mCstr(r.metadata.CLIENT_ID) & " - Details: " & mCstr(r.metadata.details) & " - Origem: " & mCstr(r.metadata.ORIGIN) & " - Cancel_Code: " & mCstr(r.metadata.CANCEL_CODE) & " - Reason_Code: " & mCstr(r.metadata.reason_code) & " - CANCEL_Reason: " & mCstr(r.metadata.CANCEL_reason), "", "", "", "", "", "", "", "", "", mCstr(r.orderId))
                                         Else
-                                            InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Polling v1.0-  " & QT.ToString.Trim & " Loja(s)", 2, "Eventos", "", LinhaEvest, "Status", "", "Evento: " & mCstr(r.code) & "-" & mCstr(r.fullCode) & " - CreatedAt: " & mCstr(r.createdAt) & " - IdEvento: " & mCstr(r.id) & " - IdMerchant: " & mCstr(r.merchantId) & " - OrderId: " & mCstr(r.orderId), "", "", "", "", "", "", "", "", "", mCstr(r.orderId))
+                                            InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Polling v1.0-  " & QT.ToString.Trim & " Loja(s)", 2, "Eventos", "", LinhaEventos, "Status", "", "Evento: " & mCstr(r.code) & "-" & mCstr(r.fullCode) & " - CreatedAt: " & mCstr(r.createdAt) & " - IdEvento: " & mCstr(r.id) & " - IdMerchant: " & mCstr(r.merchantId) & " - OrderId: " & mCstr(r.orderId), "", "", "", "", "", "", "", "", "", mCstr(r.orderId))
                                         End If
-                                        DataGridRequisicao.Rows.Add("IFoodMerchant", Now.ToShortDateString & " " & Now.ToLongTimeString, LinhaEvest)
+                                        DataGridRequisicao.Rows.Add("IFoodMerchant", Now.ToShortDateString & " " & Now.ToLongTimeString, LinhaEventos)
                                         DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                                         Me.Refresh()
                                         If r.code = "PLC" And merchants.Where(Function(W) W.id = r.merchantId).ToList.Count > 0 Then
@@ -1047,13 +1047,13 @@ ProcessaStatus:
                                                 End Using
                                             End If
                                             ListaIds.Add(r)
-                                            Dim NexoRes As Boolean = True
+                                            Dim SemDisputa As Boolean = True
                                             For Each x In xT
                                                 If x.code.Trim.ToUpper = "HSD" And x.orderId.Trim = r.orderId Then
-                                                    NexoRes = False
+                                                    SemDisputa = False
                                                 End If
                                             Next
-                                            If NexoRes Then
+                                            If SemDisputa Then
                                                 For Each row3 As DataGridViewRow In DataGridView1.Rows
                                                     If Not row3.Cells(1).Value Is Nothing AndAlso row3.Cells(1).Value.ToString.ToUpper = "IFOODMERCHANT" AndAlso row3.Cells(12).Value.ToString.Trim = r.orderId.Trim AndAlso row3.Cells(2).Value.ToString.Trim.ToUpper <> "CANCELADA" Then
                                                         Dim ent As String = "509"
@@ -1105,13 +1105,13 @@ ProcessaStatus:
                                                 End Using
                                             End If
                                             ListaIds.Add(r)
-                                            Dim NexoRes As Boolean = True
+                                            Dim SemDisputa As Boolean = True
                                             For Each x In xT
                                                 If x.code.Trim.ToUpper = "HSD" And x.orderId.Trim = r.orderId Then
-                                                    NexoRes = False
+                                                    SemDisputa = False
                                                 End If
                                             Next
-                                            If NexoRes Then
+                                            If SemDisputa Then
                                                 For Each row3 As DataGridViewRow In DataGridView1.Rows
                                                     If Not row3.Cells(1).Value Is Nothing AndAlso row3.Cells(1).Value.ToString.ToUpper = "IFOODMERCHANT" AndAlso row3.Cells(12).Value.ToString.Trim = r.orderId.Trim AndAlso row3.Cells(2).Value.ToString.Trim.ToUpper <> "CANCELADA" Then
                                                         Dim xentrega As New Entrega

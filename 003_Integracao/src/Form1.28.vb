@@ -24,25 +24,25 @@ Partial Public Class Form1
             DataFinal = DataFinal.AddDays(1)
             Dim DataFinalSTR As Date = DataFinal.ToShortDateString
             Dim FunDeliveryDireto As New DeliveryDiretoNovo.Funcoes
-            Dim DeliveryDireto_Enteder As DeliveryDiretoNovo.order = Nothing
+            Dim PedidoDeliveryDireto As DeliveryDiretoNovo.order = Nothing
             ' The manual path writes no IFood record and sends no status update to the platform.
             If ArqJson.Trim.Length > 0 Then
-                DeliveryDireto_Enteder = JsonConvert.DeserializeObject(Of DeliveryDiretoNovo.order)(ArqJson)
+                PedidoDeliveryDireto = JsonConvert.DeserializeObject(Of DeliveryDiretoNovo.order)(ArqJson)
                 Dim mCliente As Clientes = New Clientes
                 Dim mEntrega As Entrega = New Entrega
                 Dim mListaItens As New List(Of MovEntra)
 
-                If DeliveryDireto_Enteder IsNot Nothing Then
+                If PedidoDeliveryDireto IsNot Nothing Then
 
                     ' The full JSON is passed through only on the manual path. The automatic path
                     ' below passes an empty string.
-                    FunDeliveryDireto.RetornaEntregaDeliveryDireto(DeliveryDireto_Enteder, mEntrega, mListaItens, mCliente, mUFCliente, mEstadoCliente, mPaisCliente, ArqJsonCompleto)
+                    FunDeliveryDireto.RetornaEntregaDeliveryDireto(PedidoDeliveryDireto, mEntrega, mListaItens, mCliente, mUFCliente, mEstadoCliente, mPaisCliente, ArqJsonCompleto)
                     Dim mVNumEntrega As Long = 0
                     Dim mVIdEntrega As Long = 0
                     ' Success is judged by mVNumEntrega being set, not by the returned id.
                     mVIdEntrega = mEntrega.InsereEntrega(mEntrega, mVNumEntrega, mListaItens, True, False, False, False, False, Nothing, False, True, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False)
                     If mVNumEntrega > 0 Then
-                        DataGridView1.Rows.Add(False, "Delivery Direto", "Integrada", mVIdEntrega, "OK", " ", " ", "OK", mVNumEntrega, Now.ToShortDateString & " " & Now.ToShortTimeString, DeliveryDireto_Enteder.id, " ", "Integracao Manual - " & DeliveryDireto_Enteder.id, IIf(mEntrega.RETIRARBALCAO = "S", True, False), "E")
+                        DataGridView1.Rows.Add(False, "Delivery Direto", "Integrada", mVIdEntrega, "OK", " ", " ", "OK", mVNumEntrega, Now.ToShortDateString & " " & Now.ToShortTimeString, PedidoDeliveryDireto.id, " ", "Integracao Manual - " & PedidoDeliveryDireto.id, IIf(mEntrega.RETIRARBALCAO = "S", True, False), "E")
                         ' The new row becomes current so that ExibeEntrega receives its index
                         ' through CurrentRow.
                         DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
@@ -50,7 +50,7 @@ Partial Public Class Form1
                         ExibeEntrega(Me.DataGridView1.CurrentRow.Index)
 
                     Else
-                        DataGridView1.Rows.Add(False, "Delivery Direto", "Não Integrada", mVIdEntrega, "Falha", " ", " ", "Falha", mVNumEntrega, Now.ToShortDateString & " " & Now.ToShortTimeString, DeliveryDireto_Enteder.id, " ", DeliveryDireto_Enteder.id, False, " ")
+                        DataGridView1.Rows.Add(False, "Delivery Direto", "Não Integrada", mVIdEntrega, "Falha", " ", " ", "Falha", mVNumEntrega, Now.ToShortDateString & " " & Now.ToShortTimeString, PedidoDeliveryDireto.id, " ", PedidoDeliveryDireto.id, False, " ")
                         ' Failed imports stay in the grid, marked in red, with the delivery number
                         ' shown as 0.
                         DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red

@@ -279,25 +279,25 @@ Partial Public Class Form1
                                 ' reason text comes from Case Else. A cancel is sent only when no
                                 ' cancellation is recorded yet.
                                 If PedidoJaCancelado(Pedido.orderId, "O") = False Then
-                                    Dim deu As String = ""
+                                    Dim MotivoCancelamento As String = ""
                                     ' Compares the full status text, while the accept test above
                                     ' looks only at its first three characters. A status with
                                     ' extra characters falls to Case Else.
                                     Select Case Pedido.status
                                         Case "003"
-                                            deu = "Erro No Pagto"
+                                            MotivoCancelamento = "Erro No Pagto"
                                         Case "004"
-                                            deu = "Entregue"
+                                            MotivoCancelamento = "Entregue"
                                         Case "005"
-                                            deu = "Cancelado"
+                                            MotivoCancelamento = "Cancelado"
                                         Case "006"
-                                            deu = "Enviado"
+                                            MotivoCancelamento = "Enviado"
                                         Case "100"
-                                            deu = "Aguardando Estoque"
+                                            MotivoCancelamento = "Aguardando Estoque"
                                         Case "148"
-                                            deu = "Endereço Incompleto"
+                                            MotivoCancelamento = "Endereço Incompleto"
                                         Case Else
-                                            deu = "Status Incorreto/Pedido Processado Anteriormente"
+                                            MotivoCancelamento = "Status Incorreto/Pedido Processado Anteriormente"
                                     End Select
 
                                     Dim client3 As New RestSharp.RestClient("https://apimktprod.foodcrowd.com.br/fulfillment/order/cancel/" & Pedido.orderId.Trim)
@@ -310,7 +310,7 @@ Partial Public Class Form1
                                     ' reason text chosen above.
                                     request3.AddBody(New With {
                                                                 .cancellationCode = "12345",
-                                                                .reasonDescriptor = deu})
+                                                                .reasonDescriptor = MotivoCancelamento})
                                     Dim response3 As RestSharp.IRestResponse = client3.Execute(request3)
                                     If response3.StatusCode = Net.HttpStatusCode.OK Or response3.StatusCode = Net.HttpStatusCode.Created Then
                                         If (New Entrega).CancelaEntrega("", Pedido.orderId, 0, NumeroEntregaCancelada, False, False, False, False, False, False, True, False, False, False, False, False, False, False, False, False, False, False, False, False, False, False) = True Then

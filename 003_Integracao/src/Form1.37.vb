@@ -314,12 +314,12 @@ Partial Public Class Form1
                     request.AddParameter("undefined", JsonConvert.SerializeObject(Autorizacao), ParameterType.RequestBody)
                     Dim Resultado As IRestResponse = client.Execute(request)
                     If Resultado.StatusCode >= 200 And Resultado.StatusCode <= 205 Then
-                        Dim degroot As Integracao.UaiRango.Login
-                        degroot = JsonConvert.DeserializeObject(Of Integracao.UaiRango.Login)(Resultado.Content)
-                        If Not degroot Is Nothing Then
+                        Dim LoginUaiRango As Integracao.UaiRango.Login
+                        LoginUaiRango = JsonConvert.DeserializeObject(Of Integracao.UaiRango.Login)(Resultado.Content)
+                        If Not LoginUaiRango Is Nothing Then
                             ' Login must report success and return a non-blank token; that token
                             ' authorizes both the link call and the cancel call.
-                            If degroot.success AndAlso mCstr(degroot.token).Trim.Length > 0 Then
+                            If LoginUaiRango.success AndAlso mCstr(LoginUaiRango.token).Trim.Length > 0 Then
                                 ' Cell 5 selects the UaiRango establishment. "Token" uses
                                 ' EstabelecimentoVinculado and its settings, and "Token1" uses the
                                 ' second set. Any other value sends nothing and returns False.
@@ -330,7 +330,7 @@ Partial Public Class Form1
                                     If EstabelecimentoVinculado Is Nothing OrElse mCstr(EstabelecimentoVinculado.id_estabelecimento).Trim.Length = 0 Then
                                         client = New RestClient("https://www.uairango.com/api2/auth/estabelecimento/vincular/" & VTokenEstabelecimentoUaiRango.Trim())
                                         request = New RestRequest(Method.POST)
-                                        request.AddHeader("Authorization", "Bearer " & degroot.token.Trim)
+                                        request.AddHeader("Authorization", "Bearer " & LoginUaiRango.token.Trim)
                                         Dim Retorno As IRestResponse = client.Execute(request)
                                         If Retorno.StatusCode = HttpStatusCode.OK Or Retorno.StatusCode = HttpStatusCode.Created Then
                                             EstabelecimentoVinculado = JsonConvert.DeserializeObject(Of Integracao.UaiRango.VinculaEstabelecimento)(Retorno.Content)
@@ -356,7 +356,7 @@ Partial Public Class Form1
                                         client = New RestClient("https://www.uairango.com/api2/auth/pedido/cancela/" & DataGridView1.Rows(Indice).Cells(10).Value.ToString().Trim())
                                         request = New RestRequest(Method.POST)
                                         request.AddHeader("Content-Type", "application/json")
-                                        request.AddHeader("Authorization", "Bearer " & degroot.token.Trim)
+                                        request.AddHeader("Authorization", "Bearer " & LoginUaiRango.token.Trim)
                                         Dim Retorno As IRestResponse = client.Execute(request)
                                         Dim XRetorno As New Integracao.UaiRango.Status
                                         ' This branch ignores AtualizarRegIFood and
@@ -378,7 +378,7 @@ Partial Public Class Form1
                                     If EstabelecimentoVinculado1 Is Nothing OrElse mCstr(EstabelecimentoVinculado1.id_estabelecimento).Trim.Length = 0 Then
                                         client = New RestClient("https://www.uairango.com/api2/auth/estabelecimento/vincular/" & VTokenEstabelecimento1UaiRango.Trim())
                                         request = New RestRequest(Method.POST)
-                                        request.AddHeader("Authorization", "Bearer " & degroot.token.Trim)
+                                        request.AddHeader("Authorization", "Bearer " & LoginUaiRango.token.Trim)
                                         Dim Retorno As IRestResponse = client.Execute(request)
                                         If Retorno.StatusCode = HttpStatusCode.OK Or Retorno.StatusCode = HttpStatusCode.Created Then
                                             EstabelecimentoVinculado1 = JsonConvert.DeserializeObject(Of Integracao.UaiRango.VinculaEstabelecimento)(Retorno.Content)
@@ -396,7 +396,7 @@ Partial Public Class Form1
                                         client = New RestClient("https://www.uairango.com/api2/auth/pedido/cancela/" & DataGridView1.Rows(Indice).Cells(10).Value.ToString().Trim())
                                         request = New RestRequest(Method.POST)
                                         request.AddHeader("Content-Type", "application/json")
-                                        request.AddHeader("Authorization", "Bearer " & degroot.token.Trim)
+                                        request.AddHeader("Authorization", "Bearer " & LoginUaiRango.token.Trim)
                                         Dim Retorno As IRestResponse = client.Execute(request)
                                         Dim XRetorno As New Integracao.UaiRango.Status
                                         If Retorno.StatusCode >= 200 And Retorno.StatusCode <= 205 Then

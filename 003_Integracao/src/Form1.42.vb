@@ -311,11 +311,11 @@ Partial Public Class Form1
                     request.AddHeader("Content-Type", "application/json")
                     request.AddHeader("Auth-Token", VTokenPedZap)
 
-                    Dim oidProcessamento As New PedZap.ParametroBody
-                    oidProcessamento.ped_status = "LOC"
+                    Dim CorpoStatusLOC As New PedZap.ParametroBody
+                    CorpoStatusLOC.ped_status = "LOC"
                     ' ent_id is always sent as "1" in both status changes.
-                    oidProcessamento.ent_id = "1"
-                    request.AddParameter("application/json", JsonConvert.SerializeObject(oidProcessamento), ParameterType.RequestBody)
+                    CorpoStatusLOC.ent_id = "1"
+                    request.AddParameter("application/json", JsonConvert.SerializeObject(CorpoStatusLOC), ParameterType.RequestBody)
 
                     Dim response As IRestResponse = client.Execute(request)
 
@@ -330,10 +330,10 @@ Partial Public Class Form1
                         request1.AddHeader("Content-Type", "application/json")
                         request1.AddHeader("Auth-Token", VTokenPedZap)
 
-                        Dim oidProcessamentoE As New PedZap.ParametroBody
-                        oidProcessamentoE.ped_status = "ENT"
-                        oidProcessamentoE.ent_id = "1"
-                        request1.AddParameter("application/json", JsonConvert.SerializeObject(oidProcessamentoE), ParameterType.RequestBody)
+                        Dim CorpoStatusENT As New PedZap.ParametroBody
+                        CorpoStatusENT.ped_status = "ENT"
+                        CorpoStatusENT.ent_id = "1"
+                        request1.AddParameter("application/json", JsonConvert.SerializeObject(CorpoStatusENT), ParameterType.RequestBody)
 
                         Dim response1 As IRestResponse = client1.Execute(request1)
 
