@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 ''' <summary>
 ''' Holds one row of the Clientes table. It also provides the lookup, insert and update methods that
 ''' move customer rows between marketplace orders and that table. Every method opens its own
-''' connection from cnmySQL.
+''' connection from ConexaoTaltatix.
 ''' </summary>
 Public Class Clientes
     ''' <summary>
@@ -15,7 +15,7 @@ Public Class Clientes
         ' The connection is opened before the Try. If Open fails, the caller gets the original
         ' exception, not the rewrapped one from the Catch below, and the Finally does not run.
         Dim cmd As New SqlClient.SqlCommand
-        cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+        cmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
         cmd.Connection.Open()
         Dim Cliente As New Clientes
         ' CODIGO = 0 is the "not found" marker. The CPF/phone fallback near the end tests it, and
@@ -859,7 +859,7 @@ Public Class Clientes
     ''' </summary>
     Public Function AtualizaTelefoneCliente(Cliente As Clientes) As Boolean
         Dim cmd As New SqlClient.SqlCommand
-        cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+        cmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
         Try
             ' AndAlso short-circuits, so a Nothing Cliente is rejected before any of its
             ' properties are read. The connection is opened only inside this branch.
@@ -960,7 +960,7 @@ Public Class Clientes
             cmd.Parameters.Add("@CodLoja", SqlDbType.Int).Value = VCodLoja
             ' The connection is created only after all parameters are added. Adding named
             ' parameters does not need an open connection.
-            cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             ' ExecuteScalar returns the result of the last SELECT in the batch, which is the
             ' Scope_Identity value. It is stored in an Int32.
@@ -1045,7 +1045,7 @@ Public Class Clientes
             ' IDCLIENTES is sent as VarChar, and SQL Server converts it when comparing. With the
             ' default 0, no row matches and the function returns False.
             cmd.Parameters.Add("@IdClientes", SqlDbType.VarChar).Value = Cliente.IDCLIENTES
-            cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             If cmd.ExecuteNonQuery > 0 Then
                 Return True

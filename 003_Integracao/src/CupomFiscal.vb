@@ -19,7 +19,7 @@ Public Class CupomFiscal
             cmd.Parameters.Clear()
             ' A blank workstation number falls back to workstation "1".
             cmd.Parameters.Add("@NroMaquina", SqlDbType.VarChar).Value = IIf(VMaquina.Trim.Length > 0, VMaquina, "1")
-            cmd.Connection = New SqlConnection(Module1.cnmySQL)
+            cmd.Connection = New SqlConnection(Module1.ConexaoTaltatix)
             cmd.Connection.Open()
 
             Using dr = cmd.ExecuteReader
@@ -67,7 +67,7 @@ Public Class CupomFiscal
             cmd.CommandText = "SELECT STATUSENVIO,STATUSCANCELAMENTO,CHAVE FROM SAT WHERE IDENTREGA=@IdEntrega And (IsNull(IdUdata,0)=0 Or IsNull(IdUdata,0) Not In (Select IdUdata From Sat Where IsNull(IdUdata,0)>0))"
             cmd.Parameters.Clear()
             cmd.Parameters.Add("@IdEntrega", SqlDbType.Int).Value = IdEntrega
-            cmd.Connection = New SqlConnection(Module1.cnmySQL)
+            cmd.Connection = New SqlConnection(Module1.ConexaoTaltatix)
             cmd.Connection.Open()
 
             Using dr = cmd.ExecuteReader
@@ -130,7 +130,7 @@ Public Class CupomFiscal
             cmd.CommandText = "SELECT STATUSENVIO,STATUSCANCELAMENTO,CHAVE FROM NFCe WHERE IDENTREGA=@IdEntrega And (IsNull(IdUdata,0)=0 Or IsNull(IdUdata,0) Not In (Select IdUdata From NFCe Where IsNull(IdUdata,0)>0))"
             cmd.Parameters.Clear()
             cmd.Parameters.Add("@IdEntrega", SqlDbType.Int).Value = IdEntrega
-            cmd.Connection = New SqlConnection(Module1.cnmySQL)
+            cmd.Connection = New SqlConnection(Module1.ConexaoTaltatix)
             cmd.Connection.Open()
 
             Using dr = cmd.ExecuteReader

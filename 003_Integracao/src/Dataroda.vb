@@ -30,7 +30,7 @@ Public Class PData
 
         Try
 
-            cmdP.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cmdP.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             cmdP.Connection.Open()
             ' Inserts one row per matching pair of today's Caixa row and the card, so it inserts
             ' nothing when today's register is not open or the card does not exist. Operad,
@@ -116,7 +116,7 @@ Public Class Cartao
 
         Try
 
-            cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
 
             cmd.CommandText = "Set DateFormat DMY " & _

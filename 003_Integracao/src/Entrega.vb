@@ -93,7 +93,7 @@ Public Class Entrega
     Function AlterarCodigoColeta(CodigoColeta As String, NumeroPedidoDeliveryOnLine As String) As Boolean
         Dim CMD As New SqlClient.SqlCommand
         Try
-            CMD.Connection = New SqlClient.SqlConnection(cnmySQL)
+            CMD.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             CMD.Connection.Open()
             ' The trimmed code is compared with the number 0, so SQL Server converts the text to
             ' int. NULL and empty codes become 0 and match; a row holding a nonzero numeric code
@@ -126,7 +126,7 @@ Public Class Entrega
         Dim CMD As New SqlClient.SqlCommand
         Dim TipoDelivery As String = ""
         Try
-            CMD.Connection = New SqlClient.SqlConnection(cnmySQL)
+            CMD.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             CMD.Connection.Open()
             CMD.Transaction = CMD.Connection.BeginTransaction
             If IFood = True Then
@@ -261,7 +261,7 @@ Public Class Entrega
                 AbrirConexao = True
             End If
             If AbrirConexao Then
-                cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+                cmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
                 cmd.Connection.Open()
                 Aberto = True
             End If
@@ -305,7 +305,7 @@ Public Class Entrega
                 AbrirConexao = True
             End If
             If AbrirConexao Then
-                cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+                cmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
                 cmd.Connection.Open()
                 cmd.Transaction = cmd.Connection.BeginTransaction
                 Aberto = True
@@ -958,7 +958,7 @@ Public Class Entrega
     Function ExpedirEntrega(NumeroEntrega As Long, CodigoEntregador As Long) As Boolean
         Dim cmd As New SqlClient.SqlCommand
         Try
-            cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             ' Fase '3' is dispatched. InsereEntrega starts orders at '0' and CancelaEntrega sets
             ' '5'.
@@ -987,7 +987,7 @@ Public Class Entrega
         Dim IdEntrega As Long = 0
         Dim CMD As New SqlClient.SqlCommand
         Try
-            CMD.Connection = New SqlClient.SqlConnection(cnmySQL)
+            CMD.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             CMD.Connection.Open()
             CMD.Transaction = CMD.Connection.BeginTransaction
             Dim XDel As String = ""
@@ -1184,7 +1184,7 @@ Public Class Entrega
                 AbrirConexao = True
             End If
             If AbrirConexao Then
-                CMD.Connection = New SqlClient.SqlConnection(cnmySQL)
+                CMD.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
                 CMD.Connection.Open()
                 Aberto = True
             End If
@@ -1292,7 +1292,7 @@ Public Class Entrega
                 AbrirConexao = True
             End If
             If AbrirConexao Then
-                CMD.Connection = New SqlClient.SqlConnection(cnmySQL)
+                CMD.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
                 CMD.Connection.Open()
                 Aberto = True
             End If
@@ -1355,7 +1355,7 @@ Public Class Entrega
                 AbrirConexao = True
             End If
             If AbrirConexao Then
-                CMD.Connection = New SqlClient.SqlConnection(cnmySQL)
+                CMD.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
                 CMD.Connection.Open()
                 Aberto = True
             End If

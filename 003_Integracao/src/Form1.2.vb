@@ -168,7 +168,7 @@ Partial Public Class Form1
         Try
 
             Cmdl.CommandText = "Select AccessTokenIFoodMerchant,DataExpiracaoTokenIFoodMerchant,RefreshTokenIFoodMerchant From Config"
-            Cmdl.Connection = New SqlConnection(cnmySQL)
+            Cmdl.Connection = New SqlConnection(ConexaoTaltatix)
             Cmdl.Connection.Open()
             Using RsConfig As SqlClient.SqlDataReader = Cmdl.ExecuteReader
                 If RsConfig.HasRows Then

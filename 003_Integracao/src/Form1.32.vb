@@ -55,7 +55,7 @@ Partial Public Class Form1
             If NumeroLojas > 0 Then
 
                 Cmd.CommandText = "Select TempoPoolingIntegracao From Config"
-                Cmd.Connection = New SqlConnection(cnmySQL)
+                Cmd.Connection = New SqlConnection(ConexaoTaltatix)
                 Cmd.Connection.Open()
                 Using reader As SqlDataReader = Cmd.ExecuteReader
                     If reader.HasRows Then

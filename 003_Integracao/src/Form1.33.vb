@@ -27,7 +27,7 @@ Partial Public Class Form1
         Try
             ' Only the first Config row is read, so this expects a single settings row.
             TCom.CommandText = "Select PrazoMinutosEntregaAposExpedicaoIntegracao,PrazoMinutosRetirada From Config"
-            TCom.Connection = New SqlConnection(cnmySQL)
+            TCom.Connection = New SqlConnection(ConexaoTaltatix)
             TCom.Connection.Open()
             Using TReader As SqlClient.SqlDataReader = TCom.ExecuteReader
                 If TReader.HasRows = True Then

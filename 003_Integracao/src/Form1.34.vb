@@ -294,7 +294,7 @@ Partial Public Class Form1
                         Dim FormaCartao As String = ""
                         Qry = "Select Forma,FormaCartao From Entrega A Where Numero=@Numero"
                         Cmd.CommandText = Qry
-                        Cmd.Connection = New SqlConnection(cnmySQL)
+                        Cmd.Connection = New SqlConnection(ConexaoTaltatix)
                         Cmd.Connection.Open()
                         Cmd.Parameters.Clear()
                         ' The payment query is keyed by column 8, while the items above are keyed

@@ -25,7 +25,7 @@ Partial Public Class Form1
             ' Rows the integration created itself (Aplicacao 'I') and cancelled ones (Baixa 'C')
             ' are excluded. IsNull keeps rows where these columns are null.
             comand.CommandText = "Select * From Entrega Where DataC >= @DataC And IsNull(Aplicacao,'')<>'I' And IsNull(Baixa,'')<>'C'"
-            comand.Connection = New SqlClient.SqlConnection(cnmySQL)
+            comand.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             comand.Parameters.Clear()
             ' The typed date at 00:00 is the only bound, so everything from the start of that day
             ' onward is loaded, later days included.

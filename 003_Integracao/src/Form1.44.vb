@@ -62,7 +62,7 @@ Partial Public Class Form1
             ' Only the digits from the box are written, so "45 min" stores 45, and a blank or
             ' non-numeric box stores 0.
             XSql.CommandText = "Update Config Set PrazoMinutosEntregaAposExpedicaoIntegracao=" & mCint(RetornaSomenteNumero(TxTempoEntrega.Text), 0)
-            XSql.Connection = New SqlConnection(cnmySQL)
+            XSql.Connection = New SqlConnection(ConexaoTaltatix)
             XSql.Connection.Open()
             XSql.ExecuteNonQuery()
             VPrazoMinutosEntregaAposExpedicaoIntegracao = mCint(RetornaSomenteNumero(TxTempoEntrega.Text), 0)

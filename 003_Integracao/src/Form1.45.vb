@@ -200,7 +200,7 @@ Partial Public Class Form1
             ' There is no WHERE clause, so every row of Config receives the value. The text is
             ' reduced by RetornaSomenteNumero before it is converted.
             Cmm.CommandText = "Update Config Set PrazoMinutosRetirada=" & mCint(RetornaSomenteNumero(TxTempoRetirada.Text), 0)
-            Cmm.Connection = New SqlConnection(cnmySQL)
+            Cmm.Connection = New SqlConnection(ConexaoTaltatix)
             Cmm.Connection.Open()
             Cmm.ExecuteNonQuery()
         Catch EX As Exception

@@ -463,9 +463,9 @@ Partial Public Class Form1
             ' windows are set to 00:00 to 23:59, and filled values are kept, so running it again
             ' changes nothing new.
             MRSqlCommand.CommandText = "Update Produto set HorarioInicial1=Case When IsNull(HorarioInicial1,'')='' Then '00:00' Else HorarioInicial1 End,HorarioFinal1=Case When IsNull(HorarioFinal1,'')='' Then '23:59' Else HorarioFinal1 End,HorarioInicial2=Case When IsNull(HorarioInicial2,'')='' Then '00:00' Else HorarioInicial2 End,HorarioFinal2=Case When IsNull(HorarioFinal2,'')='' Then '23:59' Else HorarioFinal2 End"
-            ' The connection string comes from cnmySQL but is opened with the SqlClient provider,
+            ' The connection string comes from ConexaoTaltatix but is opened with the SqlClient provider,
             ' so it must be a SQL Server connection string.
-            MRSqlCommand.Connection = New SqlConnection(cnmySQL)
+            MRSqlCommand.Connection = New SqlConnection(ConexaoTaltatix)
             MRSqlCommand.Connection.Open()
             MRSqlCommand.ExecuteNonQuery()
             MsgBox("Operação Executada Com Sucesso", MsgBoxStyle.Information)

@@ -15,7 +15,7 @@ Public Class FrmConfigAiqFome
             End If
 
             CmdMysql.CommandText = "Select * From Config"
-            CmdMysql.Connection = New SqlConnection(cnmySQL)
+            CmdMysql.Connection = New SqlConnection(ConexaoTaltatix)
             CmdMysql.Connection.Open()
             Using Rmysql As SqlDataReader = CmdMysql.ExecuteReader
                 If Rmysql.HasRows Then
@@ -60,7 +60,7 @@ Public Class FrmConfigAiqFome
             CmdMysql.Parameters.AddWithValue("@Aprovacao", IIf(CheckBox1.Checked = True, "S", "N"))
             CmdMysql.Parameters.AddWithValue("@RequisitarSenha", IIf(CheckBox2.Checked = True, "S", "N"))
             CmdMysql.Parameters.AddWithValue("@AgruparItens", IIf(CheckBoxX.Checked = True, "S", "N"))
-            CmdMysql.Connection = New SqlConnection(cnmySQL)
+            CmdMysql.Connection = New SqlConnection(ConexaoTaltatix)
             CmdMysql.Connection.Open()
             ' The affected row count converts to Boolean, so an empty Config table gives 0 and
             ' shows the failure message.

@@ -11,7 +11,7 @@ Public Class FrmConfigAmericanas
             Comm.Parameters.AddWithValue("@ClientId", TxClient_ID.Text)
             Comm.Parameters.AddWithValue("@ClientSecret", TxClient_Secret.Text)
             Comm.Parameters.AddWithValue("@StoreId", TxStore_ID.Text)
-            With Comm : .Connection = New SqlConnection(cnmySQL) : .Connection.Open() : End With
+            With Comm : .Connection = New SqlConnection(ConexaoTaltatix) : .Connection.Open() : End With
             ' ExecuteNonQuery returns the affected row count, so zero (an empty Config table)
             ' shows the failure message.
             If Comm.ExecuteNonQuery Then MsgBox("Configuração Gravada Com Sucesso", vbInformation) Else MsgBox("Nenhuma Configuração Gravada", vbCritical)
@@ -26,7 +26,7 @@ Public Class FrmConfigAmericanas
         Dim sqlCom As New SqlCommand
         Try
             sqlCom.CommandText = "Select * From Config"
-            sqlCom.Connection = New SqlConnection(cnmySQL)
+            sqlCom.Connection = New SqlConnection(ConexaoTaltatix)
             sqlCom.Connection.Open()
             Using tblconfig = sqlCom.ExecuteReader
                 ' Only the first row is read. With no rows, the fields stay blank and the boxes

@@ -11,7 +11,7 @@ Public Class FrmConfigAnotaAi
             ' stored as "S" or "N"; the token goes in as a parameter.
             cn.CommandText = "Update Config Set AnotaAiToken=@token,AprovacaoAutomaticaIntegracaoIFoodAPI='" & IIf(CheckBox1.Checked, "S", "N") & "',RequisitarSenhaParaCancelarPedidoIntegracao='" & IIf(CheckBox2.Checked, "S", "N") & "', AgruparItensIntegracaoMesmoCodigoValorObsDescritivo='" & IIf(CheckBoxX.Checked, "S", "N") & "'"
             cn.Parameters.AddWithValue("@token", TxToken.Text)
-            cn.Connection = New SqlConnection(cnmySQL)
+            cn.Connection = New SqlConnection(ConexaoTaltatix)
             cn.Connection.Open()
             ' ExecuteNonQuery returns the affected row count, and any nonzero count converts to
             ' True, so only an empty Config table shows the failure message.
@@ -31,7 +31,7 @@ Public Class FrmConfigAnotaAi
         Dim cn As New SqlCommand
         Try
             cn.CommandText = "Select * From Config"
-            cn.Connection = New SqlConnection(cnmySQL)
+            cn.Connection = New SqlConnection(ConexaoTaltatix)
             cn.Connection.Open()
             Using rs As SqlDataReader = cn.ExecuteReader
                 If rs.HasRows Then

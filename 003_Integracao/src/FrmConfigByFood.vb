@@ -21,7 +21,7 @@ Public Class FrmConfigByFood
             cm.Parameters.AddWithValue("@UserName", TxUserName.Text)
             cm.Parameters.AddWithValue("@Password", TxPassWord.Text)
 
-            cm.Connection = New SqlConnection(cnmySQL)
+            cm.Connection = New SqlConnection(ConexaoTaltatix)
 
             cm.Connection.Open()
             ' ExecuteNonQuery returns the number of affected rows. Any nonzero count reads as
@@ -46,7 +46,7 @@ Public Class FrmConfigByFood
         Try
 
             myCmd.CommandText = "Select * From Config"
-            myCmd.Connection = New SqlConnection(cnmySQL)
+            myCmd.Connection = New SqlConnection(ConexaoTaltatix)
             myCmd.Connection.Open()
 
             Using myReader As SqlDataReader = myCmd.ExecuteReader()

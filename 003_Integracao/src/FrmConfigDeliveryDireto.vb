@@ -36,7 +36,7 @@ Public Class FrmConfigDeliveryDireto
             Cmd.Parameters.AddWithValue("@Senha", TxSenha.Text)
             Cmd.Parameters.AddWithValue("@IdPedido", TxIdPedido.Text)
 
-            Cmd.Connection = New SqlConnection(cnmySQL)
+            Cmd.Connection = New SqlConnection(ConexaoTaltatix)
             Cmd.Connection.Open()
             ' ExecuteNonQuery returns the count of rows changed; zero means Config has no row, so
             ' nothing was saved.
@@ -57,7 +57,7 @@ Public Class FrmConfigDeliveryDireto
         Dim Cmd As New SqlCommand
         Try
             Cmd.CommandText = "Select * From Config"
-            Cmd.Connection = New SqlConnection(cnmySQL)
+            Cmd.Connection = New SqlConnection(ConexaoTaltatix)
             Cmd.Connection.Open()
             Using Reader As SqlDataReader = Cmd.ExecuteReader
                 ' Only the first row is used; if Config is empty, the fields stay blank and the

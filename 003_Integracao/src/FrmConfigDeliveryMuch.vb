@@ -24,7 +24,7 @@ Public Class FrmConfigDeliveryMuch
             cmd.Parameters.AddWithValue("@ClientSecret", TxClientSecret.Text)
             cmd.Parameters.AddWithValue("@UserName", TxUserName.Text)
             cmd.Parameters.AddWithValue("@PassWord", TxPassWord.Text)
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             Call cmd.Connection.Open()
             ' ExecuteNonQuery returns the number of rows updated. Zero means Config has no rows,
             ' and this UPDATE never inserts one.
@@ -45,7 +45,7 @@ Public Class FrmConfigDeliveryMuch
         Try
 
             cmd.CommandText = "Select * From Config"
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             Call cmd.Connection.Open()
             Using oReader As SqlDataReader = cmd.ExecuteReader
                 If oReader.HasRows Then

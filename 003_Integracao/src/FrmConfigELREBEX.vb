@@ -12,7 +12,7 @@ Public Class FrmConfigELREBEX
         Try
             vSqlCmd.CommandText = "Update Config Set " & Coluna & " =@Valor"
             vSqlCmd.Parameters.AddWithValue("@Valor", TxToken.Text)
-            vSqlCmd.Connection = New SqlConnection(cnmySQL)
+            vSqlCmd.Connection = New SqlConnection(ConexaoTaltatix)
             vSqlCmd.Connection.Open()
             If vSqlCmd.ExecuteNonQuery Then
                 MsgBox("Configuração Gravada Com Sucesso", MsgBoxStyle.Information)
@@ -30,7 +30,7 @@ Public Class FrmConfigELREBEX
         Dim vSqlCmd As New SqlCommand
         Try
             vSqlCmd.CommandText = "Select * From Config"
-            vSqlCmd.Connection = New SqlConnection(cnmySQL)
+            vSqlCmd.Connection = New SqlConnection(ConexaoTaltatix)
             vSqlCmd.Connection.Open()
             Using Reader As SqlDataReader = vSqlCmd.ExecuteReader
                 If Reader.HasRows = True Then

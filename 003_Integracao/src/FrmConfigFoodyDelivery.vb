@@ -16,7 +16,7 @@ Public Class FrmConfigFoodyDelivery
             Comando.Parameters.AddWithValue("@TokenFoodyDelivery", TxToken.Text)
             ' Stored as "S" or "N"; the load maps only "S" to checked.
             Comando.Parameters.AddWithValue("@FoodDeliveryEnviarEntregaAposExpedicao", IIf(CheckBox1.Checked, "S", "N"))
-            Comando.Connection = New SqlConnection(cnmySQL)
+            Comando.Connection = New SqlConnection(ConexaoTaltatix)
             Comando.Connection.Open()
             ' The affected row count converts to Boolean; zero, as with an empty Config table,
             ' shows the failure message.
@@ -37,7 +37,7 @@ Public Class FrmConfigFoodyDelivery
         Dim Comando = New SqlCommand
         Try
             Comando.CommandText = "Select * From Config"
-            Comando.Connection = New SqlConnection(cnmySQL)
+            Comando.Connection = New SqlConnection(ConexaoTaltatix)
             Comando.Connection.Open()
             Using dr = Comando.ExecuteReader
                 If dr.HasRows Then

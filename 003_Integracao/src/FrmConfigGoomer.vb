@@ -21,7 +21,7 @@ Public Class FrmConfigGoomer
             Comando.Parameters.AddWithValue("@AprovacaoAutomaticaIntegracaoIFoodAPI", IIf(CheckBox1.Checked, "S", "N"))
             Comando.Parameters.AddWithValue("@RequisitarSenhaParaCancelarPedidoIntegracao", IIf(CheckBox2.Checked, "S", "N"))
             Comando.Parameters.AddWithValue("@AgruparItensIntegracaoMesmoCodigoValorObsDescritivo", IIf(CheckBoxX.Checked, "S", "N"))
-            Comando.Connection = New SqlConnection(cnmySQL)
+            Comando.Connection = New SqlConnection(ConexaoTaltatix)
             Comando.Connection.Open()
             ' The affected row count converts to Boolean: zero, as with an empty Config table,
             ' shows the failure message.
@@ -46,7 +46,7 @@ Public Class FrmConfigGoomer
         Dim Comando = New SqlCommand
         Try
             Comando.CommandText = "Select * From Config"
-            Comando.Connection = New SqlConnection(cnmySQL)
+            Comando.Connection = New SqlConnection(ConexaoTaltatix)
             Comando.Connection.Open()
             Using dr = Comando.ExecuteReader
                 ' If Config is empty the fields keep their designer defaults: blank text and

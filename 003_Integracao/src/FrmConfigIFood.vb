@@ -43,7 +43,7 @@ Public Class FrmConfigIFood
             ' Only the first row is read. If Config is empty, every control keeps its designer
             ' default.
             cmd.CommandText = "Select * From Config"
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             Using dr As SqlDataReader = cmd.ExecuteReader
                 If dr.HasRows Then
@@ -119,7 +119,7 @@ Public Class FrmConfigIFood
             cmd.Parameters.AddWithValue("@IdLoja3IFoodMerchant", Me.TxIdLoja3IFoodMerchant.Text)
             cmd.Parameters.AddWithValue("@IdLoja4IFoodMerchant", Me.TxIdLoja4IFoodMerchant.Text)
 
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             ' A nonzero row count converts to True; an empty Config table updates zero rows and
             ' shows the failure message.

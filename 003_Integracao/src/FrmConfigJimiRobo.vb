@@ -22,7 +22,7 @@ Public Class FrmConfigJimiRobo
             xcmd.CommandText = "Update Config Set TokenJimiRobo=@TokenJimiRobo,IpPortaJimiRobo=@IpPortaJimiRobo"
             xcmd.Parameters.AddWithValue("@TokenJimiRobo", TxToken.Text)
             xcmd.Parameters.AddWithValue("@IpPortaJimiRobo", TxIPPorta.Text)
-            xcmd.Connection = New SqlConnection(Module1.cnmySQL)
+            xcmd.Connection = New SqlConnection(Module1.ConexaoTaltatix)
             xcmd.Connection.Open()
             If xcmd.ExecuteNonQuery <> 0 Then
                 MsgBox("Configuração Gravada Com Sucesso", vbInformation)
@@ -40,7 +40,7 @@ Public Class FrmConfigJimiRobo
         Dim xcmd As New SqlCommand
         Try
             xcmd.CommandText = "Select TokenJimiRobo, IpPortaJimiRobo From Config"
-            xcmd.Connection = New SqlConnection(Module1.cnmySQL)
+            xcmd.Connection = New SqlConnection(Module1.ConexaoTaltatix)
             xcmd.Connection.Open()
             Using rst As SqlDataReader = xcmd.ExecuteReader
                 ' Only the first Config row is read.
@@ -54,7 +54,7 @@ Public Class FrmConfigJimiRobo
 
             xcmd.Connection.Close()
             xcmd.CommandText = "Select Codigo,Nome,Tipo,PVenda From Produto Where Finalidade like 'VENDA%'"
-            xcmd.Connection = New SqlConnection(Module1.cnmySQL)
+            xcmd.Connection = New SqlConnection(Module1.ConexaoTaltatix)
             xcmd.Connection.Open()
             Using rst As SqlDataReader = xcmd.ExecuteReader
                 If rst.HasRows Then

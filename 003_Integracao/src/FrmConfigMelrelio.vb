@@ -23,7 +23,7 @@ Public Class FrmConfigMelrelio
             SQLCMD.Parameters.AddWithValue("@RequisitarSenha", IIf(CheckBox2.Checked, "S", "N"))
             SQLCMD.Parameters.AddWithValue("@AgruparItens", IIf(CheckBoxX.Checked, "S", "N"))
 
-            SQLCMD.Connection = New SqlClient.SqlConnection(cnMySQL)
+            SQLCMD.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             SQLCMD.Connection.Open()
 
             ' ExecuteNonQuery returns the affected row count. Any nonzero count counts as success.
@@ -47,7 +47,7 @@ Public Class FrmConfigMelrelio
         Try
             SQLCMD.CommandText = "Select MelrelioEmail, MelrelioNetwork, MelrelioSenha, AprovacaoAutomaticaIntegracaoIFoodAPI, RequisitarSenhaParaCancelarPedidoIntegracao, AgruparItensIntegracaoMesmoCodigoValorObsDescritivo From Config"
 
-            SQLCMD.Connection = New SqlClient.SqlConnection(cnMySQL)
+            SQLCMD.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             SQLCMD.Connection.Open()
 
             Using lReader As SqlDataReader = SQLCMD.ExecuteReader()

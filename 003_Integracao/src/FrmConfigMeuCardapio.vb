@@ -23,7 +23,7 @@ Public Class FrmConfigMeuCardapio
             CmdWeb.Parameters.AddWithValue("@ClientSecret", TxClientSecret.Text)
             CmdWeb.Parameters.AddWithValue("@Url", TxURL.Text)
 
-            CmdWeb.Connection = New SqlConnection(cnmySQL)
+            CmdWeb.Connection = New SqlConnection(ConexaoTaltatix)
             CmdWeb.Connection.Open()
 
             ' ExecuteNonQuery returns the number of rows changed. Zero means Config has no row,
@@ -47,7 +47,7 @@ Public Class FrmConfigMeuCardapio
 
         Try
             CmdWeb.CommandText = "Select * From Config"
-            CmdWeb.Connection = New SqlConnection(cnmySQL)
+            CmdWeb.Connection = New SqlConnection(ConexaoTaltatix)
             CmdWeb.Connection.Open()
 
             Using Rst As SqlDataReader = CmdWeb.ExecuteReader

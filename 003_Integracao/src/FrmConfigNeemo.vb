@@ -30,7 +30,7 @@ Public Class FrmConfigNeemo
             cmdUp.Parameters.AddWithValue("@RequisitarSenha", IIf(CheckBox2.Checked = True, "S", "N"))
             cmdUp.Parameters.AddWithValue("@AgruparItens", IIf(CheckBoxX.Checked = True, "S", "N"))
             cmdUp.Parameters.AddWithValue("@NotificarExpedicao", IIf(CheckBox3.Checked = True, "S", "N"))
-            cmdUp.Connection = New SqlConnection(cnmySQL)
+            cmdUp.Connection = New SqlConnection(ConexaoTaltatix)
             cmdUp.Connection.Open()
             ' The affected row count becomes True when nonzero, so an empty Config table reports
             ' that nothing was saved.
@@ -51,7 +51,7 @@ Public Class FrmConfigNeemo
         Dim cmdL As New SqlCommand
         Try
             cmdL.CommandText = "Select * From Config"
-            cmdL.Connection = New SqlConnection(cnmySQL)
+            cmdL.Connection = New SqlConnection(ConexaoTaltatix)
             cmdL.Connection.Open()
             Using rd = cmdL.ExecuteReader
                 ' With no rows, the controls keep their designer defaults.

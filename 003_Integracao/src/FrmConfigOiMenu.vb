@@ -15,7 +15,7 @@ Public Class FrmConfigOiMenu
             cmd.Parameters.AddWithValue("@OiMenuToken", TxToken.Text)
             ' Saved as typed, without the "/api/v1" shown beside it.
             cmd.Parameters.AddWithValue("@OiMenuIPPorta", TxIPPorta.Text)
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
 
             ' Zero rows affected means Config has no row, because this form never inserts one.
@@ -42,7 +42,7 @@ Public Class FrmConfigOiMenu
         Try
             ' Only the first row is read; the save writes the same values to every row.
             cmd.CommandText = "Select OiMenuToken,OiMenuIPPorta,UtilizaOiMenuNaMesa,IndicadorMesaCartaoConsumoOiMenu From Config"
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
 
             Using dr As SqlDataReader = cmd.ExecuteReader()

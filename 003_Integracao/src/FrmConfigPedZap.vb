@@ -21,7 +21,7 @@ Public Class FrmConfigPedZap
                               "AgruparItensIntegracaoMesmoCodigoValorObsDescritivo='" & IIf(CheckBoxX.Checked = True, "S", "N") & "'"
             vSqlCmd.Parameters.AddWithValue("@PedZapToken", TxToken.Text)
 
-            vSqlCmd.Connection = New SqlConnection(cnmySQL)
+            vSqlCmd.Connection = New SqlConnection(ConexaoTaltatix)
 
             vSqlCmd.Connection.Open()
 
@@ -46,7 +46,7 @@ Public Class FrmConfigPedZap
         Dim vSqlCmd As New SqlCommand
         Try
             vSqlCmd.CommandText = "Select * From Config"
-            vSqlCmd.Connection = New SqlConnection(cnmySQL)
+            vSqlCmd.Connection = New SqlConnection(ConexaoTaltatix)
             vSqlCmd.Connection.Open()
             Using Reader As SqlDataReader = vSqlCmd.ExecuteReader
                 ' Only the first row is read; with no rows the fields keep their designer

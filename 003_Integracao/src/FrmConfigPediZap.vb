@@ -21,7 +21,7 @@ Public Class FrmConfigPediZap
             cmd.Parameters.AddWithValue("@AprovacaoAutomatica", IIf(CheckBox1.Checked = True, "S", "N"))
             cmd.Parameters.AddWithValue("@RequisitarSenha", IIf(CheckBox2.Checked = True, "S", "N"))
             cmd.Parameters.AddWithValue("@AgruparItens", IIf(CheckBoxX.Checked = True, "S", "N"))
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             ' ExecuteNonQuery returns the affected row count; any nonzero count counts as success,
             ' so an empty Config table reports nothing saved.
@@ -49,7 +49,7 @@ Public Class FrmConfigPediZap
 
             End If
             cmd.CommandText = "Select * From Config"
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             Using Rs As SqlDataReader = cmd.ExecuteReader
                 ' With no rows the fields keep their designer defaults: empty text and unchecked

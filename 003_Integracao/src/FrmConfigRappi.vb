@@ -23,7 +23,7 @@ Public Class FrmConfigRappi
             cmd.Parameters.AddWithValue("@RappiClientSecret", TxClientSecret.Text)
             cmd.Parameters.AddWithValue("@RappiAudience", TxAudience.Text)
             cmd.Parameters.AddWithValue("@RappiStoreID", TxStoreID.Text)
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             ' ExecuteNonQuery returns the affected row count, and any nonzero count converts to
             ' True. An empty Config table gives 0 rows and the "Nenhuma" message.
@@ -42,7 +42,7 @@ Public Class FrmConfigRappi
         Dim cmd As New SqlCommand
         Try
             cmd.CommandText = "Select * From Config"
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             Using reader As SqlDataReader = cmd.ExecuteReader
                 ' Only the first row is read. With no rows, the fields keep their designer

@@ -12,7 +12,7 @@ Public Class FrmConfigUaiRango
                 Label4.Visible = True
             End If
             cmd.CommandText = "Select * From Config"
-            cmd.Connection = New SqlClient.SqlConnection(Module1.cnmySQL)
+            cmd.Connection = New SqlClient.SqlConnection(Module1.ConexaoTaltatix)
             cmd.Connection.Open()
             Using dr As SqlDataReader = cmd.ExecuteReader
                 ' If Config is empty, the controls keep their designer values.
@@ -53,7 +53,7 @@ Public Class FrmConfigUaiRango
             cmd.Parameters.AddWithValue("@AgruparItens", IIf(CheckBoxX.Checked = True, "S", "N"))
             cmd.Parameters.AddWithValue("@TokenEstabelecimento1UaiRango", TxTokenEstabelecimento1.Text)
             cmd.Parameters.AddWithValue("@IdEstabelecimento1UaiRango", Trim(TxIdEstabelecimento1.Text))
-            cmd.Connection = New SqlClient.SqlConnection(Module1.cnmySQL)
+            cmd.Connection = New SqlClient.SqlConnection(Module1.ConexaoTaltatix)
             cmd.Connection.Open()
             ' ExecuteNonQuery returns the affected row count, and any nonzero count converts to
             ' True. Zero rows means Config is empty.

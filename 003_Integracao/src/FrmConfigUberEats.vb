@@ -30,7 +30,7 @@ Public Class FrmConfigUberEats
             cmdConfig.Parameters.AddWithValue("@AgruparItens", IIf(CheckBoxX.Checked = True, "S", "N"))
 
 
-            cmdConfig.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cmdConfig.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             cmdConfig.Connection.Open()
 
             ' ExecuteNonQuery returns the affected row count, and any nonzero count counts as
@@ -63,7 +63,7 @@ Public Class FrmConfigUberEats
 
             cmdConfig.CommandText = "Select * From Config"
 
-            cmdConfig.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cmdConfig.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             cmdConfig.Connection.Open()
             Using ReadConfig As SqlClient.SqlDataReader = cmdConfig.ExecuteReader
                 If ReadConfig.HasRows Then

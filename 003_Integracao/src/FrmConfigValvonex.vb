@@ -8,7 +8,7 @@ Public Class FrmConfigValvonex
 
         Try
             cmd.CommandText = "Select ValvonexApiKey,AprovacaoAutomaticaIntegracaoIFoodAPI,RequisitarSenhaParaCancelarPedidoIntegracao From Config"
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
 
             Using dr As SqlDataReader = cmd.ExecuteReader()
@@ -47,7 +47,7 @@ Public Class FrmConfigValvonex
             cmd.Parameters.AddWithValue("@ValvonexApiKey", Trim(Mid(TxToken.Text, 1, 40)))
 
 
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
 
             ' Zero rows affected means Config is empty; this form never inserts a row.

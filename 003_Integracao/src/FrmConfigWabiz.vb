@@ -29,7 +29,7 @@ Public Class FrmConfigWabiz
             cmd.Parameters.AddWithValue("@RequisitarSenha", IIf(CheckBox2.Checked, "S", "N"))
             cmd.Parameters.AddWithValue("@AgruparItens", IIf(CheckBoxX.Checked, "S", "N"))
 
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             Dim ln As Integer
 
@@ -59,7 +59,7 @@ Public Class FrmConfigWabiz
             End If
 
             cmd.CommandText = "Select * From Config"
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             Using dr As SqlDataReader = cmd.ExecuteReader
                 If dr.HasRows Then

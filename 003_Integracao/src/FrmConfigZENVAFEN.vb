@@ -31,7 +31,7 @@ Public Class FrmConfigZENVAFEN
             cmdSql.Parameters.AddWithValue("@CodigoFilialZENVAFEN", TxCodFilial.Text)
 
 
-            cmdSql.Connection = New SqlConnection(cnmySQL)
+            cmdSql.Connection = New SqlConnection(ConexaoTaltatix)
             cmdSql.Connection.Open()
 
             Dim res As Integer = cmdSql.ExecuteNonQuery
@@ -60,7 +60,7 @@ Public Class FrmConfigZENVAFEN
 
         Try
             cmdSql.CommandText = "Select ZENVAFENToken,CodigoFilialZENVAFEN,AprovacaoAutomaticaIntegracaoIFoodAPI,RequisitarSenhaParaCancelarPedidoIntegracao,AgruparItensIntegracaoMesmoCodigoValorObsDescritivo From Config"
-            cmdSql.Connection = New SqlConnection(cnmySQL)
+            cmdSql.Connection = New SqlConnection(ConexaoTaltatix)
             cmdSql.Connection.Open()
 
             Using dr As SqlDataReader = cmdSql.ExecuteReader

@@ -7,7 +7,7 @@ Public Class FrmGloriaFood
             ' stored as "S" or "N".
             Comand.CommandText = "Update Config Set AuthorizationGloriaFood=@Authorization, AprovacaoAutomaticaIntegracaoIFoodAPI='" & IIf(CheckBox1.Checked, "S", "N") & "', RequisitarSenhaParaCancelarPedidoIntegracao='" & IIf(CheckBox2.Checked, "S", "N") & "', AgruparItensIntegracaoMesmoCodigoValorObsDescritivo='" & IIf(CheckBoxX.Checked, "S", "N") & "'"
             Comand.Parameters.AddWithValue("@Authorization", TxAuthorization.Text)
-            Comand.Connection = New SqlConnection(cnmySQL)
+            Comand.Connection = New SqlConnection(ConexaoTaltatix)
             Comand.Connection.Open()
             ' ExecuteNonQuery returns the number of rows changed; zero becomes False, meaning
             ' Config has no row to update.
@@ -32,7 +32,7 @@ Public Class FrmGloriaFood
         Dim Comand = New SqlCommand
         Try
             Comand.CommandText = "Select AuthorizationGloriaFood,AprovacaoAutomaticaIntegracaoIFoodAPI,RequisitarSenhaParaCancelarPedidoIntegracao,AgruparItensIntegracaoMesmoCodigoValorObsDescritivo From Config"
-            Comand.Connection = New SqlConnection(cnmySQL)
+            Comand.Connection = New SqlConnection(ConexaoTaltatix)
             Comand.Connection.Open()
             Using Reader = Comand.ExecuteReader
 

@@ -10,7 +10,7 @@ Public Class FrmLogOperacional
         Dim lcmd As New SqlClient.SqlCommand
         Try
             DataGridView1.Rows.Clear()
-            lcmd.Connection = New SqlConnection(cnmySQL)
+            lcmd.Connection = New SqlConnection(ConexaoTaltatix)
             lcmd.Connection.Open()
 
             ' An empty or invalid date is replaced with today, so leaving both fields blank

@@ -17,7 +17,7 @@ Public Class FrmLogin
         Dim XContaIntegracao As Integer = 0
 
         Try
-            DbCommand.Connection = New SqlConnection(cnmySQL)
+            DbCommand.Connection = New SqlConnection(ConexaoTaltatix)
 
             FonteDeIntegracao = ""
             If CheckIFood.Checked = True Then
@@ -417,7 +417,7 @@ Public Class FrmLogin
             PegaServidorUdl()
             VMacAddress = EnderecoMac()
 
-            DbCommand.Connection = New SqlConnection(cnmySQL)
+            DbCommand.Connection = New SqlConnection(ConexaoTaltatix)
 
             DbCommand.CommandText = "Select Top 1 NroMaquina From Equipamento Where Mac=@Mac"
             DbCommand.Parameters.AddWithValue("@Mac", VMacAddress)
@@ -654,7 +654,7 @@ Public Class FrmLogin
 
             '-------------------
 
-            DbCommand.Connection = New SqlConnection(cnmySQL)
+            DbCommand.Connection = New SqlConnection(ConexaoTaltatix)
             DbCommand.Connection.Open()
 
             If VMelrelio.Length > 0 Then
@@ -690,7 +690,7 @@ Public Class FrmLogin
 
             DbCommand.CommandText = "Select Top 1 CGC,NOME,ENDER,CIDADE,FONE,ESTADO From Empresa"
             DbCommand.Connection.Close()
-            DbCommand.Connection = New SqlConnection(cnmySQL)
+            DbCommand.Connection = New SqlConnection(ConexaoTaltatix)
             DbCommand.Connection.Open()
 
             Using Boneco2 As SqlDataReader = DbCommand.ExecuteReader
@@ -734,7 +734,7 @@ Public Class FrmLogin
             Dim Cmd As New SqlCommand
             Try
 
-                Cmd.Connection = New SqlConnection(cnmySQL)
+                Cmd.Connection = New SqlConnection(ConexaoTaltatix)
                 Cmd.Connection.Open()
 
                 Cmd.CommandText = "Update Config Set IFoodCaminhoImpressora=@Caminho"

@@ -33,7 +33,7 @@ Public Class FrmMacAddress
             "NumeroInicialMesaCartaoTransferenciaAutomaticaEntrega," &
             "NumeroFinalMesaCartaoTransferenciaAutomaticaEntrega," &
             "NumeroAtualMesaCartaoTransferenciaAutomaticaEntrega From Config"
-            msqlcm.Connection = New SqlConnection(cnmySQL)
+            msqlcm.Connection = New SqlConnection(ConexaoTaltatix)
             msqlcm.Connection.Open()
             Using dr As SqlClient.SqlDataReader = msqlcm.ExecuteReader
                 ' When Config has no rows the controls keep their designer state: no interval
@@ -79,7 +79,7 @@ Public Class FrmMacAddress
                     "NumeroFinalMesaCartaoTransferenciaAutomaticaEntrega=@NumeroFinalMesaCartaoTransferenciaAutomaticaEntrega," &
                     "NumeroAtualMesaCartaoTransferenciaAutomaticaEntrega=@NumeroAtualMesaCartaoTransferenciaAutomaticaEntrega"
 
-            msqlcm.Connection = New SqlConnection(cnmySQL)
+            msqlcm.Connection = New SqlConnection(ConexaoTaltatix)
             msqlcm.Connection.Open()
             msqlcm.Parameters.Clear()
             ' ComboBox1 is a drop-down list, so its text can only be one of the three intervals or

@@ -17,7 +17,7 @@ Public Class FrmPedeAgora
             Cmd.CommandText = "Update Config Set PedeAgoraUserName=@PedeAgoraUserName,PedeAgoraPassword=@PedeAgoraPassword,AprovacaoAutomaticaIntegracaoIFoodAPI='" & IIf(CheckBox1.Checked, "S", "N") & "',RequisitarSenhaParaCancelarPedidoIntegracao='" & IIf(CheckBox2.CheckState = CheckState.Checked, "S", "N") & "', AgruparItensIntegracaoMesmoCodigoValorObsDescritivo='" & IIf(CheckBoxX.Checked, "S", "N") & "'"
             Cmd.Parameters.AddWithValue("@PedeAgoraUserName", TxUserName.Text)
             Cmd.Parameters.AddWithValue("@PedeAgoraPassword", TxPassWord.Text)
-            Cmd.Connection = New SqlConnection(cnmySQL)
+            Cmd.Connection = New SqlConnection(ConexaoTaltatix)
             Cmd.Connection.Open()
             ' The affected-row count converts to Boolean: zero rows, as with an empty Config
             ' table, shows the failure message.
@@ -39,7 +39,7 @@ Public Class FrmPedeAgora
         Try
 
             Cmd.CommandText = "Select * From Config"
-            Cmd.Connection = New SqlConnection(cnmySQL)
+            Cmd.Connection = New SqlConnection(ConexaoTaltatix)
             Cmd.Connection.Open()
             Using Rst = Cmd.ExecuteReader
                 If Rst.HasRows Then

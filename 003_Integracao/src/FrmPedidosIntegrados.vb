@@ -17,7 +17,7 @@ Public Class FrmPedidosIntegrados
             ' The grid is emptied before connecting, so a failed search leaves it empty rather
             ' than showing old rows.
             DataGridView1.Rows.Clear()
-            mcmb.Connection = New SqlConnection(cnmySQL)
+            mcmb.Connection = New SqlConnection(ConexaoTaltatix)
             mcmb.Connection.Open()
             If Len(Trim(Replace(TxDataInicial.Text, "/", ""))) = 0 Then
                 TxDataInicial.Text = Now.ToShortDateString

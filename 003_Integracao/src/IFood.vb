@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 
 ''' <summary>
 ''' Holds one row of the IFood table and also carries the methods that write and read it. Each
-''' method opens its own connection from cnmySQL and closes it before returning. The instance passed
+''' method opens its own connection from ConexaoTaltatix and closes it before returning. The instance passed
 ''' in is only read, never changed.
 ''' </summary>
 Public Class IFood
@@ -209,7 +209,7 @@ Public Class IFood
             ' Set DateFormat DMY makes date text in this batch read as day/month/year; the dates
             ' here travel as typed DateTime parameters.
             mCmd.CommandText = "Set DateFormat DMY Insert Into IFood(DataLeitura,Arquivo,Situacao,DataEfetivacao,Motivo,PastaLeitura,NumEntrega,IdEntrega,App,IdDelivery,IdPedidoIFood,code,NomeToken,TipoLcto,JSon,Integrada) Values (@DataLeitura,@Arquivo,@Situacao,@DataEfetivacao,@Motivo,@PastaLeitura,@NumEntrega,@IdEntrega,@AppDelivery,@IdDelivery,@IdPedidoIFood,@Code,@NomeToken,@TipoLcto,@JSon,'S')"
-            mCmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            mCmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             mCmd.Connection.Open()
 
             With mCmd.Parameters
@@ -263,7 +263,7 @@ Public Class IFood
                 ' App is always part of this filter, whatever AppDelivery holds.
                 mCmd.CommandText = "Set DateFormat DMY Update IFood Set Situacao=@Situacao,DataEfetivacao=@DataEfetivacao,Motivo=@Motivo Where Code=@Code And App=@App"
             End If
-            mCmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            mCmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             mCmd.Connection.Open()
 
             ' Every parameter is sent whichever WHERE clause was chosen; the statement ignores the
@@ -301,7 +301,7 @@ Public Class IFood
     Public Function AtualizarIFood(XIFood As IFood) As Boolean
         Dim mCmd As New SqlClient.SqlCommand
         Try
-            mCmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            mCmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             mCmd.Connection.Open()
             If XIFood.IdEntrega > 0 Then 'fila entrega Facil
                 ' The Expedida test comes first, so an object with Expedida="S" and Situacao "F"
@@ -429,7 +429,7 @@ Public Class IFood
                 If AppDelivery.Trim.Length > 0 Then
                     mCmd.CommandText = mCmd.CommandText & " And App=@AppDelivery"
                 End If
-                mCmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+                mCmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
                 mCmd.Connection.Open()
 
                 With mCmd.Parameters

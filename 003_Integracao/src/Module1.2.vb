@@ -28,7 +28,7 @@ Partial Module Module1
             ' exist, though, or the reader's indexer throws IndexOutOfRangeException and the whole
             ' load fails.
             cm.CommandText = "Select * from Config"
-            cm.Connection = New SqlConnection(cnmySQL)
+            cm.Connection = New SqlConnection(ConexaoTaltatix)
             cm.Connection.Open()
 
             'Create a reader to hold la data

@@ -35,7 +35,7 @@ Partial Module Module1
                 cm.CommandText = "Select IdEntrega,NumEntrega,DataLeitura,App,NomeCliente,IdDelivery From IFood Where LTRIM(RTRIM(IdDelivery))=@IdDelivery And App='I'"
                 cm.Parameters.Clear()
                 cm.Parameters.Add("@IdDelivery", SqlDbType.VarChar).Value = Id.Trim
-                cm.Connection = New SqlConnection(cnmySQL)
+                cm.Connection = New SqlConnection(ConexaoTaltatix)
                 cm.Connection.Open()
 
                 Using Reader = cm.ExecuteReader
@@ -60,7 +60,7 @@ Partial Module Module1
                 cm.CommandText = "Select IdEntrega,NumEntrega,DataLeitura,App,NomeCliente,IdDelivery From IFood Where LTRIM(RTRIM(IdDelivery))=@IdDelivery And App='H'"
                 cm.Parameters.Clear()
                 cm.Parameters.Add("@IdDelivery", SqlDbType.VarChar).Value = Id.Trim
-                cm.Connection = New SqlConnection(cnmySQL)
+                cm.Connection = New SqlConnection(ConexaoTaltatix)
                 cm.Connection.Open()
 
                 Using Reader = cm.ExecuteReader
@@ -85,7 +85,7 @@ Partial Module Module1
                 cm.Parameters.Clear()
                 cm.Parameters.Add("@IdDelivery", SqlDbType.VarChar).Value = Id.Trim
                 cm.Parameters.Add("@App", SqlDbType.Char).Value = AppStr
-                cm.Connection = New SqlConnection(cnmySQL)
+                cm.Connection = New SqlConnection(ConexaoTaltatix)
                 cm.Connection.Open()
 
                 Using Reader = cm.ExecuteReader
@@ -110,7 +110,7 @@ Partial Module Module1
                         cm.Parameters.Clear()
                         cm.Parameters.Add("@IdDelivery", SqlDbType.VarChar).Value = Id.Trim
                         cm.Parameters.Add("@App", SqlDbType.Char).Value = AppStr
-                        cm.Connection = New SqlConnection(cnmySQL)
+                        cm.Connection = New SqlConnection(ConexaoTaltatix)
                         cm.Connection.Open()
                         Using Reader1 = cm.ExecuteReader
                             If Reader1.HasRows Then
@@ -162,7 +162,7 @@ Partial Module Module1
             cm.Parameters.Clear()
             cm.Parameters.Add("@IdEntrega", SqlDbType.Char).Value = Id.Trim
             cm.Parameters.Add("@App", SqlDbType.Char).Value = AppStr
-            cm.Connection = New SqlConnection(cnmySQL)
+            cm.Connection = New SqlConnection(ConexaoTaltatix)
             cm.Connection.Open()
 
             Using Reader = cm.ExecuteReader
@@ -197,7 +197,7 @@ Partial Module Module1
             cm.Parameters.Clear()
             cm.Parameters.Add("@Code", SqlDbType.Char).Value = Id.Trim
             cm.Parameters.Add("@App", SqlDbType.Char).Value = AppStr
-            cm.Connection = New SqlConnection(cnmySQL)
+            cm.Connection = New SqlConnection(ConexaoTaltatix)
             cm.Connection.Open()
 
             Using Reader = cm.ExecuteReader

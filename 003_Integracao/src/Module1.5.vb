@@ -11,7 +11,7 @@ Partial Module Module1
         Dim CmdSQL As SqlClient.SqlCommand = New SqlClient.SqlCommand
         Try
             Dim result As Boolean = False
-            CmdSQL.Connection = New SqlConnection(cnmySQL)
+            CmdSQL.Connection = New SqlConnection(ConexaoTaltatix)
             CmdSQL.Connection.Open()
             CmdSQL.CommandText = "select Acesso From Vendas where Senha=@Senha"
             CmdSQL.Parameters.Clear()

@@ -17,7 +17,7 @@ Partial Module Module1
         Dim cm As New SqlClient.SqlCommand
 
         Try
-            cm.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cm.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             cm.Connection.Open()
 
             ' A blank Cod goes straight to the fallback. The one exception is AiqFome, where a
@@ -728,7 +728,7 @@ Partial Module Module1
     Public Function InsereTicket(ByVal Descricao As String, ByVal Tipo As String, ByRef CodTicket As String, Optional ByVal Beneficio As Boolean = False) As Boolean
         Dim cm As New SqlClient.SqlCommand
         Try
-            cm.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cm.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             cm.Connection.Open()
             cm.Parameters.Add("@CodFinalizadora", SqlDbType.Char).Value = IIf(Beneficio, "03", "05")
             cm.Parameters.Add("@Nome", SqlDbType.VarChar).Value = Descricao

@@ -124,7 +124,7 @@ Partial Module Module1
     Public Function PegaCodigoPrimeiraFinalizadoraDeDesconto(ByRef Cod As String, ByRef CodTicket As String, ByRef CodFinalizadoraDelivery As String, Tipo As String) As Boolean
         Dim Cmd As New SqlClient.SqlCommand
         Try
-            Cmd.Connection = New SqlClient.SqlConnection(Integracao.cnmySQL)
+            Cmd.Connection = New SqlClient.SqlConnection(Integracao.ConexaoTaltatix)
             Cmd.Connection.Open()
             If Tipo = "IFood" Then
                 ' A row qualifies when the platform column is not blank after trimming and

@@ -252,7 +252,7 @@ Partial Module Module1
             Comm.CommandText = "Select Util,Acesso,PermissaoLctoMesa From Vendas Where Senha=@Senha"
             Comm.Parameters.Add("@Senha", SqlDbType.Char).Value = If(Senha, "")
 
-            Comm.Connection = New SqlClient.SqlConnection(cnmySQL)
+            Comm.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             Comm.Connection.Open()
 
             Using DataReader As SqlDataReader = Comm.ExecuteReader()
@@ -297,7 +297,7 @@ Partial Module Module1
 
             Comm.CommandText = "Select Top 1 WinVideo From Moventra Where Numero=@Numero And IsNull(WinVideo,'')='S' And IsNull(Cancela,'')<>'C'"
             Comm.Parameters.Add("@Numero", SqlDbType.Int).Value = NumeroEntrega
-            Comm.Connection = New SqlClient.SqlConnection(cnmySQL)
+            Comm.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             Comm.Connection.Open()
 
             Using DataReader As SqlDataReader = Comm.ExecuteReader()
@@ -345,7 +345,7 @@ Partial Module Module1
 
             Comm.CommandText = "Update Config Set CamGravXML=''"
 
-            Comm.Connection = New SqlClient.SqlConnection(cnmySQL)
+            Comm.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             Comm.Connection.Open()
 
             If Comm.ExecuteNonQuery > 0 Then
@@ -371,7 +371,7 @@ Partial Module Module1
 
             Comm.CommandText = "Select Acesso,Taltatix From Vendas Where Senha=@Senha"
             Comm.Parameters.Add("@Senha", SqlDbType.Char).Value = Senha
-            Comm.Connection = New SqlClient.SqlConnection(cnmySQL)
+            Comm.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             Comm.Connection.Open()
 
             Using DataReader As SqlDataReader = Comm.ExecuteReader()

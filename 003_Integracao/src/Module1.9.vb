@@ -84,7 +84,7 @@ Partial Module Module1
                         CmdSql.Connection.Close()
 
                         CmdSql = New SqlCommand
-                        CmdSql.Connection = New SqlConnection(cnmySQL)
+                        CmdSql.Connection = New SqlConnection(ConexaoTaltatix)
                         CmdSql.Connection.Open()
                         ' There is no Where clause, so every row in Config gets this CPU.
                         CmdSql.CommandText = "Update Config Set CPU=@CPU"
@@ -114,7 +114,7 @@ Partial Module Module1
         Dim cpu As String = ""
 
         Try
-            CmdSql.Connection = New SqlConnection(cnmySQL)
+            CmdSql.Connection = New SqlConnection(ConexaoTaltatix)
             CmdSql.Connection.Open()
             CmdSql.CommandText = "Select CPU From Config"
             Using DtrSql As SqlDataReader = CmdSql.ExecuteReader
@@ -322,7 +322,7 @@ Partial Module Module1
             .Replace("u00d6", "Ö").Replace("u00d9", "Ù").Replace("u00da", "Ú").Replace("u00db", "Û").Replace("u00dc", "Ü")
     End Function
     ''' <summary>
-    ''' The batch runs on the cnmySQL server, so the CPU, MAC and disk values describe that machine.
+    ''' The batch runs on the ConexaoTaltatix server, so the CPU, MAC and disk values describe that machine.
     ''' An empty list comes back when nothing matches.
     ''' </summary>
     Public Function retornainfo()
@@ -334,7 +334,7 @@ Partial Module Module1
         Dim HD1 As String
         Dim lista As New List(Of ControleMacAddress)
         Try
-            sql.Connection = New SqlConnection(cnmySQL)
+            sql.Connection = New SqlConnection(ConexaoTaltatix)
             sql.Connection.Open()
             ' Each option is switched on only if it exists in sys.configurations. Both options are
             ' set to 0 at the end, whatever their earlier value. "more +1" drops the wmic header

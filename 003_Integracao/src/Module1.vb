@@ -11,8 +11,8 @@ Partial Module Module1
     ''' These defaults stay in use until PegaServidorUdl replaces the server part of this string and
     ''' the next one.
     ''' </summary>
-    Public cnmySQL As String = "server=(LOCAL); user id=SA; password=<senha>; database=taltatix2005"
-    Public cxmySQL As String = "server=(LOCAL); user id=SA; password=<senha>; database=PreVendaConfianca"
+    Public ConexaoTaltatix As String = "server=(LOCAL); user id=SA; password=<senha>; database=taltatix2005"
+    Public ConexaoPreVenda As String = "server=(LOCAL); user id=SA; password=<senha>; database=PreVendaConfianca"
     Public ConexaoSmallOffice As String = "server=servidor.example; user id=SA; password=<senha>; database=SmallOffice"
     Public VTokenPedZap As String = ""
     Public VCINNDIChave As String = ""
@@ -178,7 +178,7 @@ Partial Module Module1
     Public Function PegaServidorUdl() As String
         Dim linha As String = ""
         Dim Leitor As StreamReader
-        Dim strcnmysql As String = "server"
+        Dim ServidorUdl As String = "server"
         ' The data-link file must sit beside the executable; without it the process ends here and
         ' nothing after this call runs.
         If Not File.Exists(Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath) + "\TALTATIX.UDL") Then
@@ -204,7 +204,7 @@ Partial Module Module1
                                 ' Takes the trimmed text after the first "=". For example, "Data
                                 ' Source=SRV01\SQL" gives "SRV01\SQL". A segment with no "=" gives
                                 ' the whole trimmed segment.
-                                strcnmysql = Trim(Mid(separa(index), InStr(1, separa(index), "=") + 1))
+                                ServidorUdl = Trim(Mid(separa(index), InStr(1, separa(index), "=") + 1))
                                 ' Leaves the outer loop directly, so later lines are never read.
                                 ' The reader is still closed below.
                                 Exit While
@@ -225,12 +225,12 @@ Partial Module Module1
         End If
         ' With no provider line, the default "server" is kept and used as the host name. An empty
         ' "Data Source=" value leaves both connection strings as they were.
-        If strcnmysql.Length > 0 Then
+        If ServidorUdl.Length > 0 Then
             ' Both strings point at the same server and differ only in the database.
-            cnmySQL = "server=" & strcnmysql & "; user id=SA; password=<senha>; database=taltatix2005"
-            cxmySQL = "server=" & strcnmysql & "; user id=SA; password=<senha>; database=PreVendaConfianca"
+            ConexaoTaltatix = "server=" & ServidorUdl & "; user id=SA; password=<senha>; database=taltatix2005"
+            ConexaoPreVenda = "server=" & ServidorUdl & "; user id=SA; password=<senha>; database=PreVendaConfianca"
         End If
-        Return strcnmysql
+        Return ServidorUdl
     End Function
     Public Function InsereLogOperacional(Operador As String, Modulo As String, EntidExterna As String, EntidInterna As String, CodEntidade As Integer, Campo1 As String, ValCampo1Ant As String, valCampo1Dep As String, _
                                          Campo2 As String, ValCampo2Ant As String, valCampo2Dep As String, _
@@ -262,7 +262,7 @@ Partial Module Module1
             ComandoSQLServer.Parameters.AddWithValue("@Descricao", If(Mid(mCstr(Descricao).Trim, 1, 500), ""))
 
 
-            ComandoSQLServer.Connection = New SqlConnection(cnmySQL)
+            ComandoSQLServer.Connection = New SqlConnection(ConexaoTaltatix)
             ComandoSQLServer.Connection.Open()
             ' The affected-row count is converted to Boolean. With Config empty, no row is
             ' inserted and the result is False. Any nonzero count gives True.

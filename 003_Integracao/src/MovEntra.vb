@@ -97,7 +97,7 @@ Public Class MovEntra
                 End If
             End If
             If _cmd Then
-                cmd.Connection = New SqlConnection(cnmySQL)
+                cmd.Connection = New SqlConnection(ConexaoTaltatix)
                 cmd.Connection.Open()
                 cmd.Transaction = cmd.Connection.BeginTransaction
                 _tcmd = True
@@ -329,7 +329,7 @@ Public Class MovEntra
                 End If
             End If
             If _cmd Then
-                cmd.Connection = New SqlConnection(cnmySQL)
+                cmd.Connection = New SqlConnection(ConexaoTaltatix)
                 cmd.Connection.Open()
                 cmd.Transaction = cmd.Connection.BeginTransaction
                 _tcmd = True
@@ -419,7 +419,7 @@ Public Class MovEntra
                 End If
             End If
             If _cmd Then
-                cmd.Connection = New SqlConnection(cnmySQL)
+                cmd.Connection = New SqlConnection(ConexaoTaltatix)
                 cmd.Connection.Open()
                 cmd.Transaction = cmd.Connection.BeginTransaction
                 _tcmd = True
@@ -465,7 +465,7 @@ Public Class MovEntra
                 End If
             End If
             If _cmd Then
-                cmd.Connection = New SqlConnection(cnmySQL)
+                cmd.Connection = New SqlConnection(ConexaoTaltatix)
                 cmd.Connection.Open()
             End If
             ' The inner join drops any item whose product has no Produto row. IsNull keeps items

@@ -32,7 +32,7 @@ Public Class ObsLancada
         Try
 
 
-            cmdSql.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cmdSql.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
 
             cmdSql.Connection.Open()
 
@@ -88,7 +88,7 @@ Public Class ObsLancada
 
         Try
 
-            cmdSql.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cmdSql.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
 
             cmdSql.Connection.Open()
 
@@ -145,7 +145,7 @@ Public Class ObsLancada
             ' IdMoventra wins. When it is positive, the query filters on it alone and IdTermin1 is
             ' not used.
             If IdMoventra > 0 Or IdTermin1 > 0 Then
-                cmdSql.Connection = New SqlClient.SqlConnection(cnmySQL)
+                cmdSql.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
 
                 cmdSql.Connection.Open()
 

@@ -33,7 +33,7 @@ Public Class Observac
         Dim MPdtobsAcrescimo As New Observac
 
         Try
-            Cmdsql.Connection = New SqlConnection(cnmySQL)
+            Cmdsql.Connection = New SqlConnection(ConexaoTaltatix)
             Cmdsql.Connection.Open()
 
             Cmdsql.CommandText = "Set DateFormat DMY Select * From Observac Where " & _
@@ -90,7 +90,7 @@ Public Class Observac
         Dim MPdtobsAcrescimo As New Observac
 
         Try
-            Cmdsql.Connection = New SqlConnection(cnmySQL)
+            Cmdsql.Connection = New SqlConnection(ConexaoTaltatix)
             Cmdsql.Connection.Open()
 
             Cmdsql.CommandText = "Set DateFormat DMY Select Top 1 * From Observac Where " & _

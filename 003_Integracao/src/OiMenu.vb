@@ -9,15 +9,15 @@ Public Class Funcoes
             cmd.CommandText = "Select A.Cartao,A.IdUData,D.Tipo,D.Sequencia From UData A Inner Join Caixa B On (B.IdCaixa=A.IdCaixa) " & _
                                 "Inner Join Config C On (C.CData=B.DataCaixa) Inner Join Cartao D On (D.Cartao=Substring(A.Cartao,1,4)) " & _
                                 "Where A.Tipo='M' And IsNull(A.EnviarFechamentoMesaParaOiMenu,'')='S' And IsNull(C.UtilizaOiMenuNaMesa,'')='S'"
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
 
             ' Each reader gets its own connection because an open SqlDataReader keeps its
             ' connection busy, and the item and dependent queries run while the table reader is
             ' still open.
-            cmdW.Connection = New SqlConnection(cnmySQL)
+            cmdW.Connection = New SqlConnection(ConexaoTaltatix)
             cmdW.Connection.Open()
-            cmdItem.Connection = New SqlConnection(cnmySQL)
+            cmdItem.Connection = New SqlConnection(ConexaoTaltatix)
             cmdItem.Connection.Open()
 
             Dim ListaMesa As New List(Of Integracao.OiMenu.Mesa)
@@ -141,7 +141,7 @@ Public Class Funcoes
         Try
             cmd.CommandText = "Select *,D.Nome from TData A Inner Join Caixa B On (B.IdCaixa=A.IdCaixa) " & _
             "Inner Join Config C On (C.CData=B.DataCaixa) Left Join Produto D on (A.Produto=D.Codigo) Where IsNull(A.TransferidoAPIOiMenu,'')='N' And IsNull(C.UtilizaOiMenuNaMesa,'')='S'"
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open()
             Dim ListaTData As New List(Of Integracao.OiMenu.TData)
             Using dr As SqlDataReader = cmd.ExecuteReader
@@ -188,7 +188,7 @@ Public Class Funcoes
             cmd.CommandText = "Update UData Set EnviarFechamentoMesaParaOiMenu='N' Where IdUdata=@IdUdata"
             cmd.Parameters.Clear
             cmd.Parameters.Add("@IdUdata", SqlDbType.Int).Value=IdUdata
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open
             If cmd.ExecuteNonQuery>0 Then
                 Return True
@@ -219,7 +219,7 @@ Public Class Funcoes
             Next
 
             cmd.CommandText="Update TData Set TransferidoAPIOiMenu='S' Where IdTdata In (" & xIds & ")"
-            cmd.Connection = New SqlConnection(cnmySQL)
+            cmd.Connection = New SqlConnection(ConexaoTaltatix)
             cmd.Connection.Open
             ' True if at least one listed row changed, even when other ids matched nothing. An
             ' empty list or a failed update returns False.

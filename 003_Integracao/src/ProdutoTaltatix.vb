@@ -59,7 +59,7 @@ Public Class ProdutoTaltatix
                                        Optional RetornarCodigoPrimeiroProduto As Boolean = False) As ProdutoTaltatix
 
         Dim CMD As New SqlCommand
-        CMD.Connection = New SqlConnection(cnmySQL)
+        CMD.Connection = New SqlConnection(ConexaoTaltatix)
         Dim VProduto As New ProdutoTaltatix
         Try
             If Tipo = 1 Then
@@ -177,7 +177,7 @@ Public Class ProdutoTaltatix
                                 If ID > 0 Then
                                     CMD.CommandText = "Select * from Produto Where IdProduto = " & ID
                                     CMD.Connection.Close()
-                                    CMD.Connection = New SqlConnection(cnmySQL)
+                                    CMD.Connection = New SqlConnection(ConexaoTaltatix)
                                     CMD.Connection.Open()
                                     Using dtsql1 As SqlDataReader = CMD.ExecuteReader
                                         If dtsql1.HasRows Then
@@ -334,7 +334,7 @@ Public Class ProdutoTaltatix
             CMD.Parameters.Add("@UsoImp2", SqlDbType.VarChar).Value = "P"
             CMD.Parameters.Add("@Maior", SqlDbType.VarChar).Value = "N"
             CMD.Parameters.Add("@Codloja", SqlDbType.Int).Value = VCodLoja
-            CMD.Connection = New SqlConnection(cnmySQL)
+            CMD.Connection = New SqlConnection(ConexaoTaltatix)
             CMD.Connection.Open()
             Dim CODIGONOVO As Long = 0
             ' Scope_Identity gives the IdProduto of this insert. It is used to look up the Codigo
@@ -343,7 +343,7 @@ Public Class ProdutoTaltatix
             If ID > 0 Then
                 CMD.CommandText = "Select Codigo from Produto Where IdProduto = " & ID
                 CMD.Connection.Close()
-                CMD.Connection = New SqlConnection(cnmySQL)
+                CMD.Connection = New SqlConnection(ConexaoTaltatix)
                 CMD.Connection.Open()
                 Using dtsql1 As SqlDataReader = CMD.ExecuteReader
                     If dtsql1.HasRows Then

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 ''' <summary>
 ''' One Termin1 row per item on a card tab, with properties mirroring the table's columns. The
 ''' methods work from their arguments and the database, not from the instance's own property values.
-''' Each opens its own connection from cnmySQL unless a command is passed in.
+''' Each opens its own connection from ConexaoTaltatix unless a command is passed in.
 ''' </summary>
 Public Class Termin1
     Public Property IdTermin1 As Long
@@ -77,7 +77,7 @@ Public Class Termin1
     Public Function ImprimeProdutosCozinha(RelacaoIdTermin1 As String) As Boolean
         Dim cmm As New SqlCommand
         Try
-            cmm.Connection = New SqlConnection(cnmySQL)
+            cmm.Connection = New SqlConnection(ConexaoTaltatix)
             cmm.Connection.Open()
 
             cmm.Parameters.Clear()
@@ -111,7 +111,7 @@ Public Class Termin1
     Public Function ChamaGarcon(Mesa As String, MensagemChamaGarcon As String)
         Dim cmm As New SqlCommand
         Try
-            cmm.Connection = New SqlConnection(cnmySQL)
+            cmm.Connection = New SqlConnection(ConexaoTaltatix)
             cmm.Connection.Open()
 
             cmm.CommandText = "UPDATE CARTAO SET CHAMAGARCON='S',MsgChamaGarcon=@MsgChamaGarcon WHERE CARTAO=@CARTAO"
@@ -133,7 +133,7 @@ Public Class Termin1
     Public Function EnviaConta(Mesa As String)
         Dim cmm As New SqlCommand
         Try
-            cmm.Connection = New SqlConnection(cnmySQL)
+            cmm.Connection = New SqlConnection(ConexaoTaltatix)
             cmm.Connection.Open()
 
             cmm.CommandText = "SELECT SEQUENCIA FROM CARTAO WHERE CARTAO=@CARTAO"
@@ -184,7 +184,7 @@ Public Class Termin1
     Public Function RetornaNumeroAtualMesaCartaoTransferenciaAutomaticaEntrega() As Long
         Dim cmm As New SqlCommand
         Try
-            cmm.Connection = New SqlConnection(cnmySQL)
+            cmm.Connection = New SqlConnection(ConexaoTaltatix)
             cmm.Connection.Open()
             cmm.CommandText = "Select NumeroAtualMesaCartaoTransferenciaAutomaticaEntrega From Config"
             Using dr As SqlDataReader = cmm.ExecuteReader
@@ -211,7 +211,7 @@ Public Class Termin1
     Public Function AvancaNumeroAtualMesaCartaoTransferenciaAutomaticaEntrega(NumeroAtualMesaCartaoTransferencia As Integer, NumeroInicialMesaCartaoTransferencia As Integer, NumeroFinalMesaCartaoTransferencia As Integer)
         Dim cmm As New SqlCommand
         Try
-            cmm.Connection = New SqlConnection(cnmySQL)
+            cmm.Connection = New SqlConnection(ConexaoTaltatix)
             cmm.Connection.Open()
             If NumeroAtualMesaCartaoTransferencia >= NumeroFinalMesaCartaoTransferencia Then
                 cmm.CommandText = "Update Config Set NumeroAtualMesaCartaoTransferenciaAutomaticaEntrega=NumeroInicialMesaCartaoTransferenciaAutomaticaEntrega"
@@ -233,7 +233,7 @@ Public Class Termin1
 
     ''' <summary>
     ''' Moves a delivery's items onto the tab for Mesa. It assigns the table to the delivery,
-    ''' mirrors each item into vmx_pedido and vmx_pedido_item on the cxmySQL connection, inserts
+    ''' mirrors each item into vmx_pedido and vmx_pedido_item on the ConexaoPreVenda connection, inserts
     ''' matching Termin1 rows, marks the delivery transferred, writes a MOVIM entry and cancels the
     ''' delivery's MovEntra rows. It returns False with MotivoErro when a rule fails and throws on
     ''' database errors.
@@ -243,10 +243,10 @@ Public Class Termin1
         Dim cmm As New SqlCommand
         Dim cmm2 As New SqlCommand
         Try
-            cmm.Connection = New SqlConnection(cnmySQL)
+            cmm.Connection = New SqlConnection(ConexaoTaltatix)
             cmm.Connection.Open()
 
-            cmm2.Connection = New SqlConnection(cxmySQL)
+            cmm2.Connection = New SqlConnection(ConexaoPreVenda)
             cmm2.Connection.Open()
 
             ' Transactions are started only inside this check, and the Catch tests the same
@@ -321,7 +321,7 @@ Public Class Termin1
                                             cmm2.CommandText = "Delete from vmx_pedido_item where cod_pedido=@cod_pedido and cod_loja = @cod_loja"
                                             cmm2.ExecuteNonQuery()
 
-                                            ' This runs on cmm2, the cxmySQL connection and its
+                                            ' This runs on cmm2, the ConexaoPreVenda connection and its
                                             ' transaction, not on cmm, so a rollback of cmm does
                                             ' not undo it.
                                             cmm2.CommandText = "DELETE FROM TERMIN1 WHERE MESA = @cod_pedido"
@@ -600,7 +600,7 @@ Public Class Termin1
         Try
             If cmd Is Nothing Then 'se a connection nao foi passada
                 cmd = New SqlCommand
-                cmd.Connection = New SqlConnection(cnmySQL)
+                cmd.Connection = New SqlConnection(ConexaoTaltatix)
                 cmd.Connection.Open()
                 bLocal = True
             End If
@@ -737,7 +737,7 @@ Public Class Termin1
         Dim cmm As New SqlCommand
         Try
             If Id.Trim.Length > 0 Then
-                cmm.Connection = New SqlConnection(cnmySQL)
+                cmm.Connection = New SqlConnection(ConexaoTaltatix)
                 cmm.Connection.Open()
                 cmm.CommandText = "Update Termin1 Set Cancela='C' Where IdLanctoAppIntegracao=@IdLanctoAppIntegracao"
                 cmm.Parameters.Clear()
@@ -776,7 +776,7 @@ Public Class Termin1
             End If
 
             If bLocal2 Then
-                cmd.Connection = New SqlConnection(cnmySQL)
+                cmd.Connection = New SqlConnection(ConexaoTaltatix)
                 cmd.Connection.Open()
                 bLocal = True
             End If
@@ -890,7 +890,7 @@ Public Class Termin1
         Dim cmm As New SqlCommand
         Try
             If IdTermin1 > 0 Then
-                cmm.Connection = New SqlConnection(cnmySQL)
+                cmm.Connection = New SqlConnection(ConexaoTaltatix)
                 cmm.Connection.Open()
 
                 cmm.CommandText = "Update Termin1 Set TransferidoAPIOiMenu='S', IdLanctoAppIntegracao=@IdLanctoAppIntegracao Where IdTermin1=@IdTermin1"
@@ -927,7 +927,7 @@ Public Class Termin1
             End If
 
             If bLocal2 Then
-                cmd.Connection = New SqlConnection(cnmySQL)
+                cmd.Connection = New SqlConnection(ConexaoTaltatix)
                 cmd.Connection.Open()
                 bLocal = True
             End If
@@ -1030,7 +1030,7 @@ Public Class Termin1
             End If
 
             If bLocal2 Then
-                cmd.Connection = New SqlConnection(cnmySQL)
+                cmd.Connection = New SqlConnection(ConexaoTaltatix)
                 cmd.Connection.Open()
                 bLocal = True
             End If
@@ -1120,7 +1120,7 @@ Public Class Termin1
         Dim cmm As New SqlCommand
         Try
             If IdTermin1 > 0 Then
-                cmm.Connection = New SqlConnection(cnmySQL)
+                cmm.Connection = New SqlConnection(ConexaoTaltatix)
                 cmm.Connection.Open()
                 cmm.CommandText = "Update Termin1 Set TransferidoCancelamentoAPIOiMenu='S' Where IdTermin1=@IdTermin1"
                 cmm.Parameters.Clear()

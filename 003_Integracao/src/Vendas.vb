@@ -13,7 +13,7 @@ Public Class Vendas
         Dim Comm As New SqlCommand
         Dim Funcionarios As List(Of Vendas) = New List(Of Vendas)
         Try
-            Comm.Connection = New SqlConnection(cnmySQL)
+            Comm.Connection = New SqlConnection(ConexaoTaltatix)
             Comm.Connection.Open()
             Comm.CommandText = "Select Codigo,Nome From Vendas "
             ' The Where clause is appended only for a non-empty Funcao. The trailing space in the
@@ -38,7 +38,7 @@ Public Class Vendas
             ' when Funcao was given.
             If Funcionarios.Count = 0 Then
                 Comm.Connection.Close()
-                Comm.Connection = New SqlConnection(cnmySQL)
+                Comm.Connection = New SqlConnection(ConexaoTaltatix)
                 Comm.Connection.Open()
                 Comm.CommandText = "Select Codigo,Nome From Vendas"
                 Using R As SqlDataReader = Comm.ExecuteReader

@@ -15,8 +15,8 @@ Public Class InicioTests
             File.WriteAllText(Udl, "[oledb]" & vbCrLf & "; initstring" & vbCrLf &
                               "Provider=SQLOLEDB.1;User ID=sa;Initial Catalog=x;Data Source=SRV01\SQL")
             Assert.Equal("SRV01\SQL", PegaServidorUdl())
-            Assert.Equal("server=SRV01\SQL; user id=SA; password=<senha>; database=taltatix2005", cnmySQL)
-            Assert.Equal("server=SRV01\SQL; user id=SA; password=<senha>; database=PreVendaConfianca", cxmySQL)
+            Assert.Equal("server=SRV01\SQL; user id=SA; password=<senha>; database=taltatix2005", ConexaoTaltatix)
+            Assert.Equal("server=SRV01\SQL; user id=SA; password=<senha>; database=PreVendaConfianca", ConexaoPreVenda)
         Finally
             File.WriteAllText(Udl, Guardado)
             PegaServidorUdl()

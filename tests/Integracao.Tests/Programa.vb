@@ -25,7 +25,7 @@ Public Class Programa
 
     Shared Sub New()
         PegaServidorUdl()
-        Using Cn As New SqlConnection(cnmySQL), Cmd As New SqlCommand("Select * From Config", Cn)
+        Using Cn As New SqlConnection(ConexaoTaltatix), Cmd As New SqlCommand("Select * From Config", Cn)
             Cn.Open()
             Using R = Cmd.ExecuteReader
                 R.Read()
@@ -108,7 +108,7 @@ Public Class Programa
 
     ' Runs a statement on taltatix2005 (or the given connection string) with @p0, @p1... as values.
     Public Shared Function Executa(Sql As String, ParamArray Valores() As Object) As Integer
-        Using Cn As New SqlConnection(cnmySQL), Cmd As New SqlCommand(Sql, Cn)
+        Using Cn As New SqlConnection(ConexaoTaltatix), Cmd As New SqlCommand(Sql, Cn)
             For I = 0 To Valores.Length - 1
                 Cmd.Parameters.AddWithValue("@p" & I, If(Valores(I), DBNull.Value))
             Next
@@ -118,7 +118,7 @@ Public Class Programa
     End Function
 
     Public Shared Function Valor(Sql As String, ParamArray Valores() As Object) As Object
-        Using Cn As New SqlConnection(cnmySQL), Cmd As New SqlCommand(Sql, Cn)
+        Using Cn As New SqlConnection(ConexaoTaltatix), Cmd As New SqlCommand(Sql, Cn)
             For I = 0 To Valores.Length - 1
                 Cmd.Parameters.AddWithValue("@p" & I, If(Valores(I), DBNull.Value))
             Next

@@ -32,7 +32,7 @@ Public Class Tela
     End Sub
 
     Public Shared Function Config() As Dictionary(Of String, Object)
-        Using Cn As New SqlConnection(cnmySQL), Cmd As New SqlCommand("Select * From Config", Cn)
+        Using Cn As New SqlConnection(ConexaoTaltatix), Cmd As New SqlCommand("Select * From Config", Cn)
             Cn.Open()
             Using R = Cmd.ExecuteReader
                 R.Read()
@@ -47,7 +47,7 @@ Public Class Tela
 
     ' Runs a statement on PreVendaConfianca with @p0, @p1... as values.
     Public Shared Function PreVenda(Sql As String, ParamArray Valores() As Object) As Object
-        Using Cn As New SqlConnection(cxmySQL), Cmd As New SqlCommand(Sql, Cn)
+        Using Cn As New SqlConnection(ConexaoPreVenda), Cmd As New SqlCommand(Sql, Cn)
             For I = 0 To Valores.Length - 1
                 Cmd.Parameters.AddWithValue("@p" & I, Valores(I))
             Next

@@ -322,7 +322,7 @@ Public Class Funcoes
         Dim cm2 As New SqlClient.SqlCommand
         Try
 
-            cm2.Connection = New SqlClient.SqlConnection(cnmySQL)
+            cm2.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             cm2.Connection.Open()
             cm2.CommandText = "Update Config Set IdPedidoDeliveryDireto=@IdPedidoDeliveryDireto"
 

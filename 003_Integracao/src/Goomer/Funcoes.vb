@@ -246,7 +246,7 @@ Public Class Funcoes
     Function RetornaRefreshToken() As String
         Dim Cmd As New SqlClient.SqlCommand
         Try
-            Cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            Cmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             Cmd.Connection.Open()
             Cmd.CommandText = "Select RefreshTokenGoomer From Config"
             Using Reader As SqlClient.SqlDataReader = Cmd.ExecuteReader
@@ -270,7 +270,7 @@ Public Class Funcoes
     Function GravaRefreshToken(refreshToken) As Boolean
         Dim Cmd As New SqlClient.SqlCommand
         Try
-            Cmd.Connection = New SqlClient.SqlConnection(cnmySQL)
+            Cmd.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
             Cmd.Connection.Open()
             Cmd.CommandText = "Update Config Set RefreshTokenGoomer=@RefreshTokenGoomer"
             Cmd.Parameters.Clear()

@@ -1128,7 +1128,7 @@ Namespace IFoodMerchantAPI
                 cm.Parameters.Add("@RefreshTokenIFoodMerchant", SqlDbType.VarChar).Value = refreshToken
                 cm.Parameters.Add("@AccessTokenIFoodMerchant", SqlDbType.VarChar).Value = AccessToken
                 cm.Parameters.Add("@DataExpiracaoTokenIFoodMerchant", SqlDbType.DateTime).Value = DataExpiracao
-                cm.Connection = New SqlConnection(cnmySQL)
+                cm.Connection = New SqlConnection(ConexaoTaltatix)
                 cm.Connection.Open()
 
                 If cm.ExecuteNonQuery > 0 Then
@@ -1159,7 +1159,7 @@ Namespace IFoodMerchantAPI
                 cm.Parameters.Clear()
                 cm.Parameters.Add("@CodigoAutorizacaoIFoodMerchant", SqlDbType.VarChar).Value = UserCode.userCode
                 cm.Parameters.Add("@authorizationCodeVerifierIFoodMerchant", SqlDbType.VarChar).Value = UserCode.authorizationCodeVerifier
-                cm.Connection = New SqlConnection(cnmySQL)
+                cm.Connection = New SqlConnection(ConexaoTaltatix)
                 cm.Connection.Open()
 
                 If cm.ExecuteNonQuery > 0 Then
@@ -1190,7 +1190,7 @@ Namespace IFoodMerchantAPI
 
                 cm.CommandText = "Select * From Config"
 
-                cm.Connection = New SqlConnection(cnmySQL)
+                cm.Connection = New SqlConnection(ConexaoTaltatix)
                 cm.Connection.Open()
                 Using rsRetorno As SqlDataReader = cm.ExecuteReader
 

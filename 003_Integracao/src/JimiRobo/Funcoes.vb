@@ -13,7 +13,7 @@ Public Class Funcoes
                               "Inner Join Config C On (C.CData=B.DataCaixa) " &
                           "Where IsNull(A.EnviarFechamentoMesaParaJimiRobo,'')='S'"
 
-            com.Connection = New SqlConnection(cnmySQL)
+            com.Connection = New SqlConnection(ConexaoTaltatix)
             com.Connection.Open()
             Dim retorno As New List(Of Mesa)
             Using dr As SqlDataReader = com.ExecuteReader
@@ -53,7 +53,7 @@ Public Class Funcoes
             com.CommandText = "Update UData Set EnviarFechamentoMesaParaJimiRobo='N' Where IdUdata=@IdUdata"
             com.Parameters.Clear()
             com.Parameters.Add("@IdUdata", SqlDbType.Int).Value = IdUdata
-            com.Connection = New SqlConnection(cnmySQL)
+            com.Connection = New SqlConnection(ConexaoTaltatix)
             com.Connection.Open()
             ' Returns True only when a UData row matched the id. An unknown id returns False.
             If com.ExecuteNonQuery() > 0 Then

@@ -581,7 +581,7 @@ Public Class Funcoes
     Function GravaCodigoUltimoPedido(Codigo As Integer) As Boolean
         Dim Comm As New SqlCommand
         Try
-            Comm.Connection = New SqlConnection(cnmySQL)
+            Comm.Connection = New SqlConnection(ConexaoTaltatix)
             Comm.Connection.Open()
             Comm.CommandText = "Update Config Set NumeroUltimoPedidoMeuCardapio=@NumeroUltimoPedidoMeuCardapio"
             Comm.Parameters.Clear()
@@ -607,7 +607,7 @@ Public Class Funcoes
     Function GravaDadosIntegracao(VClientId As String, VClientSecret As String) As Boolean
         Dim Comm As New SqlCommand
         Try
-            Comm.Connection = New SqlConnection(cnmySQL)
+            Comm.Connection = New SqlConnection(ConexaoTaltatix)
             Comm.Connection.Open()
             Comm.CommandText = "Update Config Set client_idMeuCardapio=@client_idMeuCardapio,client_secretMeuCardapio=@client_secretMeuCardapio"
             Comm.Parameters.Clear()
