@@ -4,9 +4,9 @@ Public Class FrmLogin
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
 
-        XRGoogleChome = False : XRMozilla = False : XRMicrosoftEdge = False
+        XRGoogleChrome = False : XRMozilla = False : XRMicrosoftEdge = False
         If RGoogleChome.Checked Then
-            XRGoogleChome = True
+            XRGoogleChrome = True
         ElseIf RMozilla.Checked Then
             XRMozilla = True
         ElseIf RMicrosoftEdge.Checked Then

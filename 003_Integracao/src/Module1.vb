@@ -166,7 +166,7 @@ Partial Module Module1
     Public VLojaAiqFome1Aberta As Boolean = False
     Public UtilizaUaiRango As Boolean = False
     Public UtilizaOimenu As Boolean = False
-    Public XRGoogleChome As Boolean = False
+    Public XRGoogleChrome As Boolean = False
     Public XRMozilla As Boolean = False
     Public XRMicrosoftEdge As Boolean = False
     Public MensagemRespostaNegociacao As String = ""

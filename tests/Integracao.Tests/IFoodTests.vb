@@ -248,10 +248,10 @@ Public Class IFoodTests
                           End Function
         Dim Navegador = IO.Path.Combine(IO.Path.GetTempPath, "browser-standin.log")
         IO.File.Delete(Navegador)
-        XRGoogleChome = True
+        XRGoogleChrome = True
         Frm.ComboBox1.SelectedItem = "IFoodMerchant"
         Frm.Button16.PerformClick()
-        XRGoogleChome = False
+        XRGoogleChrome = False
         Assert.True(Programa.Viu("Operação Efetuada Com Sucesso"))
         Assert.Equal("https://merchant-api.ifood.com.br/_stub/authorize?userCode=" & Programa.Mensagens.Last(Function(M) M.StartsWith("IFoodMerchant -  ")).Substring(17), IO.File.ReadAllText(Navegador).Trim)
         Assert.Equal(Codigo, Programa.Valor("Select CodigoAutorizacaoIFoodMerchant From Config"))

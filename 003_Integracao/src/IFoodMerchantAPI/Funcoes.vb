@@ -953,7 +953,7 @@ Namespace IFoodMerchantAPI
 
                         MsgRetornoToken = mmUserCode.verificationUrlComplete
 
-                        If XRGoogleChome = True Then
+                        If XRGoogleChrome = True Then
                             Process.Start("chrome.exe", mmUserCode.verificationUrlComplete)
                         ElseIf XRMozilla = True Then
                             Process.Start("firefox.exe", mmUserCode.verificationUrlComplete)
