@@ -924,7 +924,7 @@ Partial Public Class Form1
                 Request.AddHeader("Authorization", "Bearer " + TokenAmericanas)
                 Request.AddHeader("Accept", "application/json")
                 Request.AddHeader("Content-Type", "application/json")
-                Dim envio As New Americanas.EnvioX
+                Dim envio As New Americanas.EnvioTipoVeiculo
                 envio.vehicle_type_for_delivery = "NORMAL"
                 Dim ParamEnvioString As String
                 ParamEnvioString = JsonConvert.SerializeObject(envio)

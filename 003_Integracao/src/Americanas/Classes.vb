@@ -253,7 +253,7 @@ Namespace Americanas
 
     End Class
 
-    Public Class EnvioX
+    Public Class EnvioTipoVeiculo
         Private _vehicle_type_for_delivery As String
 
         Public Property vehicle_type_for_delivery() As String
