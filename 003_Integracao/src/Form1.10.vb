@@ -86,12 +86,12 @@ Partial Public Class Form1
                         Refresh()
 
                         ' A body that deserializes to Nothing ends the pass with no further row.
-                        Dim ListaOrderss As GloriaFood.ListaOrder = JsonConvert.DeserializeObject(Of GloriaFood.ListaOrder)(response.Content)
-                        If ListaOrderss Is Nothing Then
+                        Dim ListaOrders As GloriaFood.ListaOrder = JsonConvert.DeserializeObject(Of GloriaFood.ListaOrder)(response.Content)
+                        If ListaOrders Is Nothing Then
                         Else
 
-                            If ListaOrderss.count > 0 Then
-                                For Each Order As GloriaFood.Order In ListaOrderss.Orders
+                            If ListaOrders.count > 0 Then
+                                For Each Order As GloriaFood.Order In ListaOrders.Orders
                                     Try
                                     Dim Status As String = ""
                                     ' Only ACCEPTED and PENDING are handled, compared without

@@ -110,11 +110,11 @@ Partial Public Class Form1
                             Exit Function
                         End If
 
-                        For Each Pdidos As AnotaAi.docs In ListaPedido.info.docs
+                        For Each Pedido As AnotaAi.docs In ListaPedido.info.docs
                             Dim YStatus As String = ""
-                            YStatus = mCstr(Pdidos.check)
+                            YStatus = mCstr(Pedido.check)
 
-                            Dim AppDeliverySource As String = Pdidos._id
+                            Dim AppDeliverySource As String = Pedido._id
                             Dim AppDelivery As String = "T"
                             Dim TipoLcto As String = ""
                             Dim XClassIFood As IFood = Nothing
@@ -123,7 +123,7 @@ Partial Public Class Form1
                             ' are neither already processed nor already cancelled reach the
                             ' approval flow. Others fall to the branch that only logs them.
                             Dim RetPed As Boolean = PedidoJaProcessado(AppDeliverySource, AppDelivery, TipoLcto, XClassIFood)
-                            Dim RetPedExcluido As Boolean = PedidoJaCancelado(Pdidos._id, "T")
+                            Dim RetPedExcluido As Boolean = PedidoJaCancelado(Pedido._id, "T")
 
                             ' Statuses 0, 1, 2, 3 and -2 enter the import flow. Status 6 goes to
                             ' the cancellation branch. Any other status, or an order that was
@@ -132,14 +132,14 @@ Partial Public Class Form1
                                 '--------------------------------------------------------------------
                                 'Rota para Procurar Pedidos que não foram visualizados ainda por Id 
                                 '--------------------------------------------------------------------
-                                Dim ClientRota2 As RestClient = New RestClient("https://api-parceiros.anota.ai/partnerauth/ping/get/" & Pdidos._id.Trim)
+                                Dim ClientRota2 As RestClient = New RestClient("https://api-parceiros.anota.ai/partnerauth/ping/get/" & Pedido._id.Trim)
                                 Dim Requestrota2 As New RestRequest(Method.GET)
                                 Requestrota2.AddHeader("Authorization", VAnotaAiToken)
                                 Requestrota2.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                                 Dim Responserota2 As IRestResponse = ClientRota2.Execute(Requestrota2)
 
                                 If Responserota2.StatusCode >= 200 And Responserota2.StatusCode <= 205 Then
-                                    DataGridRequisicao.Rows.Add("AnotaAi", Now.ToShortDateString & " " & Now.ToShortTimeString, "OK - https://api-parceiros.anota.ai/partnerauth/ping/get/" & Pdidos._id.Trim & "&Authorization=***&Content-Type=application/x-www-form-urlencoded")
+                                    DataGridRequisicao.Rows.Add("AnotaAi", Now.ToShortDateString & " " & Now.ToShortTimeString, "OK - https://api-parceiros.anota.ai/partnerauth/ping/get/" & Pedido._id.Trim & "&Authorization=***&Content-Type=application/x-www-form-urlencoded")
                                     DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                                     Refresh()
 
@@ -183,7 +183,7 @@ Partial Public Class Form1
                                                 ' The per-order file is opened in append mode, so
                                                 ' fetching the same id again adds another line to
                                                 ' it.
-                                                Using writer As StreamWriter = New StreamWriter(Application.StartupPath & "\AnotaAi\" & Pdidos._id.Trim & ".Json", True)
+                                                Using writer As StreamWriter = New StreamWriter(Application.StartupPath & "\AnotaAi\" & Pedido._id.Trim & ".Json", True)
                                                     writer.WriteLine(Responserota2.Content)
                                                     writer.Close()
                                                 End Using
@@ -272,7 +272,7 @@ Partial Public Class Form1
                                                             Mv.id_entrega = IdEntrega
                                                         Next
 
-                                                        DataGridView1.Rows.Add(False, "AnotaAi", "Integrada", IdEntrega, "OK", " ", " ", "OK", NumEntrega, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pdidos._id, " ", Pdidos._id, IIf(XEntrega.RETIRARBALCAO = "S", True, False), "E", ArqJson)
+                                                        DataGridView1.Rows.Add(False, "AnotaAi", "Integrada", IdEntrega, "OK", " ", " ", "OK", NumEntrega, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pedido._id, " ", Pedido._id, IIf(XEntrega.RETIRARBALCAO = "S", True, False), "E", ArqJson)
                                                         DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                         Refresh()
 
@@ -287,13 +287,13 @@ Partial Public Class Form1
                                                         XClassIFood2.Situacao = "T"
                                                         XClassIFood2.IdEntrega = mCint(IdEntrega, 0)
                                                         XClassIFood2.AppDelivery = "T"
-                                                        XClassIFood2.IdDelivery = Pdidos._id
-                                                        XClassIFood2.Code = Pdidos._id
+                                                        XClassIFood2.IdDelivery = Pedido._id
+                                                        XClassIFood2.Code = Pedido._id
                                                         XClassIFood2.TipoLcto = "E"
                                                         XClassIFood2.JSon = ArqJson
                                                         XClassIFood2.InsereIFood(XClassIFood2)
 
-                                                        Dim ClientRota3 As RestClient = New RestClient("https://api-parceiros.anota.ai/partnerauth/order/accept/" & Pdidos._id.Trim)
+                                                        Dim ClientRota3 As RestClient = New RestClient("https://api-parceiros.anota.ai/partnerauth/order/accept/" & Pedido._id.Trim)
                                                         Dim Requestrota3 As New RestRequest(Method.POST)
                                                         Requestrota3.AddHeader("Authorization", VAnotaAiToken)
                                                         Requestrota3.AddHeader("Content-Type", "application/x-www-form-urlencoded")
@@ -306,7 +306,7 @@ Partial Public Class Form1
                                                             DataGridRequisicao.Rows.Add("AnotaAi", Now.ToShortDateString & " " & Now.ToShortTimeString, "Accept - Falha - " & Responserota3.StatusCode & " - " & Responserota3.Content)
                                                         End If
                                                     Else
-                                                        DataGridView1.Rows.Add(False, "AnotaAi", "Não Integrada", IdEntrega, "Falha", " ", " ", "Falha", NumEntrega, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pdidos._id, " ", Pdidos._id, False, " ")
+                                                        DataGridView1.Rows.Add(False, "AnotaAi", "Não Integrada", IdEntrega, "Falha", " ", " ", "Falha", NumEntrega, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pedido._id, " ", Pedido._id, False, " ")
 
                                                         DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
 
@@ -381,7 +381,7 @@ Partial Public Class Form1
 
                                                             ' The platform order id is stored on each tab item
                                                             ' to link it back to the order.
-                                                            xTermin1.IdLanctoAppIntegracao = Pdidos._id
+                                                            xTermin1.IdLanctoAppIntegracao = Pedido._id
                                                             xTermin1.INDICEAGRU = Mvent.INDICEAGRU
 
                                                             xTermin1.InsereTermin1(xTermin1, Nothing, False)
@@ -390,20 +390,20 @@ Partial Public Class Form1
                                                     '-------------------------------------------
                                                     'Confirmar pedidos que foram visualizados 
                                                     '-------------------------------------------
-                                                    Dim ClientRota3 As RestClient = New RestClient("https://api-parceiros.anota.ai/partnerauth/order/accept/" & Pdidos._id.Trim)
+                                                    Dim ClientRota3 As RestClient = New RestClient("https://api-parceiros.anota.ai/partnerauth/order/accept/" & Pedido._id.Trim)
                                                     Dim Requestrota3 As New RestRequest(Method.POST)
                                                     Requestrota3.AddHeader("Authorization", VAnotaAiToken)
                                                     Requestrota3.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                                                     Dim Responserota3 As IRestResponse = ClientRota3.Execute(Requestrota3)
 
                                                     If Responserota3.StatusCode >= 200 And Responserota3.StatusCode <= 205 Then
-                                                        DataGridView1.Rows.Add(False, "AnotaAi", "Integrada", 0, "OK", " ", " ", "OK", 0, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pdidos._id, " ", Pdidos._id, False, " ")
+                                                        DataGridView1.Rows.Add(False, "AnotaAi", "Integrada", 0, "OK", " ", " ", "OK", 0, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pedido._id, " ", Pedido._id, False, " ")
                                                         DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                         Refresh()
                                                     End If
                                                 End If
                                             Else
-                                                DataGridView1.Rows.Add(False, "AnotaAi", "Rejeitada", IdEntrega, "OK", " ", " ", "OK", NumEntrega, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pdidos._id.Trim, " ", Pdidos._id, False, " ")
+                                                DataGridView1.Rows.Add(False, "AnotaAi", "Rejeitada", IdEntrega, "OK", " ", " ", "OK", NumEntrega, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pedido._id.Trim, " ", Pedido._id, False, " ")
 
                                                 DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
 
@@ -421,8 +421,8 @@ Partial Public Class Form1
                                                 XClassIFoodRejeitado.Situacao = "R"
                                                 XClassIFoodRejeitado.IdEntrega = IdEntrega
                                                 XClassIFoodRejeitado.AppDelivery = "T"
-                                                XClassIFoodRejeitado.IdDelivery = Pdidos._id.Trim
-                                                XClassIFoodRejeitado.Code = Pdidos._id.Trim
+                                                XClassIFoodRejeitado.IdDelivery = Pedido._id.Trim
+                                                XClassIFoodRejeitado.Code = Pedido._id.Trim
                                                 XClassIFoodRejeitado.InsereIFood(XClassIFoodRejeitado)
 
                                                 ' CancelarEntrega acts on the current row. That is
@@ -451,14 +451,14 @@ Partial Public Class Form1
                                             XClassIFood2.Situacao = "R"
                                             XClassIFood2.IdEntrega = 0
                                             XClassIFood2.AppDelivery = "T"
-                                            XClassIFood2.IdDelivery = Pdidos._id.Trim
-                                            XClassIFood2.Code = Pdidos._id.Trim
+                                            XClassIFood2.IdDelivery = Pedido._id.Trim
+                                            XClassIFood2.Code = Pedido._id.Trim
                                             XClassIFood2.InsereIFood(XClassIFood2)
 
                                             If FiltroCanal.Trim.Length > 0 Then
-                                                DataGridView1.Rows.Add(False, "AnotaAi", "Rejeitada", 0, "OK", " ", " ", "OK", 0, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pdidos._id.Trim, FiltroCanal, Pdidos._id, False, " ")
+                                                DataGridView1.Rows.Add(False, "AnotaAi", "Rejeitada", 0, "OK", " ", " ", "OK", 0, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pedido._id.Trim, FiltroCanal, Pedido._id, False, " ")
                                             Else
-                                                DataGridView1.Rows.Add(False, "AnotaAi", "Rejeitada", 0, "OK", " ", " ", "OK", 0, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pdidos._id.Trim, "Pedido Rejeitado Devido Data/Hora do Pedido ser Anterior a Data/Hora Inicial de Procura de Pedidos", Pdidos._id, False, " ")
+                                                DataGridView1.Rows.Add(False, "AnotaAi", "Rejeitada", 0, "OK", " ", " ", "OK", 0, Now.ToShortDateString() & " " & Now.ToShortTimeString, Pedido._id.Trim, "Pedido Rejeitado Devido Data/Hora do Pedido ser Anterior a Data/Hora Inicial de Procura de Pedidos", Pedido._id, False, " ")
                                             End If
 
                                             DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
@@ -468,14 +468,14 @@ Partial Public Class Form1
                                         End If
                                     End If
                                 Else
-                                    DataGridRequisicao.Rows.Add("AnotaAi", Now.ToShortDateString & " " & Now.ToShortTimeString, "FALHA - https://api-parceiros.anota.ai/partnerauth/ping/get/" & Pdidos._id.Trim & "&Authorization=***&Content-Type=application/x-www-form-urlencoded  -  " & Responserota2.Content)
+                                    DataGridRequisicao.Rows.Add("AnotaAi", Now.ToShortDateString & " " & Now.ToShortTimeString, "FALHA - https://api-parceiros.anota.ai/partnerauth/ping/get/" & Pedido._id.Trim & "&Authorization=***&Content-Type=application/x-www-form-urlencoded  -  " & Responserota2.Content)
                                     DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                                     Refresh()
                                 End If
                             ElseIf YStatus = "6" Then
                                 Dim NumEntregaCartao As Long = 0
                                 Dim XClassIFood3 As IFood = New IFood
-                                XClassIFood3 = XClassIFood3.RetornaIFood("", Pdidos._id, "T", "", "")
+                                XClassIFood3 = XClassIFood3.RetornaIFood("", Pedido._id, "T", "", "")
 
                                 If XClassIFood3 IsNot Nothing Then
                                     ' A local delivery is cancelled only when the stored record
@@ -504,7 +504,7 @@ Partial Public Class Form1
                                 '-------------------------------------------
                                 'Confirmar pedidos que foram Finalizados 
                                 '-------------------------------------------
-                                Dim ClientRota3 As RestClient = New RestClient("https://api-parceiros.anota.ai/partnerauth/order/finalize/" & Pdidos._id.Trim)
+                                Dim ClientRota3 As RestClient = New RestClient("https://api-parceiros.anota.ai/partnerauth/order/finalize/" & Pedido._id.Trim)
                                 Dim Requestrota3 As New RestRequest(Method.POST)
                                 Requestrota3.AddHeader("Authorization", VAnotaAiToken)
                                 Requestrota3.AddHeader("Content-Type", "application/x-www-form-urlencoded")
@@ -514,7 +514,7 @@ Partial Public Class Form1
                                     ' This row is added only when finalize succeeds.
                                     ' NumEntregaCartao stays 0 when no local delivery was
                                     ' cancelled.
-                                    DataGridView1.Rows.Add(False, "AnotaAi", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", NumEntregaCartao.ToString(), Now.ToShortDateString() & " " & Now.ToShortTimeString, Pdidos._id, " ", Pdidos._id, False, " ")
+                                    DataGridView1.Rows.Add(False, "AnotaAi", "Cancelada", "0", "Cancelada Entrega", " ", " ", "OK", NumEntregaCartao.ToString(), Now.ToShortDateString() & " " & Now.ToShortTimeString, Pedido._id, " ", Pedido._id, False, " ")
                                     DataGridView1.Rows(DataGridView1.RowCount - 1).DefaultCellStyle.BackColor = Color.Red
 
                                     DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
@@ -525,7 +525,7 @@ Partial Public Class Form1
                                 ' For orders that are not imported, the detail is fetched only to
                                 ' write a reason file. Nothing is recorded locally and nothing is
                                 ' accepted.
-                                Dim ClientRota2 As RestClient = New RestClient("https://api-parceiros.anota.ai/partnerauth/ping/get/" & Pdidos._id.Trim)
+                                Dim ClientRota2 As RestClient = New RestClient("https://api-parceiros.anota.ai/partnerauth/ping/get/" & Pedido._id.Trim)
                                 Dim Requestrota2 As New RestRequest(Method.GET)
                                 Requestrota2.AddHeader("Authorization", VAnotaAiToken)
                                 Requestrota2.AddHeader("Content-Type", "application/x-www-form-urlencoded")
@@ -556,7 +556,7 @@ Partial Public Class Form1
                                             ' The file is named PedidoNaoProcessado_<id>.Json and
                                             ' opened in append mode, so each poll that skips the
                                             ' order adds a line.
-                                            Using writer As StreamWriter = New StreamWriter(Application.StartupPath & "\AnotaAi\PedidoNaoProcessado_" & Pdidos._id.Trim & ".Json", True)
+                                            Using writer As StreamWriter = New StreamWriter(Application.StartupPath & "\AnotaAi\PedidoNaoProcessado_" & Pedido._id.Trim & ".Json", True)
                                                 writer.WriteLine(Newtonsoft.Json.JsonConvert.SerializeObject(PedidoAnotaAi))
                                                 writer.Close()
                                             End Using
@@ -567,7 +567,7 @@ Partial Public Class Form1
                                         End If
 
                                         If Directory.Exists(Application.StartupPath & "\AnotaAi") Then
-                                            Using writer As StreamWriter = New StreamWriter(Application.StartupPath & "\AnotaAi\PedidoNaoProcessado_" & Pdidos._id.Trim & ".Json", True)
+                                            Using writer As StreamWriter = New StreamWriter(Application.StartupPath & "\AnotaAi\PedidoNaoProcessado_" & Pedido._id.Trim & ".Json", True)
                                                 writer.WriteLine(Responserota2.Content)
                                                 writer.Close()
                                             End Using
@@ -578,7 +578,7 @@ Partial Public Class Form1
 
                                 ' The whole list response is appended to every skipped-order row,
                                 ' not only this order's entry.
-                                DataGridRequisicao.Rows.Add("AnotaAi", Now.ToShortDateString & " " & Now.ToShortTimeString, "Pedido: " & mCstr(Pdidos._id) & " - Não Integrado - Status=" & mCstr(Pdidos.check) & "  -  " & IIf(RetPed, "Já Cadastrado Anteriormente", "") & "  -  " & IIf(RetPedExcluido, "Já Excluido Anteriormente", "") & Responserota.Content)
+                                DataGridRequisicao.Rows.Add("AnotaAi", Now.ToShortDateString & " " & Now.ToShortTimeString, "Pedido: " & mCstr(Pedido._id) & " - Não Integrado - Status=" & mCstr(Pedido.check) & "  -  " & IIf(RetPed, "Já Cadastrado Anteriormente", "") & "  -  " & IIf(RetPedExcluido, "Já Excluido Anteriormente", "") & Responserota.Content)
                                 DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                                 Refresh()
                             End If

@@ -526,21 +526,21 @@ ProcessaStatus:
                                                                             Me.Refresh()
                                                                             ExibeEntrega(DataGridView1.CurrentRow.Index)
 
-                                                                            Dim xIFooodMerchant As New IFood
-                                                                            xIFooodMerchant.Arquivo = mCstr(r.id).Trim
-                                                                            xIFooodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
-                                                                            xIFooodMerchant.Motivo = ""
-                                                                            xIFooodMerchant.NumEntrega = xentrega.Mesa
-                                                                            xIFooodMerchant.PastaLeitura = ""
-                                                                            xIFooodMerchant.Situacao = "T"
-                                                                            xIFooodMerchant.IdEntrega = 0
-                                                                            xIFooodMerchant.AppDelivery = "H"
-                                                                            xIFooodMerchant.Code = r.orderId.Trim
-                                                                            xIFooodMerchant.IdDelivery = order.id.Trim
-                                                                            xIFooodMerchant.IdPedidoIFood = order.id.Trim
-                                                                            xIFooodMerchant.TipoLcto = "T"
-                                                                            xIFooodMerchant.JSon = ArqJson
-                                                                            xIFooodMerchant.InsereIFood(xIFooodMerchant)
+                                                                            Dim xIFoodMerchant As New IFood
+                                                                            xIFoodMerchant.Arquivo = mCstr(r.id).Trim
+                                                                            xIFoodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
+                                                                            xIFoodMerchant.Motivo = ""
+                                                                            xIFoodMerchant.NumEntrega = xentrega.Mesa
+                                                                            xIFoodMerchant.PastaLeitura = ""
+                                                                            xIFoodMerchant.Situacao = "T"
+                                                                            xIFoodMerchant.IdEntrega = 0
+                                                                            xIFoodMerchant.AppDelivery = "H"
+                                                                            xIFoodMerchant.Code = r.orderId.Trim
+                                                                            xIFoodMerchant.IdDelivery = order.id.Trim
+                                                                            xIFoodMerchant.IdPedidoIFood = order.id.Trim
+                                                                            xIFoodMerchant.TipoLcto = "T"
+                                                                            xIFoodMerchant.JSon = ArqJson
+                                                                            xIFoodMerchant.InsereIFood(xIFoodMerchant)
 
 
                                                                             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
@@ -582,21 +582,21 @@ ProcessaStatus:
                                                                             End If
 
 
-                                                                            Dim xIFooodMerchant As New IFood
-                                                                            xIFooodMerchant.Arquivo = mCstr(r.id).Trim
-                                                                            xIFooodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
-                                                                            xIFooodMerchant.Motivo = ""
-                                                                            xIFooodMerchant.NumEntrega = Ln
-                                                                            xIFooodMerchant.PastaLeitura = ""
-                                                                            xIFooodMerchant.Situacao = "T"
-                                                                            xIFooodMerchant.IdEntrega = mCint(Iln, 0)
-                                                                            xIFooodMerchant.AppDelivery = "H"
-                                                                            xIFooodMerchant.Code = r.orderId.Trim
-                                                                            xIFooodMerchant.IdDelivery = order.id.Trim
-                                                                            xIFooodMerchant.IdPedidoIFood = order.id.Trim
-                                                                            xIFooodMerchant.TipoLcto = "E"
-                                                                            xIFooodMerchant.JSon = ArqJson
-                                                                            xIFooodMerchant.InsereIFood(xIFooodMerchant)
+                                                                            Dim xIFoodMerchant As New IFood
+                                                                            xIFoodMerchant.Arquivo = mCstr(r.id).Trim
+                                                                            xIFoodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
+                                                                            xIFoodMerchant.Motivo = ""
+                                                                            xIFoodMerchant.NumEntrega = Ln
+                                                                            xIFoodMerchant.PastaLeitura = ""
+                                                                            xIFoodMerchant.Situacao = "T"
+                                                                            xIFoodMerchant.IdEntrega = mCint(Iln, 0)
+                                                                            xIFoodMerchant.AppDelivery = "H"
+                                                                            xIFoodMerchant.Code = r.orderId.Trim
+                                                                            xIFoodMerchant.IdDelivery = order.id.Trim
+                                                                            xIFoodMerchant.IdPedidoIFood = order.id.Trim
+                                                                            xIFoodMerchant.TipoLcto = "E"
+                                                                            xIFoodMerchant.JSon = ArqJson
+                                                                            xIFoodMerchant.InsereIFood(xIFoodMerchant)
 
                                                                             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                                                                             Dim ClientIf As New RestClient("https://merchant-api.ifood.com.br/order/v1.0/orders/" & mCstr(r.orderId.Trim) & "/confirm")
@@ -626,19 +626,19 @@ ProcessaStatus:
                                                                     DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                                     Me.Refresh()
 
-                                                                    Dim xIFooodMerchant As New IFood
-                                                                    xIFooodMerchant.Arquivo = mCstr(r.id).Trim
-                                                                    xIFooodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
-                                                                    xIFooodMerchant.Motivo = "Pedido Rejeitado Com Senha Pelo Operador"
-                                                                    xIFooodMerchant.NumEntrega = 0
-                                                                    xIFooodMerchant.PastaLeitura = ""
-                                                                    xIFooodMerchant.Situacao = "R"
-                                                                    xIFooodMerchant.IdEntrega = 0
-                                                                    xIFooodMerchant.AppDelivery = "H"
-                                                                    xIFooodMerchant.Code = r.orderId.Trim
-                                                                    xIFooodMerchant.IdDelivery = mCstr(order.id.Trim)
-                                                                    xIFooodMerchant.IdPedidoIFood = mCstr(order.id.Trim)
-                                                                    xIFooodMerchant.InsereIFood(xIFooodMerchant)
+                                                                    Dim xIFoodMerchant As New IFood
+                                                                    xIFoodMerchant.Arquivo = mCstr(r.id).Trim
+                                                                    xIFoodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToShortTimeString
+                                                                    xIFoodMerchant.Motivo = "Pedido Rejeitado Com Senha Pelo Operador"
+                                                                    xIFoodMerchant.NumEntrega = 0
+                                                                    xIFoodMerchant.PastaLeitura = ""
+                                                                    xIFoodMerchant.Situacao = "R"
+                                                                    xIFoodMerchant.IdEntrega = 0
+                                                                    xIFoodMerchant.AppDelivery = "H"
+                                                                    xIFoodMerchant.Code = r.orderId.Trim
+                                                                    xIFoodMerchant.IdDelivery = mCstr(order.id.Trim)
+                                                                    xIFoodMerchant.IdPedidoIFood = mCstr(order.id.Trim)
+                                                                    xIFoodMerchant.InsereIFood(xIFoodMerchant)
                                                                     CancelarEntrega(DataGridView1.CurrentRow.Index, "Pedido Rejeitado Com Senha Pelo Operador", "IFoodMerchant", False, False, "509")
                                                                 End If
                                                             Else
@@ -649,18 +649,18 @@ ProcessaStatus:
                                                                 DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                                 Me.Refresh()
 
-                                                                Dim xIFooodMerchant As New IFood
-                                                                xIFooodMerchant.Arquivo = mCstr(r.id).Trim
-                                                                xIFooodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
-                                                                xIFooodMerchant.Motivo = TextoCliente
-                                                                xIFooodMerchant.NumEntrega = 0
-                                                                xIFooodMerchant.PastaLeitura = ""
-                                                                xIFooodMerchant.Situacao = "R"
-                                                                xIFooodMerchant.IdEntrega = 0
-                                                                xIFooodMerchant.AppDelivery = "H"
-                                                                xIFooodMerchant.IdDelivery = mCstr(order.id.Trim)
-                                                                xIFooodMerchant.IdPedidoIFood = mCstr(order.id.Trim)
-                                                                xIFooodMerchant.InsereIFood(xIFooodMerchant)
+                                                                Dim xIFoodMerchant As New IFood
+                                                                xIFoodMerchant.Arquivo = mCstr(r.id).Trim
+                                                                xIFoodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
+                                                                xIFoodMerchant.Motivo = TextoCliente
+                                                                xIFoodMerchant.NumEntrega = 0
+                                                                xIFoodMerchant.PastaLeitura = ""
+                                                                xIFoodMerchant.Situacao = "R"
+                                                                xIFoodMerchant.IdEntrega = 0
+                                                                xIFoodMerchant.AppDelivery = "H"
+                                                                xIFoodMerchant.IdDelivery = mCstr(order.id.Trim)
+                                                                xIFoodMerchant.IdPedidoIFood = mCstr(order.id.Trim)
+                                                                xIFoodMerchant.InsereIFood(xIFoodMerchant)
 
                                                                 CancelarEntrega(DataGridView1.CurrentRow.Index, TextoCliente, "IFoodMerchant", False, False, CodCliente)
 
@@ -707,21 +707,21 @@ ProcessaStatus:
                                                     DataGridView1.CurrentCell = DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                                     Me.Refresh()
 
-                                                    Dim xIFooodMerchant As New IFood
-                                                    xIFooodMerchant.Arquivo = mCstr(r.id).Trim
-                                                    xIFooodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
-                                                    xIFooodMerchant.Motivo = ""
-                                                    xIFooodMerchant.NumEntrega = DetEntrega.NUMERO
-                                                    xIFooodMerchant.PastaLeitura = ""
-                                                    xIFooodMerchant.Situacao = "N"
-                                                    xIFooodMerchant.IdEntrega = DetEntrega.IDENTREGA
-                                                    xIFooodMerchant.AppDelivery = "H"
-                                                    xIFooodMerchant.Code = r.orderId.Trim
-                                                    xIFooodMerchant.IdDelivery = Neg.metadata.disputeId.Trim
-                                                    xIFooodMerchant.IdPedidoIFood = Neg.metadata.disputeId.Trim
-                                                    xIFooodMerchant.TipoLcto = "T"
-                                                    xIFooodMerchant.JSon = JsonConvert.SerializeObject(r)
-                                                    xIFooodMerchant.InsereIFood(xIFooodMerchant)
+                                                    Dim xIFoodMerchant As New IFood
+                                                    xIFoodMerchant.Arquivo = mCstr(r.id).Trim
+                                                    xIFoodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
+                                                    xIFoodMerchant.Motivo = ""
+                                                    xIFoodMerchant.NumEntrega = DetEntrega.NUMERO
+                                                    xIFoodMerchant.PastaLeitura = ""
+                                                    xIFoodMerchant.Situacao = "N"
+                                                    xIFoodMerchant.IdEntrega = DetEntrega.IDENTREGA
+                                                    xIFoodMerchant.AppDelivery = "H"
+                                                    xIFoodMerchant.Code = r.orderId.Trim
+                                                    xIFoodMerchant.IdDelivery = Neg.metadata.disputeId.Trim
+                                                    xIFoodMerchant.IdPedidoIFood = Neg.metadata.disputeId.Trim
+                                                    xIFoodMerchant.TipoLcto = "T"
+                                                    xIFoodMerchant.JSon = JsonConvert.SerializeObject(r)
+                                                    xIFoodMerchant.InsereIFood(xIFoodMerchant)
 
 
                                                     Dim respNegociacao As DialogResult = New FrmNegociacao With {.ObjNegociacao = Neg}.ShowDialog(Me)
@@ -1064,12 +1064,12 @@ ProcessaStatus:
                                                         End If
                                                         If CancelarEntrega(row3.Index, motivo, "IFoodMerchant", True, True, ent) Then
 
-                                                            Dim xIFooodMerchant As New IFood
-                                                            xIFooodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
-                                                            xIFooodMerchant.Situacao = "C"
-                                                            xIFooodMerchant.AppDelivery = "H"
-                                                            xIFooodMerchant.IdDelivery = mCstr(r.id.Trim)
-                                                            If xIFooodMerchant.AtualizarIFood(xIFooodMerchant) Then
+                                                            Dim xIFoodMerchant As New IFood
+                                                            xIFoodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
+                                                            xIFoodMerchant.Situacao = "C"
+                                                            xIFoodMerchant.AppDelivery = "H"
+                                                            xIFoodMerchant.IdDelivery = mCstr(r.id.Trim)
+                                                            If xIFoodMerchant.AtualizarIFood(xIFoodMerchant) Then
                                                                 InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Orders v1.0-" & MerchantsId, 3, "Cancelada IFood", "", mCstr(r.orderId).Trim, "Status", "", "OK", "", "", "", "", "", "", "", "", "", "")
                                                             End If
                                                             row3.Cells(2).Value = "Cancelada"
@@ -1161,12 +1161,12 @@ ProcessaStatus:
                                                                         End If
                                                                     End If
 
-                                                                    Dim xIFooodMerchant As New IFood
-                                                                    xIFooodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
-                                                                    xIFooodMerchant.Situacao = "C"
-                                                                    xIFooodMerchant.AppDelivery = "H"
-                                                                    xIFooodMerchant.IdDelivery = mCstr(r.orderId.Trim)
-                                                                    If xIFooodMerchant.AtualizarIFood(xIFooodMerchant) Then
+                                                                    Dim xIFoodMerchant As New IFood
+                                                                    xIFoodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
+                                                                    xIFoodMerchant.Situacao = "C"
+                                                                    xIFoodMerchant.AppDelivery = "H"
+                                                                    xIFoodMerchant.IdDelivery = mCstr(r.orderId.Trim)
+                                                                    If xIFoodMerchant.AtualizarIFood(xIFoodMerchant) Then
                                                                         InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Orders v1.0-" & MerchantsId, 3, "Cancelada Consumidor", "", mCstr(r.orderId).Trim, "Status", "", "OK", "", "", "", "", "", "", "", "", "", "")
                                                                     End If
                                                                     row3.Cells(2).Value = "Cancelada"
@@ -1214,12 +1214,12 @@ ProcessaStatus:
                                                     If xentrega.IDENTREGA > 0 Then
 
 
-                                                        Dim xIFooodMerchant As New IFood
-                                                        xIFooodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
-                                                        xIFooodMerchant.Situacao = "C"
-                                                        xIFooodMerchant.AppDelivery = "H"
-                                                        xIFooodMerchant.IdDelivery = mCstr(r.id.Trim)
-                                                        If xIFooodMerchant.AtualizarIFood(xIFooodMerchant) Then
+                                                        Dim xIFoodMerchant As New IFood
+                                                        xIFoodMerchant.DataEfetivacao = Now.ToShortDateString & " " & Now.ToLongTimeString
+                                                        xIFoodMerchant.Situacao = "C"
+                                                        xIFoodMerchant.AppDelivery = "H"
+                                                        xIFoodMerchant.IdDelivery = mCstr(r.id.Trim)
+                                                        If xIFoodMerchant.AtualizarIFood(xIFoodMerchant) Then
                                                             InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Orders v1.0-" & MerchantsId, 3, "Cancelada Consumidor", "", mCstr(r.orderId).Trim, "Status", "", "OK", "", "", "", "", "", "", "", "", "", "")
                                                         End If
                                                         row3.Cells(2).Value = "Cancelada"
@@ -1257,11 +1257,11 @@ ProcessaStatus:
                                         Dim iFiles As Integer = 0
                                         While True
 
-                                            Dim ListaIdsFinalzados As New List(Of IFoodMerchantAPI.Events)
+                                            Dim ListaIdsFinalizados As New List(Of IFoodMerchantAPI.Events)
                                             Dim QtLista As Integer = 0
 
                                             For r1 As Integer = iFiles To ListaIds.Count - 1
-                                                ListaIdsFinalzados.Add(ListaIds(r1))
+                                                ListaIdsFinalizados.Add(ListaIds(r1))
                                                 QtLista = QtLista + 1
                                                 iFiles = iFiles + 1
                                                 If QtLista > 1900 Then
@@ -1269,7 +1269,7 @@ ProcessaStatus:
                                                 End If
                                             Next
 
-                                            If ListaIdsFinalzados.Count <= 0 Then
+                                            If ListaIdsFinalizados.Count <= 0 Then
                                                 Exit While
                                             End If
 
@@ -1277,7 +1277,7 @@ ProcessaStatus:
                                             Dim requestAck As New RestRequest(Method.POST)
                                             requestAck.AddHeader("Authorization", "Bearer " & XTokenIFoodMerchant.accessToken)
                                             requestAck.AddHeader("Content-Type", "application/json")
-                                            requestAck.AddParameter("application/json", JsonConvert.SerializeObject(ListaIdsFinalzados), ParameterType.RequestBody)
+                                            requestAck.AddParameter("application/json", JsonConvert.SerializeObject(ListaIdsFinalizados), ParameterType.RequestBody)
                                             Dim responseAck As IRestResponse = clientAck.Execute(requestAck)
                                             If responseAck.StatusCode >= 200 And responseAck.StatusCode <= 205 Then
                                                 InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Orders v1.0-" & MerchantsId, 5, "events", "", "acknowledgment", "acknowledgment", "", "OK", "status", "", responseAck.StatusCode.ToString, "", "", "", "", "", "", "")

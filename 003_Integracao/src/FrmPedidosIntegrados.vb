@@ -38,59 +38,59 @@ Public Class FrmPedidosIntegrados
             Using readerGrid As SqlDataReader = mcmb.ExecuteReader
                 If readerGrid.HasRows Then
                     Do While readerGrid.Read
-                        Dim mPataforma As String = ""
+                        Dim mPlataforma As String = ""
                         Dim mSituacao As String = ""
 
                         ' An App code not listed here leaves the platform column blank.
                         Select Case mCstr(readerGrid("App"))
                             Case "H"
-                                mPataforma = "IFoodMerchant"
+                                mPlataforma = "IFoodMerchant"
                             Case "N"
-                                mPataforma = "Neemo"
+                                mPlataforma = "Neemo"
                             Case "A"
-                                mPataforma = "Melrelio"
+                                mPlataforma = "Melrelio"
                             Case "C"
-                                mPataforma = "ZENVAFEN"
+                                mPlataforma = "ZENVAFEN"
                             Case "W"
-                                mPataforma = "Wabiz"
+                                mPlataforma = "Wabiz"
                             Case "O"
-                                mPataforma = "FoodCrowd"
+                                mPlataforma = "FoodCrowd"
                             Case "D"
-                                mPataforma = "Delivery Direto"
+                                mPlataforma = "Delivery Direto"
                             Case "U"
-                                mPataforma = "UberEats"
+                                mPlataforma = "UberEats"
                             Case "R"
-                                mPataforma = "UaiRango"
+                                mPlataforma = "UaiRango"
                             Case "M"
-                                mPataforma = "Delivery Much"
+                                mPlataforma = "Delivery Much"
                             Case "B"
-                                mPataforma = "ByFood"
+                                mPlataforma = "ByFood"
                             Case "Z"
-                                mPataforma = "PediZap"
+                                mPlataforma = "PediZap"
                             Case "T"
-                                mPataforma = "AnotaAi"
+                                mPlataforma = "AnotaAi"
                             Case "X"
-                                mPataforma = "Rappi"
+                                mPlataforma = "Rappi"
                             Case "Q"
-                                mPataforma = "ELREBEX"
+                                mPlataforma = "ELREBEX"
                             Case "L"
-                                mPataforma = "PedZap"
+                                mPlataforma = "PedZap"
                             Case "Y"
-                                mPataforma = "Foody Delivery"
+                                mPlataforma = "Foody Delivery"
                             Case "F"
-                                mPataforma = "AiqFome"
+                                mPlataforma = "AiqFome"
                             Case "G"
-                                mPataforma = "PedeAgora"
+                                mPlataforma = "PedeAgora"
                             Case "E"
-                                mPataforma = "OiMenu"
+                                mPlataforma = "OiMenu"
                             Case "K"
-                                mPataforma = "GloriaFood"
+                                mPlataforma = "GloriaFood"
                             Case "J"
-                                mPataforma = "Meu Cardapio"
+                                mPlataforma = "Meu Cardapio"
                             Case "S"
-                                mPataforma = "Americanas"
+                                mPlataforma = "Americanas"
                             Case "V"
-                                mPataforma = "Goomer"
+                                mPlataforma = "Goomer"
                         End Select
                         ' Both T and P are shown as Integrada. A code not listed here leaves the
                         ' status blank.
@@ -116,7 +116,7 @@ Public Class FrmPedidosIntegrados
                         ' ToLongTimeString keeps the seconds, so orders within the same minute can
                         ' be told apart.
                         DataGridView1.Rows.Add(CDate(readerGrid("DataEfetivacao")).ToShortDateString + " " + CDate(readerGrid("DataEfetivacao")).ToLongTimeString,
-                                               mPataforma, mSituacao, mCint(readerGrid("NumEntrega"), 0), mCstr(readerGrid("IdDelivery")), mCstr(readerGrid("Motivo")))
+                                               mPlataforma, mSituacao, mCint(readerGrid("NumEntrega"), 0), mCstr(readerGrid("IdDelivery")), mCstr(readerGrid("Motivo")))
                     Loop
                 End If
             End Using

@@ -357,9 +357,9 @@ Public Class ItemPadrao
                                 ' 0.5) and quarters (4 × 0.25) reach it exactly. Fractions still
                                 ' open when the list ends keep their own prices.
                                 If QtdeSomada >= 0.96 Then
-                                    For Each regContadot In RelacaoContadorComQtdeMenor
+                                    For Each regContador In RelacaoContadorComQtdeMenor
                                         Dim ItemMaior = New CobrarPrecoDaMaior
-                                        ItemMaior.Contador = regContadot
+                                        ItemMaior.Contador = regContador
                                         ItemMaior.CobrarPrecoDaMaior = True
                                         ItemMaior.PrecoMaior = ValorMaior
                                         RelacaoMaiores.Add(ItemMaior)

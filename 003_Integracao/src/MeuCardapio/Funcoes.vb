@@ -14,8 +14,8 @@ Public Class Funcoes
         Dim TrechosParaReplace As New List(Of String)
         ' Line breaks are removed only for this parse. The replacements below work on the original
         ' text, line breaks included.
-        Dim TAllDAdos = JsonConvert.DeserializeObject(ArqJSon.Replace(vbCrLf, ""))
-        For Each r In TAllDAdos
+        Dim TodosDados = JsonConvert.DeserializeObject(ArqJSon.Replace(vbCrLf, ""))
+        For Each r In TodosDados
             Dim TraDados() = Split(r.ToString(), "{")
             For I = 0 To TraDados.Length - 1
                 Dim TraDados2() = Split(TraDados(I), ":")

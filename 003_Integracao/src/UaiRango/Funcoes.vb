@@ -19,7 +19,7 @@ Public Class Funcoes
             Dim vNomeFinaliza As String = ""
             Dim VAchouTroco As Boolean = False
             Dim Vind, k, vItem As Integer
-            Dim vCOntador As Double
+            Dim vContador As Double
             Dim VquantInd As Double
             Dim vLista As New List(Of String)
             Dim vMonta As String
@@ -184,7 +184,7 @@ Public Class Funcoes
             ' This second pass builds the kitchen lines. The counters are reset for every product,
             ' so line numbers restart at 1 for each product.
             For Each vPro In XPedido.produtos
-                vCOntador = 0
+                vContador = 0
                 k = 0
                 vItem = 0
                 Dim vQuantPizza As Double = 0
@@ -319,7 +319,7 @@ Public Class Funcoes
                     xMo.WINVIDEO = ""
                     xMo.DESCRITIVO = vPro.nome
                     xMo.INDICEAGRU = Chr(Vind)
-                    vCOntador = vCOntador + xMo.QUANT
+                    vContador = vContador + xMo.QUANT
 
                     If vPro.adicionais IsNot Nothing Then
                         For Each adic In vPro.adicionais
@@ -381,16 +381,16 @@ Public Class Funcoes
                                 xMo1.WINVIDEO = ""
                                 xMo1.DESCRITIVO = mCstr(adic.nome)
                                 xMo1.INDICEAGRU = Chr(Vind)
-                                vCOntador = vCOntador + xMo.QUANT
+                                vContador = vContador + xMo.QUANT
                                 ' Add-on lines enter TMoventra before the main line they belong
                                 ' to. The main line is only added after the add-on loop.
                                 TMoventra.Add(xMo1)
 
                                 ' Once the quantity gathered under the current letter reaches
                                 ' 0.96, the next line starts a new group.
-                                If vCOntador >= 0.96 Then
+                                If vContador >= 0.96 Then
                                     Vind = Vind + 1
-                                    vCOntador = 0
+                                    vContador = 0
                                 End If
                             Else
 
@@ -404,9 +404,9 @@ Public Class Funcoes
                         Next
                     End If
                     TMoventra.Add(xMo)
-                    If vCOntador >= 0.96 Then
+                    If vContador >= 0.96 Then
                         Vind = Vind + 1
-                        vCOntador = 0
+                        vContador = 0
                     End If
 
                     ' This adds the second half of a half-and-half order. It gets the same price,
@@ -463,12 +463,12 @@ Public Class Funcoes
                         xMo1.WINVIDEO = ""
                         xMo1.DESCRITIVO = mCstr(vPro.nome)
                         xMo1.INDICEAGRU = Chr(Vind)
-                        vCOntador = vCOntador + xMo.QUANT
+                        vContador = vContador + xMo.QUANT
 
                         TMoventra.Add(xMo1)
-                        If vCOntador >= 0.96 Then
+                        If vContador >= 0.96 Then
                             Vind = Vind + 1
-                            vCOntador = 0
+                            vContador = 0
                         End If
 
                     End If

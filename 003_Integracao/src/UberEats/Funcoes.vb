@@ -526,10 +526,10 @@ Public Class Funcoes
 
                         If Not itens.selected_modifier_groups Is Nothing AndAlso itens.selected_modifier_groups.Count > 0 Then
 
-                            For Each selected_modifier_groupss As ModifierGroup In itens.selected_modifier_groups
-                                If Not selected_modifier_groupss.selected_items Is Nothing AndAlso selected_modifier_groupss.selected_items.Count > 0 Then
+                            For Each grupoModificador As ModifierGroup In itens.selected_modifier_groups
+                                If Not grupoModificador.selected_items Is Nothing AndAlso grupoModificador.selected_items.Count > 0 Then
 
-                                    For Each selected_items As item In selected_modifier_groupss.selected_items
+                                    For Each selected_items As item In grupoModificador.selected_items
                                         Dim tProdMix As New ProdutoTaltatix
 
                                         If RetornaSomenteNumero(selected_items.external_data).Length > 0 Then
