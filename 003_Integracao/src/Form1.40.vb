@@ -151,15 +151,15 @@ Partial Public Class Form1
                     If IFoodWabiz.PastaLeitura.Trim.Length > 0 Then
                         ' Each call logs in with the stored email and password to get a new bearer
                         ' token before the status request.
-                        Dim Clientr As New RestClient("https://delivery.wabiz.com.br/api/v1/")
-                        Dim Requestr As New RestRequest(Method.POST)
-                        Requestr.Resource = "token"
-                        Requestr.AddHeader("Accept", "application/json")
-                        Requestr.AddHeader("Content-Type", "application/x-www-form-urlencoded")
-                        Requestr.AddParameter("grant_type", "password")
-                        Requestr.AddParameter("username", VEmailLoginWabiz)
-                        Requestr.AddParameter("password", VSenhaLoginWabiz)
-                        Dim response As IRestResponse = Clientr.Execute(Requestr)
+                        Dim ClientAuth As New RestClient("https://delivery.wabiz.com.br/api/v1/")
+                        Dim RequestAuth As New RestRequest(Method.POST)
+                        RequestAuth.Resource = "token"
+                        RequestAuth.AddHeader("Accept", "application/json")
+                        RequestAuth.AddHeader("Content-Type", "application/x-www-form-urlencoded")
+                        RequestAuth.AddParameter("grant_type", "password")
+                        RequestAuth.AddParameter("username", VEmailLoginWabiz)
+                        RequestAuth.AddParameter("password", VSenhaLoginWabiz)
+                        Dim response As IRestResponse = ClientAuth.Execute(RequestAuth)
                         If response.StatusCode = HttpStatusCode.OK Then
                             Dim ReturnData As New Wabiz.RetornoToken
                             ReturnData = JsonConvert.DeserializeObject(Of Wabiz.RetornoToken)(response.Content)
@@ -214,12 +214,12 @@ Partial Public Class Form1
                 IFoodZENVAFEN = IFoodZENVAFEN.RetornaIFood("", DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim(), "C", "", "")
                 If Not IFoodZENVAFEN Is Nothing Then
                     Dim Cliente As New RestClient("https://api.ccmpedidoonline.com.br/wsccm.php?token=" + VCCMToken + "&funcao=updateStatus&pedido=" + DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim + "&valor=5")
-                    Dim Requesta As New RestRequest(Method.GET)
-                    Dim responsea As IRestResponse = Cliente.Execute(Requesta)
-                    If responsea.StatusCode >= 200 And responsea.StatusCode <= 205 Then
+                    Dim Request As New RestRequest(Method.GET)
+                    Dim response As IRestResponse = Cliente.Execute(Request)
+                    If response.StatusCode >= 200 And response.StatusCode <= 205 Then
                         ' Success needs both a status from 200 to 205 and a body of exactly "OK"
                         ' or "{OK}". Any other body sets Sair False.
-                        If responsea.Content = "OK" Or responsea.Content = "{OK}" Then
+                        If response.Content = "OK" Or response.Content = "{OK}" Then
                             DataGridView1.Rows(Indice).DefaultCellStyle.BackColor = Color.Lime
                             DataGridView1.Rows(Indice).Cells(2).Value = "Expedida"
                             Refresh()
@@ -238,10 +238,10 @@ Partial Public Class Form1
                             Sair = True
                             ' The customer notice is sent after the local save. Its result does
                             ' not change Sair.
-                            Dim Clientea1 As New RestClient("https://api.ccmpedidoonline.com.br/wsccm.php?token=" + VCCMToken + "&funcao=pushCliente&msgPush=Pedido Pronto e Enviado - Bon Apetit&titulo=Pedido Pronto e Enviado - " + DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim + "&codCliente=" + IFoodZENVAFEN.PastaLeitura)
-                            Dim Requestd As New RestRequest(Method.GET)
-                            Dim responsef As IRestResponse = Clientea1.Execute(Requestd)
-                            If responsef.StatusCode >= 200 And responsef.StatusCode <= 205 Then
+                            Dim ClientPush As New RestClient("https://api.ccmpedidoonline.com.br/wsccm.php?token=" + VCCMToken + "&funcao=pushCliente&msgPush=Pedido Pronto e Enviado - Bon Apetit&titulo=Pedido Pronto e Enviado - " + DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim + "&codCliente=" + IFoodZENVAFEN.PastaLeitura)
+                            Dim RequestPush As New RestRequest(Method.GET)
+                            Dim responsePush As IRestResponse = ClientPush.Execute(RequestPush)
+                            If responsePush.StatusCode >= 200 And responsePush.StatusCode <= 205 Then
                             End If
                         Else
                             Sair = False
@@ -559,12 +559,12 @@ Partial Public Class Form1
             ElseIf NomeDelivery = "ByFood" And VTokenByFood.Trim.Length > 0 Then
                 ' This is the same endpoint as the "PedeAgora" branch. Only the token and the
                 ' saved AppDelivery ("B" here, "G" there) differ.
-                Dim ClienteA As New RestClient("https://byfood.com.br/api/orders/" + DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim + "/statuses/dispatch.json")
-                Dim RequestA As New RestRequest(Method.POST)
-                RequestA.AddHeader("Authorization", "Bearer " + VTokenByFood)
+                Dim Cliente As New RestClient("https://byfood.com.br/api/orders/" + DataGridView1.Rows(Indice).Cells(10).Value.ToString.Trim + "/statuses/dispatch.json")
+                Dim Request As New RestRequest(Method.POST)
+                Request.AddHeader("Authorization", "Bearer " + VTokenByFood)
 
-                Dim responseA As IRestResponse = ClienteA.Execute(RequestA)
-                If responseA.StatusCode >= 200 And responseA.StatusCode <= 205 Then
+                Dim response As IRestResponse = Cliente.Execute(Request)
+                If response.StatusCode >= 200 And response.StatusCode <= 205 Then
                     DataGridView1.Rows(Indice).DefaultCellStyle.BackColor = Color.Lime
                     DataGridView1.Rows(Indice).Cells(2).Value = "Expedida"
                     Refresh()

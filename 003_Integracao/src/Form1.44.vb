@@ -203,9 +203,9 @@ Partial Public Class Form1
                                                         If UserCom.user.companies.Count > 0 Then
                                                             ' Only the first company id in the token claim is
                                                             ' used as the target company.
-                                                            Dim clientl = New RestClient("https://api.deliverymuch.com.br/companies/" & UserCom.user.companies(0).ToString.Trim & "/offline-orders")
-                                                            Dim requestl = New RestRequest(Method.POST)
-                                                            requestl.AddHeader("Authorization", "Bearer " & TokenDel.access_token)
+                                                            Dim clientPedido = New RestClient("https://api.deliverymuch.com.br/companies/" & UserCom.user.companies(0).ToString.Trim & "/offline-orders")
+                                                            Dim requestPedido = New RestRequest(Method.POST)
+                                                            requestPedido.AddHeader("Authorization", "Bearer " & TokenDel.access_token)
                                                             Dim XPedidoLog As New DeliveryMuch.PedidoLogistica
                                                             Dim xendereco As New DeliveryMuch.Address
                                                             Dim xcliente As New DeliveryMuch.customer
@@ -236,9 +236,9 @@ Partial Public Class Form1
                                                             XPedidoLog.preparation_time = 10
                                                             XPedidoLog.subtotal = Xentrega.SUBTOTAL
                                                             XPedidoLog.title = "Produtos"
-                                                            requestl.AddParameter("application/json", JsonConvert.SerializeObject(XPedidoLog), ParameterType.RequestBody)
-                                                            Dim restResponsel = clientl.Execute(requestl)
-                                                            If restResponsel.StatusCode >= 200 And restResponsel.StatusCode <= 205 Then
+                                                            requestPedido.AddParameter("application/json", JsonConvert.SerializeObject(XPedidoLog), ParameterType.RequestBody)
+                                                            Dim restResponsePedido = clientPedido.Execute(requestPedido)
+                                                            If restResponsePedido.StatusCode >= 200 And restResponsePedido.StatusCode <= 205 Then
                                                                 DataGridView1.Rows(XCont2).Cells(2).Value = "Logistica" : Me.Refresh()
                                                                 Dim XIFood As New IFood
                                                                 With XIFood
