@@ -6,19 +6,6 @@ Imports RestSharp
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Dim StatusDeliveryDiretoWaiting As String = "WAITING"
-    Dim StatusDeliveryDiretoAprovado As String = "APPROVED"
-
-    Dim StatusDeliveryDiretoDONE As String = "DONE"
-    Dim StatusDeliveryDiretoIN_TRANSIT As String = "IN_TRANSIT"
-
-    Dim StatusDeliveryDiretoHIDDEN As String = "HIDDEN"
-    Dim StatusDeliveryDiretoREJECTED As String = "REJECTED"
-
-
-    Dim StatusDeliveryDiretoWARNING As String = "WARNING"
-
-
     Public TokenRappi As String = ""
 
     Public TokenAmericanas As String = ""
@@ -38,8 +25,6 @@ Partial Public Class Form1
     Public XTokenMeuCardapio As New MeuCardapio.Token
     Public XTokenStoreAPI As New DeliveryDiretoNovo.Token
     Public XTokenAdminAPI As New DeliveryDiretoNovo.Token
-
-    Private br As Boolean
 
     Public Sub New()
 

@@ -9,24 +9,11 @@ Public Class Funcoes
 
         Dim Fin As String = ""
         Dim FINNFE As String = ""
-        Dim Classistema As String = ""
-        Dim ClasProd As String = ""
-        Dim ClassificCodBarra As String = ""
-        Dim VaTroco As String = ""
-        Dim PTOBS As String = ""
-        Dim PTCODOBS As String = ""
-        Dim PTPROMO As Double = 0
 
 
         Dim Fone As String = ""
-        Dim VaFIADO As Boolean = False
         Dim VaPAGO As Boolean = False
-        Dim VaSuprimento As Boolean = False
-        Dim Vafaturar As Boolean = False
         Dim DescontoItens As Double = 0
-        Dim QuantidadeIgualMesclar As Double = 0
-        Dim VendaPizza As Boolean = False
-        Dim QuantidadePizza As Integer = 0
 
         Try
 
