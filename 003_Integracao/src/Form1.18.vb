@@ -992,8 +992,8 @@ Partial Public Class Form1
                             ' to 48, DESCONTO is 3 and SUBTOTAL is 48. When the lines sum to less,
                             ' DESCONTO is negative: lines summing to 44 give DESCONTO -1 and
                             ' SUBTOTAL 44.
-                            If Math.Abs(CDbl(Ent.SUBTOTAL) - CDbl(XMovEntra.Sum(Function(e) e.QUANT * e.VALOR))) > 0.2 Then
-                                Ent.DESCONTO = CDbl(XMovEntra.Sum(Function(e) e.QUANT * e.VALOR)) - (Ent.TOTAL - Ent.TARIFA)
+                            If Math.Abs(Ent.SUBTOTAL - XMovEntra.Sum(Function(e) e.QUANT * e.VALOR)) > 0.2 Then
+                                Ent.DESCONTO = XMovEntra.Sum(Function(e) e.QUANT * e.VALOR) - (Ent.TOTAL - Ent.TARIFA)
                                 Ent.SUBTOTAL = Ent.TOTAL - Ent.TARIFA + Ent.DESCONTO
                             End If
 

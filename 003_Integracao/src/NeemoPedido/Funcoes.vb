@@ -328,7 +328,7 @@ Public Class Funcoes
                                     XItem.name = mCstr(item.name)
                                     XItem.notes = mCstr(item.notes)
                                     XItem.price = mCstr(item.price)
-                                    XItem.quantity = CInt(1)
+                                    XItem.quantity = 1
                                     XItem.title = mCstr(item.title)
                                     XItem.total = mCstr(item.total)
                                     XItem.variacao_ref = mCstr(item.variacao_ref)
@@ -351,7 +351,7 @@ Public Class Funcoes
                                         XItem.name = mCstr(item.name)
                                         XItem.notes = mCstr(item.notes)
                                         XItem.price = mCstr(item.price)
-                                        XItem.quantity = CInt(1)
+                                        XItem.quantity = 1
                                         XItem.title = mCstr(item.title)
                                         XItem.total = mCstr(item.total)
                                         XItem.variacao_ref = mCstr(item.variacao_ref)

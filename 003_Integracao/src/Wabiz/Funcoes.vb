@@ -44,7 +44,7 @@ Public Class Funcoes
                     ' The tax string is rewritten before conversion. Commas are dropped and the
                     ' dot becomes a comma, so "1,234.56" becomes "1234,56", the form read by a
                     ' comma-decimal culture.
-                    XEntrega.TARIFA = CDec(mCdec(Ped.service.delivery.tax.Replace(",", "").Replace(".", ",")))
+                    XEntrega.TARIFA = mCdec(Ped.service.delivery.tax.Replace(",", "").Replace(".", ","))
                 Else
                     XEntrega.TARIFA = 0
                 End If
@@ -52,7 +52,7 @@ Public Class Funcoes
                 If Ped.service.delivery.payment IsNot Nothing Then
                     ' The change amount comes from the delivery payment value. A non-zero change
                     ' decides which amount goes into FORMA below.
-                    XEntrega.TROCO = CDec(mCdec(Ped.service.delivery.payment.value.Replace(",", "").Replace(".", ",")))
+                    XEntrega.TROCO = mCdec(Ped.service.delivery.payment.value.Replace(",", "").Replace(".", ","))
                 Else
                     XEntrega.TROCO = 0
                 End If
@@ -157,7 +157,7 @@ Public Class Funcoes
                 ' Subtotal is the order total plus discounts minus the delivery fee. For example,
                 ' total 55, discount 5 and fee 8 give 52. A negative result is clamped to zero
                 ' below.
-                XEntrega.SUBTOTAL = CDec(mCdec(RetornaValorFormatado(Ped.total, False)) + mCdec(RetornaValorFormatado(Ped.discounts, False))) - XEntrega.TARIFA
+                XEntrega.SUBTOTAL = mCdec(RetornaValorFormatado(Ped.total, False)) + mCdec(RetornaValorFormatado(Ped.discounts, False)) - XEntrega.TARIFA
 
             Else
                 XEntrega.SUBTOTAL = 0
