@@ -48,8 +48,7 @@ Partial Public Class Form1
                 ' The array form holds a list of orders, and only its first element is integrated.
                 ' An empty array leaves XPedido as a new, empty Pedido.
                 If xINI1 = "[" And xFIM1 = "]" Then
-                    Dim xArquivoIntegra As New List(Of UaiRango.Pedido)
-                    xArquivoIntegra = JsonConvert.DeserializeObject(Of List(Of UaiRango.Pedido))(ArqJson)
+                    Dim xArquivoIntegra As List(Of UaiRango.Pedido) = JsonConvert.DeserializeObject(Of List(Of UaiRango.Pedido))(ArqJson)
                     If xArquivoIntegra.Count > 0 Then XPedido = xArquivoIntegra(0)
                 Else
                     ' An "endereco":false is rewritten to null before deserializing, so a boolean

@@ -28,8 +28,7 @@ Partial Public Class Form1
                 ' This accepts either a JSON array, of which only the first element is used, or a
                 ' single object.
                 If Mid(ArqJson, 1, 1) = "[" And Microsoft.VisualBasic.Right(ArqJson, 1) = "]" Then
-                    Dim PedList As New List(Of DeliveryMuch.Orders)
-                    PedList = JsonConvert.DeserializeObject(Of List(Of DeliveryMuch.Orders))(ArqJson)
+                    Dim PedList As List(Of DeliveryMuch.Orders) = JsonConvert.DeserializeObject(Of List(Of DeliveryMuch.Orders))(ArqJson)
                     If PedList.Count > 0 Then
                         Pedido = PedList.Item(0)
                     End If
@@ -153,8 +152,7 @@ Partial Public Class Form1
                                         End If
                                         Dim rsVal = rs.Execute(rq)
                                         If rsVal.StatusCode >= 200 And rsVal.StatusCode <= 205 Then
-                                            Dim Pedido As New DeliveryMuch.Orders
-                                            Pedido = JsonConvert.DeserializeObject(Of DeliveryMuch.Orders)(rsVal.Content)
+                                            Dim Pedido As DeliveryMuch.Orders = JsonConvert.DeserializeObject(Of DeliveryMuch.Orders)(rsVal.Content)
                                             Dim strPedidos As String = "OK - "
                                             If Pedido.total > 0 Then
                                                 For Each pd In Pedido.docs
@@ -272,8 +270,7 @@ Partial Public Class Form1
                                                                                 sw.Close()
                                                                             End Using
                                                                         End If
-                                                                        Dim PedidoCompleto As New DeliveryMuch.Orders
-                                                                        PedidoCompleto = JsonConvert.DeserializeObject(Of DeliveryMuch.Orders)(rsVal3.Content)
+                                                                        Dim PedidoCompleto As DeliveryMuch.Orders = JsonConvert.DeserializeObject(Of DeliveryMuch.Orders)(rsVal3.Content)
                                                                         ' This takes the first returned document, when the
                                                                         ' response contains one with consumer data. The phone is
                                                                         ' copied to the delivery, the customer and the order

@@ -275,8 +275,7 @@ Partial Public Class Form1
 
                                 ArqJson = response1.Content
 
-                                Dim Pedidos As New List(Of ELREBEX.PEDIDO)
-                                Pedidos = DesserializarELREBEX(ArqJson)
+                                Dim Pedidos As List(Of ELREBEX.PEDIDO) = DesserializarELREBEX(ArqJson)
 
                                 If Not Pedidos Is Nothing Then
                                     If Pedidos.Count > 0 Then

@@ -24,8 +24,7 @@ Partial Public Class Form1
             ' PedidoJaProcessado check, no operator review and no status update sent to the
             ' platform. The list is still filtered by status "1" and at least one customer field.
             If ArqJson.Length > 0 Then
-                Dim PedidosWabiz As New List(Of Wabiz.Pedido)
-                PedidosWabiz = JsonConvert.DeserializeObject(Of List(Of Wabiz.Pedido))(ArqJson)
+                Dim PedidosWabiz As List(Of Wabiz.Pedido) = JsonConvert.DeserializeObject(Of List(Of Wabiz.Pedido))(ArqJson)
                 If PedidosWabiz IsNot Nothing Then
                     If PedidosWabiz.Count > 0 Then
                         For Each PedWabiz In PedidosWabiz
@@ -97,8 +96,7 @@ Partial Public Class Form1
                 ' request ends the poll without adding a log row.
                 If CInt(response.StatusCode) >= 200 And CInt(response.StatusCode) <= 205 Then
 
-                    Dim token As New Wabiz.RetornoToken
-                    token = JsonConvert.DeserializeObject(Of Wabiz.RetornoToken)(response.Content)
+                    Dim token As Wabiz.RetornoToken = JsonConvert.DeserializeObject(Of Wabiz.RetornoToken)(response.Content)
 
                     If token IsNot Nothing Then
                         If token.access_token.Length > 0 Then
@@ -115,8 +113,7 @@ Partial Public Class Form1
                             ' are logged in red, and no order is touched.
                             If CInt(response2.StatusCode) >= 200 And CInt(response2.StatusCode) <= 205 Then
                                 'atualiza controle
-                                Dim PedidosWabiz As New List(Of Wabiz.Pedido)
-                                PedidosWabiz = JsonConvert.DeserializeObject(Of List(Of Wabiz.Pedido))(response2.Content)
+                                Dim PedidosWabiz As List(Of Wabiz.Pedido) = JsonConvert.DeserializeObject(Of List(Of Wabiz.Pedido))(response2.Content)
                                 Dim LinhaPedidos As String = ""
                                 LinhaPedidos = "OK - "
                                 If PedidosWabiz IsNot Nothing AndAlso PedidosWabiz.Count > 0 Then

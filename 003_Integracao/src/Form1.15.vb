@@ -712,8 +712,7 @@ Partial Public Class Form1
                     '****** Transferencia de Mesa *******
                     Dim ultCartOrig As String = ""
                     Dim ultCartDest As String = ""
-                    Dim lstTData As New List(Of TData)
-                    lstTData = cliFunc.RetornaListaTDataParaTransferencia()
+                    Dim lstTData As List(Of TData) = cliFunc.RetornaListaTDataParaTransferencia()
                     If lstTData.Count > 0 Then
                         Dim lstTDataTotal As New List(Of TData)
                         For Each itens In lstTData
@@ -745,15 +744,13 @@ Partial Public Class Form1
                                     Dim auxRet = (JsonConvert.DeserializeObject(Of transfereItem)(responseCancelaItem.Content))
                                     If Not auxRet Is Nothing Then
                                         If auxRet.success Then
-                                            Dim auxTotal As New TData
-                                            auxTotal = itens
+                                            Dim auxTotal As TData = itens
                                             lstTDataTotal.Add(auxTotal)
                                             DataGridView1.Rows.Add(False, "OiMenu", "Transfere-Mesa", Mid(itens.CartaoOrigem, 1, 4), "OK", " ", " ", "OK", Mid(itens.CartaoDestino, 1, 4), Now.ToShortDateString & " " & Now.ToShortTimeString, "", " ", " ", False, responseCancelaItem.Content)
                                             DataGridView1.CurrentCell = Me.DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                             Refresh()
                                         Else
-                                            Dim auxTotal As New TData
-                                            auxTotal = itens
+                                            Dim auxTotal As TData = itens
                                             lstTDataTotal.Add(auxTotal)
                                             If VOiMenuIPPorta.Trim.Length > 0 Then
                                                 DataGridRequisicao.Rows.Add("OiMenu", Now.ToShortDateString & " " & Now.ToLongTimeString, "Falha - Transferencia de Mesa de Itens - Mesa Origem: " & ultCartOrig & " - Mesa Destino: " & ultCartDest & "  -  Requisição Enviada >> " & VOiMenuIPPorta.Trim & "/api/v1/table/" & Mid(itens.CartaoOrigem, 1, 4).Trim & "/transfer  -  Resposta >> " & auxRet.message)
@@ -764,8 +761,7 @@ Partial Public Class Form1
                                             End If
                                         End If
                                     Else
-                                        Dim auxTotal As New TData
-                                        auxTotal = itens
+                                        Dim auxTotal As TData = itens
                                         lstTDataTotal.Add(auxTotal)
                                         If VOiMenuIPPorta.Trim.Length > 0 Then
                                             DataGridRequisicao.Rows.Add("OiMenu", Now.ToShortDateString & " " & Now.ToLongTimeString, "Falha - Transferencia de Mesa de Itens - Mesa Origem: " & ultCartOrig & " - Mesa Destino: " & ultCartDest & "  -  Requisição Enviada >> " & VOiMenuIPPorta.Trim & "/api/v1/table/" & Mid(itens.CartaoOrigem, 1, 4).Trim & "/transfer  -  Resposta >> " & responseCancelaItem.Content)
@@ -806,15 +802,13 @@ Partial Public Class Form1
                                     Dim auxRet = (JsonConvert.DeserializeObject(Of transfereItem)(responseCancelaItem.Content))
                                     If Not auxRet Is Nothing Then
                                         If auxRet.success Then
-                                            Dim auxTotal As New TData
-                                            auxTotal = itens
+                                            Dim auxTotal As TData = itens
                                             lstTDataTotal.Add(auxTotal)
                                             DataGridView1.Rows.Add(False, "OiMenu", "Transfere-Mesa", Mid(itens.CartaoOrigem, 1, 4), "OK", " ", " ", "OK", Mid(itens.CartaoDestino, 1, 4), Now.ToShortDateString & " " & Now.ToShortTimeString, "", " ", " ", False, responseCancelaItem.Content)
                                             DataGridView1.CurrentCell = Me.DataGridView1.Rows(DataGridView1.Rows.Count - 1).Cells(0)
                                             Refresh()
                                         Else
-                                            Dim auxTotal As New TData
-                                            auxTotal = itens
+                                            Dim auxTotal As TData = itens
                                             lstTDataTotal.Add(auxTotal)
                                             If VOiMenuIPPorta.Trim.Length > 0 Then
                                                 DataGridRequisicao.Rows.Add("OiMenu", Now.ToShortDateString & " " & Now.ToLongTimeString, "Falha - Transferencia de Mesa de Itens - Mesa Origem: " & ultCartOrig & " - Mesa Destino: " & ultCartDest & "  -  Requisição Enviada >> " & VOiMenuIPPorta.Trim & "/api/v1/table/" & Mid(itens.CartaoOrigem, 1, 4).Trim & "/item/" & itens.IdLanctoAppIntegracao.ToString.Trim & "/transfer  -  Resposta >> " & auxRet.message)
@@ -825,8 +819,7 @@ Partial Public Class Form1
                                             End If
                                         End If
                                     Else
-                                        Dim auxTotal As New TData
-                                        auxTotal = itens
+                                        Dim auxTotal As TData = itens
                                         lstTDataTotal.Add(auxTotal)
                                         If VOiMenuIPPorta.Trim.Length > 0 Then
                                             DataGridRequisicao.Rows.Add("OiMenu", Now.ToShortDateString & " " & Now.ToLongTimeString, "Falha - Transferencia de Mesa de Itens - Mesa Origem: " & ultCartOrig & " - Mesa Destino: " & ultCartDest & "  -  Requisição Enviada >> " & VOiMenuIPPorta.Trim & "/api/v1/table/" & Mid(itens.CartaoOrigem, 1, 4).Trim & "/item/" & itens.IdLanctoAppIntegracao.ToString.Trim & "/transfer  -  Resposta >> " & responseCancelaItem.Content)

@@ -634,9 +634,7 @@ Partial Public Class Form1
                                                         End If
                                                     ElseIf mCstr(Goomer_Order.operation) = "table" Or mCstr(Goomer_Order.operation) = "tab" Then
                                                         Dim XTermin As New Termin1
-                                                        Dim XListaTermin As New List(Of Termin1)
-
-                                                        XListaTermin = XTermin.RetornaListaTermin1(Goomer_Order.id, "", Nothing, False, False)
+                                                        Dim XListaTermin As List(Of Termin1) = XTermin.RetornaListaTermin1(Goomer_Order.id, "", Nothing, False, False)
 
                                                         If XListaTermin IsNot Nothing Then
                                                             If XListaTermin.Count > 0 Then

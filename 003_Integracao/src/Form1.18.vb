@@ -106,8 +106,7 @@ Partial Public Class Form1
                     DataGridRequisicao.CurrentCell = DataGridRequisicao.Rows(DataGridRequisicao.Rows.Count - 1).Cells(0)
                     Refresh()
 
-                    Dim client1 As New RestClient
-                    client1 = New RestClient("https://api.ccmpedidoonline.com.br/wsccm_v2.php?token=" + VCCMToken + "&codFilial=" + VCodigoFilialZENVAFEN)
+                    Dim client1 As New RestClient("https://api.ccmpedidoonline.com.br/wsccm_v2.php?token=" + VCCMToken + "&codFilial=" + VCodigoFilialZENVAFEN)
                     Dim request1 As New RestRequest(Method.GET)
                     Dim response1 As IRestResponse = client1.Execute(request1)
                     If response1.StatusCode >= 200 And response1.StatusCode <= 205 Then

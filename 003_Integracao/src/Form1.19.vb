@@ -270,9 +270,7 @@ Partial Public Class Form1
                                     ' order's updated_at after approval.
                                     Dim DatahoraPedido As Date = DataNeemo.Text + " " + IIf(HoraNeemo.Text = "00:00:00", "00:00:01", HoraNeemo.Text)
 
-                                    Dim pedido2 As New NeemoPedido.Pedido
-
-                                    pedido2 = JsonConvert.DeserializeObject(Of NeemoPedido.Pedido)(response2.Content)
+                                    Dim pedido2 As NeemoPedido.Pedido = JsonConvert.DeserializeObject(Of NeemoPedido.Pedido)(response2.Content)
 
                                     If pedido2 Is Nothing OrElse pedido2.Order Is Nothing Then
                                         Continue For

@@ -190,9 +190,7 @@ Partial Public Class Form1
         ComboEntregador.Items.Clear()
 
         Dim VendasTemp As New Vendas
-        Dim Retorno As New List(Of Vendas)
-
-        Retorno = VendasTemp.RetornaFuncionarios("Entregador")
+        Dim Retorno As List(Of Vendas) = VendasTemp.RetornaFuncionarios("Entregador")
 
         If Retorno IsNot Nothing Then
             For Each row In Retorno

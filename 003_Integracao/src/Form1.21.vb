@@ -113,8 +113,7 @@ Partial Public Class Form1
                         ' Only codes 200 to 205 count as success, so 206, redirects and errors all
                         ' take the else branch. Every call in this method uses the same range.
                         If RetornoWeb.StatusCode >= 200 And RetornoWeb.StatusCode <= 205 Then
-                            Dim tok As New Integracao.Americanas.token
-                            tok = JsonConvert.DeserializeObject(Of Integracao.Americanas.token)(RetornoWeb.Content)
+                            Dim tok As Integracao.Americanas.token = JsonConvert.DeserializeObject(Of Integracao.Americanas.token)(RetornoWeb.Content)
                             ' An empty access_token leaves TokenAmericanas empty, so the open and
                             ' fetch steps below are skipped, although "Token Gerado" is still
                             ' logged. A null tok throws and ends in the Catch.

@@ -127,8 +127,7 @@ Partial Public Class Form1
                     End If
                     Dim Response As IRestResponse = Client.Execute(Request)
                     If Response.StatusCode >= 200 And Response.StatusCode <= 205 Then
-                        Dim TPedidosByFood As New List(Of ByFood.Pedido)
-                        TPedidosByFood = JsonConvert.DeserializeObject(Of List(Of ByFood.Pedido))(Response.Content)
+                        Dim TPedidosByFood As List(Of ByFood.Pedido) = JsonConvert.DeserializeObject(Of List(Of ByFood.Pedido))(Response.Content)
                         Dim NumPedidos As String = "OK - "
                         If TPedidosByFood IsNot Nothing Then
                             For Each pByFood As ByFood.Pedido In TPedidosByFood

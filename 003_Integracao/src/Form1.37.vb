@@ -154,8 +154,7 @@ Partial Public Class Form1
                         requestLogin.AddParameter("password", VSenhaLoginWabiz)
                         Dim ResultadoLogin As IRestResponse = clientLogin.Execute(requestLogin)
                         If ResultadoLogin.StatusCode >= 200 And ResultadoLogin.StatusCode <= 205 Then
-                            Dim Retorno As New Integracao.Wabiz.RetornoToken
-                            Retorno = JsonConvert.DeserializeObject(Of Integracao.Wabiz.RetornoToken)(ResultadoLogin.Content)
+                            Dim Retorno As Integracao.Wabiz.RetornoToken = JsonConvert.DeserializeObject(Of Integracao.Wabiz.RetornoToken)(ResultadoLogin.Content)
                             If Not Retorno Is Nothing Then
                                 ' A reply without access_token throws on Length and the method
                                 ' returns False. The UberEats and Delivery Much branches share
@@ -265,8 +264,7 @@ Partial Public Class Form1
                     Dim request = New RestRequest(Method.POST)
                     Dim Resultado As IRestResponse = client.Execute(request)
                     If Resultado.StatusCode >= 200 And Resultado.StatusCode <= 205 Then
-                        Dim Retorno As New Integracao.UberEats.Token
-                        Retorno = JsonConvert.DeserializeObject(Of Integracao.UberEats.Token)(Resultado.Content)
+                        Dim Retorno As Integracao.UberEats.Token = JsonConvert.DeserializeObject(Of Integracao.UberEats.Token)(Resultado.Content)
                         If Not Retorno Is Nothing Then
                             If Retorno.access_token.Length > 0 Then
                                 Dim access_token_uber_eats As String = ""

@@ -107,9 +107,7 @@ Partial Public Class Form1
                         ' and the local record unchanged.
                         If Response.StatusCode = System.Net.HttpStatusCode.OK Then
 
-                            Dim retorno As New Wabiz.RetornoToken
-
-                            retorno = JsonConvert.DeserializeObject(Of Wabiz.RetornoToken)(Response.Content)
+                            Dim retorno As Wabiz.RetornoToken = JsonConvert.DeserializeObject(Of Wabiz.RetornoToken)(Response.Content)
 
                             If Not retorno Is Nothing Then
 

@@ -161,8 +161,7 @@ Partial Public Class Form1
                         RequestAuth.AddParameter("password", VSenhaLoginWabiz)
                         Dim response As IRestResponse = ClientAuth.Execute(RequestAuth)
                         If response.StatusCode = HttpStatusCode.OK Then
-                            Dim ReturnData As New Wabiz.RetornoToken
-                            ReturnData = JsonConvert.DeserializeObject(Of Wabiz.RetornoToken)(response.Content)
+                            Dim ReturnData As Wabiz.RetornoToken = JsonConvert.DeserializeObject(Of Wabiz.RetornoToken)(response.Content)
                             If Not ReturnData Is Nothing Then
 
                                 If ReturnData.access_token.Length > 0 Then
@@ -958,8 +957,7 @@ Partial Public Class Form1
 
                 End If
                 If mCstr(XTokenMeuCardapio.access_token).Trim.Length > 0 Then
-                    Dim Cliente As New RestClient
-                    Cliente = New RestClient(VUrlMeuCardapio + "/api/v1/pedidos/status")
+                    Dim Cliente As New RestClient(VUrlMeuCardapio + "/api/v1/pedidos/status")
                     Dim Request As New RestRequest(Method.PUT)
                     Request.AddHeader("Content-Type", "application/x-www-form-urlencoded")
                     Request.AddHeader("Authorization", "Bearer " + XTokenMeuCardapio.access_token)

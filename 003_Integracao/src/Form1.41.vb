@@ -46,8 +46,7 @@ Partial Public Class Form1
                         ' later ticked rows are left unprocessed.
                         If DataGridView1.Rows(Linha).Cells(1).Value = "Neemo" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             ' When BuscaEntrega returns Nothing, the row gets no message and
                             ' Sucesso is left unchanged, so the order drops out of the report.
@@ -77,8 +76,7 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "ZENVAFEN" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             If RegistroIFood IsNot Nothing Then
 
@@ -101,8 +99,7 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "Wabiz" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             If RegistroIFood IsNot Nothing Then
 
@@ -124,8 +121,7 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "Delivery Direto" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             If RegistroIFood IsNot Nothing Then
 
@@ -147,8 +143,7 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "PediZap" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             If RegistroIFood IsNot Nothing Then
 
@@ -170,8 +165,7 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "AnotaAi" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             If RegistroIFood IsNot Nothing Then
 
@@ -193,8 +187,7 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "PedZap" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             If RegistroIFood IsNot Nothing Then
 
@@ -216,8 +209,7 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "ELREBEX" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             If RegistroIFood IsNot Nothing Then
 
@@ -239,8 +231,7 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "Meu Cardapio" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             If RegistroIFood IsNot Nothing Then
 
@@ -262,8 +253,7 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "Goomer" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             If RegistroIFood IsNot Nothing Then
 
@@ -285,8 +275,7 @@ Partial Public Class Form1
 
                         ElseIf DataGridView1.Rows(Linha).Cells(1).Value = "CardapioWeb" And DataGridView1.Rows(Linha).Cells(10).Value.ToString.Length > 0 Then
 
-                            Dim RegistroIFood As New IFood
-                            RegistroIFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
+                            Dim RegistroIFood As IFood = BuscaEntrega(DataGridView1.Rows(Linha).Cells(10).Value)
 
                             If RegistroIFood IsNot Nothing Then
 

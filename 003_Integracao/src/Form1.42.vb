@@ -100,8 +100,7 @@ Partial Public Class Form1
                         response = client.Execute(request)
 
                         If CInt(response.StatusCode) >= 200 And CInt(response.StatusCode) <= 205 Then
-                            Dim RetornoToken As New Wabiz.RetornoToken
-                            RetornoToken = JsonConvert.DeserializeObject(Of Wabiz.RetornoToken)(response.Content)
+                            Dim RetornoToken As Wabiz.RetornoToken = JsonConvert.DeserializeObject(Of Wabiz.RetornoToken)(response.Content)
                             If RetornoToken IsNot Nothing Then
                                 ' The token from the first request is only used when it is
                                 ' non-empty. Otherwise the branch ends with False and nothing is

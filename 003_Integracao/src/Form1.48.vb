@@ -164,8 +164,7 @@ Partial Public Class Form1
                     If Not MRCartao.SITUAC = "D" Then
                         If ComboBox4.Text = "Goomer" Then
                             Dim XTermin1 As New Termin1
-                            Dim MRTermin1 As New List(Of Termin1)
-                            MRTermin1 = XTermin1.RetornaListaTermin1("", XSomenteNumero, Nothing, False, False)
+                            Dim MRTermin1 As List(Of Termin1) = XTermin1.RetornaListaTermin1("", XSomenteNumero, Nothing, False, False)
                             Dim MRBill As New Goomer.Bill
                             MRBill.discount = "0"
                             MRBill.externalId = ""

@@ -28,8 +28,7 @@ Partial Public Class Form1
     Public Function ProcuraPedidosPendentesFoodyDelivery(Optional XIdEntrega As Integer = 0)
         Try
             Dim XEntregaConsulta As New Entrega
-            Dim XListaEntregasFoodDelivery As New List(Of Entrega)
-            XListaEntregasFoodDelivery = XEntregaConsulta.RetornaListaEntrega(XIdEntrega, 0, Nothing, True)
+            Dim XListaEntregasFoodDelivery As List(Of Entrega) = XEntregaConsulta.RetornaListaEntrega(XIdEntrega, 0, Nothing, True)
 
             For Each XEntrega As Entrega In XListaEntregasFoodDelivery
                 ' Counter pickups are never sent. When VFoodDeliveryEnviarEntregaAposExpedicao is
@@ -206,8 +205,7 @@ Partial Public Class Form1
                                 End Using
                             End If
 
-                            Dim XRetornoPedido As New FoodyDelivery.PedidoResposta
-                            XRetornoPedido = JsonConvert.DeserializeObject(Of FoodyDelivery.PedidoResposta)(response.Content)
+                            Dim XRetornoPedido As FoodyDelivery.PedidoResposta = JsonConvert.DeserializeObject(Of FoodyDelivery.PedidoResposta)(response.Content)
                             If XRetornoPedido IsNot Nothing Then
                                 ' Only a newly created order stores the returned uid and inserts
                                 ' the IFood tracking record. An update keeps the existing uid and

@@ -71,8 +71,7 @@ Partial Module Module1
 
             Dim response As IRestResponse = client.Execute(request)
             If response.StatusCode = System.Net.HttpStatusCode.OK Then
-                Dim VLoc As New GoogleAPILocalizacao.Localizacao
-                VLoc = JsonConvert.DeserializeObject(Of GoogleAPILocalizacao.Localizacao)(response.Content)
+                Dim VLoc As GoogleAPILocalizacao.Localizacao = JsonConvert.DeserializeObject(Of GoogleAPILocalizacao.Localizacao)(response.Content)
                 If Not VLoc Is Nothing AndAlso Not VLoc.result Is Nothing Then
                     If VLoc.result.address_components.Count > 0 Then
                         For Each Item In VLoc.result.address_components
