@@ -159,7 +159,7 @@ Partial Public Class Form1
                                                 ' With automatic approval on, no dialog is shown and
                                                 ' the order is treated as approved.
                                                 If AprovacaoAutomaticaIntegracao Then
-                                                    _Retorno = 1
+                                                    _Retorno = DialogResult.OK
                                                 Else
                                                     Dim FrmPedidos As New FrmExibePedido
                                                     FrmPedidos.Text = "Pedido GloriaFood"
@@ -186,7 +186,7 @@ Partial Public Class Form1
 
                                                 Dim codigoEntrega As Long = 0
                                                 Dim NumeroEntrega As Long = 0
-                                                If _Retorno = 1 Then
+                                                If _Retorno = DialogResult.OK Then
                                                     ' The parameter is reused to hold the serialized
                                                     ' order. The mode was already chosen above, so
                                                     ' reassigning it does not switch branches.

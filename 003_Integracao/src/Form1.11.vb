@@ -231,10 +231,9 @@ Partial Public Class Form1
                                             End If
                                             Dim XRetFrm As Integer = 0
                                             If AprovacaoAutomaticaIntegracao = True Then
-                                                ' 1 is the value of DialogResult.OK, so automatic
-                                                ' approval follows the same path as an operator
-                                                ' pressing OK.
-                                                XRetFrm = 1
+                                                ' Automatic approval follows the same path as an
+                                                ' operator pressing OK.
+                                                XRetFrm = DialogResult.OK
                                             Else
                                                 Dim FrmVenda As New FrmExibePedido
                                                 FrmVenda.Text = "Pedido UaiRango" : FrmVenda.XEntrega = XBalcao : FrmVenda.TMoventra = MovEntra : FrmVenda.XCliente = XCliente : FrmVenda.PedidoUaiRango = XPedidoDetalhado
@@ -449,7 +448,7 @@ Partial Public Class Form1
                                             End If
                                             Dim XRetFrm As Integer = 0
                                             If AprovacaoAutomaticaIntegracao = True Then
-                                                XRetFrm = 1
+                                                XRetFrm = DialogResult.OK
                                             Else
                                                 Dim FrmVenda As New FrmExibePedido
                                                 FrmVenda.Text = "Pedido UaiRango" : FrmVenda.XEntrega = XBalcao : FrmVenda.TMoventra = MovEntra : FrmVenda.XCliente = XCliente : FrmVenda.PedidoUaiRango = XPedidoDetalhado

@@ -217,7 +217,7 @@ Partial Public Class Form1
                                                             ' With automatic approval on, every received order
                                                             ' is accepted without a dialog.
                                                             If AprovacaoAutomaticaIntegracao = True Then
-                                                                RetornoPopup = 1
+                                                                RetornoPopup = DialogResult.OK
                                                             Else
                                                                 Dim a As New FrmExibePedido
                                                                 a.Text = "Pedido DeliveryMuch"
@@ -239,9 +239,9 @@ Partial Public Class Form1
                                                             ' ShowDialog returns a DialogResult, and 1 is
                                                             ' DialogResult.OK. Any other result, including
                                                             ' closing the window, takes the rejection branch.
-                                                            ' Automatic approval sets 1 without showing
+                                                            ' Automatic approval sets OK without showing
                                                             ' anything.
-                                                            If RetornoPopup = 1 Then
+                                                            If RetornoPopup = DialogResult.OK Then
                                                                 ' APROVAR PEDIDO
                                                                 ArqJson = JsonConvert.SerializeObject(pd)
                                                                 Dim rs2 = New RestClient("https://api.deliverymuch.com.br/orders/" & pd.id.Trim & "/accept/")

@@ -323,7 +323,7 @@ Partial Public Class Form1
                                                 ' Any other result, including closing the dialog,
                                                 ' takes the rejection branch.
                                                 If AprovacaoAutomaticaIntegracao Then
-                                                    res = 1
+                                                    res = DialogResult.OK
                                                 Else
 
                                                     Dim FrmExibePedido As New FrmExibePedido
@@ -345,7 +345,7 @@ Partial Public Class Form1
 
                                                 My.Computer.Audio.Stop()
 
-                                                If res = 1 Then
+                                                If res = DialogResult.OK Then
                                                     ' ArqJson is reused to hold this order's JSON, which
                                                     ' goes into the grid row and the IFood record.
                                                     ArqJson = Newtonsoft.Json.JsonConvert.SerializeObject(xPEDIDO)

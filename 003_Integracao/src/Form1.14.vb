@@ -218,7 +218,7 @@ Partial Public Class Form1
                                                 ' Cancel or closing the window, counts as a
                                                 ' rejection.
                                                 If AprovacaoAutomaticaIntegracao Then
-                                                    resRevisao = 1
+                                                    resRevisao = DialogResult.OK
                                                 Else
                                                     Dim CExibe As New FrmExibePedido
                                                     CExibe.Text = "Pedido Wabiz"
@@ -243,7 +243,7 @@ Partial Public Class Form1
                                                 ' so the sound ends whichever way the order is
                                                 ' decided.
                                                 My.Computer.Audio.Stop()
-                                                If resRevisao = 1 Then
+                                                If resRevisao = DialogResult.OK Then
                                                     ' Reassigning ArqJson here does not change the mode
                                                     ' chosen above, because that test has already run.
                                                     ' From now on it holds only this order's JSON, which

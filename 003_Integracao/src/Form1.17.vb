@@ -190,7 +190,7 @@ Partial Public Class Form1
                                                         ' Resp is set as if OK had been pressed, so every
                                                         ' pending delivery or takeaway order is inserted.
                                                         If AprovacaoAutomaticaIntegracao Then
-                                                            Resp = 1
+                                                            Resp = DialogResult.OK
                                                         Else
                                                             Dim Frmpedidos As New FrmExibePedido
                                                             Frmpedidos.Text = "Pedido Goomer"
@@ -215,11 +215,10 @@ Partial Public Class Form1
                                                         ' My.Computer.Audio stops before the order is
                                                         ' handled.
                                                         My.Computer.Audio.Stop()
-                                                        ' Resp 1 is the value of DialogResult.OK, so only an
-                                                        ' OK close of the dialog approves. Cancel, closing
+                                                        ' Only an OK close of the dialog approves. Cancel, closing
                                                         ' the window or any other result takes the refusal
                                                         ' branch and sends a deny to the platform.
-                                                        If Resp = 1 Then
+                                                        If Resp = DialogResult.OK Then
                                                             ' ArqJSon is reused here to hold the order
                                                             ' serialized again. It goes into the grid's last
                                                             ' column and into the IFood record.

@@ -148,7 +148,7 @@ Partial Public Class Form1
                                     Dim mRespAprovacao As Integer = 0
 
                                     If AprovacaoAutomaticaIntegracao = True Then
-                                        mRespAprovacao = 1
+                                        mRespAprovacao = DialogResult.OK
                                     Else
                                         Dim fp As New FrmExibePedido
                                         fp.Text = "Pedido Rappi"
@@ -171,7 +171,7 @@ Partial Public Class Form1
                                     Dim NumEntrega As Long = 0
                                     Dim IdEntrega As Long = 0
 
-                                    If mRespAprovacao = 1 Then
+                                    If mRespAprovacao = DialogResult.OK Then
 
                                         ArqJson = Newtonsoft.Json.JsonConvert.SerializeObject(Pedido)
 

@@ -247,14 +247,14 @@ Partial Public Class Form1
 
                                                     Funcoes.RetornaEntregaAmericanas(Pedido2, xentrega, tmoventra, xcliente)
 
-                                                    ' ExibePedido = 1 matches DialogResult.OK, and any
+                                                    ' Only DialogResult.OK approves, and any
                                                     ' other dialog result, such as Cancel, takes the
                                                     ' rejection branch. With
                                                     ' AprovacaoAutomaticaIntegracao set, no dialog is
                                                     ' shown and every fetched order is accepted.
                                                     Dim ExibePedido As Integer = 0
                                                     If AprovacaoAutomaticaIntegracao Then
-                                                        ExibePedido = 1
+                                                        ExibePedido = DialogResult.OK
                                                     Else
                                                         Dim FrmExibePedido2 As New FrmExibePedido
                                                         FrmExibePedido2.Text = "Pedido Americanas Delivery"
@@ -284,7 +284,7 @@ Partial Public Class Form1
                                                     ' Situacao "T" before approve is sent. A failed
                                                     ' approve therefore leaves the local records in
                                                     ' place; its row turns red and it is logged.
-                                                    If ExibePedido = 1 Then
+                                                    If ExibePedido = DialogResult.OK Then
                                                         VIdEntrega = xentrega.InsereEntrega(xentrega, VNumEntrega, tmoventra, False, False, False, False, False, Nothing, False, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, True, False, False)
                                                         If VNumEntrega > 0 Then
                                                             xentrega.IDENTREGA = VIdEntrega

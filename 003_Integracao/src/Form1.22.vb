@@ -182,12 +182,12 @@ Partial Public Class Form1
 
                                         oCardapioWeb.RetornaEntregaCardapioWeb(oCarPagDetalhePedido, xEntrega, TIntensEntrega, xCliente)
 
-                                        ' R = 1 means accepted. ShowDialog returns a DialogResult,
-                                        ' and only OK (1) counts as acceptance. Closing or
+                                        ' ShowDialog returns a DialogResult, and only OK counts
+                                        ' as acceptance. Closing or
                                         ' cancelling the form takes the rejection branch.
                                         Dim R As Integer = 0
                                         If AprovacaoAutomaticaIntegracao = True Then
-                                            R = 1
+                                            R = DialogResult.OK
 
                                         Else
 
@@ -215,7 +215,7 @@ Partial Public Class Form1
                                         Dim NumEntrega As Long = 0
                                         Dim IdEntrega As Long = 0
 
-                                        If R = 1 Then
+                                        If R = DialogResult.OK Then
 
                                             ' The delivery is inserted before the platform is told
                                             ' anything. A failed insert therefore leaves the order

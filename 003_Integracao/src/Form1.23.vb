@@ -214,7 +214,7 @@ Partial Public Class Form1
                                             Dim Aprovacao As Integer = 0
 
                                             If AprovacaoAutomaticaIntegracao = True Then
-                                                Aprovacao = 1
+                                                Aprovacao = DialogResult.OK
                                             Else
 
                                                 Dim Frm As New FrmExibePedido
@@ -242,7 +242,7 @@ Partial Public Class Form1
 
                                             Dim NumEntrega As Long = 0
                                             Dim IdEntrega As Long = 0
-                                            If Aprovacao = 1 Then
+                                            If Aprovacao = DialogResult.OK Then
 
                                                 ' Routing rule: DELIVERY, TAKE, and LOCAL orders
                                                 ' whose pdv.table has no digits become a delivery. A

@@ -115,12 +115,11 @@ Partial Public Class Form1
                                             Dim Clientes As New Clientes
                                             TrataEntregaPedZap.RetornaEntregaPedZap(zObjRoot2, Pedido.ped_id.Trim, MovEntrega, TMoventrega, Clientes)
                                             Dim Confirma As Integer = 0
-                                            ' Confirma = 1 means approve. In the dialog path,
-                                            ' ShowDialog returns a DialogResult, so 1 is OK. Any
+                                            ' Only DialogResult.OK approves. Any
                                             ' other result, such as closing the window, falls to
                                             ' the reject branch and sends REJ.
                                             If AprovacaoAutomaticaIntegracao Then
-                                                Confirma = 1
+                                                Confirma = DialogResult.OK
                                             Else
                                                 Dim FrmExibe As New FrmExibePedido
                                                 FrmExibe.Text = "Pedido " & "PedZap"
@@ -141,7 +140,7 @@ Partial Public Class Form1
                                             ' Runs on every path, whether the order is approved or
                                             ' rejected.
                                             My.Computer.Audio.Stop()
-                                            If Confirma = 1 Then
+                                            If Confirma = DialogResult.OK Then
                                                 ' ArqJson is empty on this path, so it is reused to
                                                 ' hold the order JSON. That JSON goes to the grid
                                                 ' row and the stored record.

@@ -210,7 +210,7 @@ Partial Public Class Form1
                                                                     ' With automatic approval on, no form is shown and
                                                                     ' every new order is approved.
                                                                     If AprovacaoAutomaticaIntegracao = True Then
-                                                                        Resultado = 1
+                                                                        Resultado = DialogResult.OK
                                                                     Else
                                                                         Dim Frm As New FrmExibePedido
                                                                         Frm.Text = "Pedido PediZap"
@@ -238,7 +238,7 @@ Partial Public Class Form1
                                                                     ' approval, stopping any sound playing through
                                                                     ' My.Computer.Audio.
                                                                     My.Computer.Audio.Stop()
-                                                                    If Resultado = 1 Then 'Pedido Aprovado
+                                                                    If Resultado = DialogResult.OK Then 'Pedido Aprovado
                                                                         ' ArqJson is reused to hold the re-serialized detail
                                                                         ' response. That text, not the raw body, is kept in
                                                                         ' the grid row and in the record below.

@@ -431,7 +431,7 @@ ProcessaStatus:
 
                                                                 Dim rcode As Integer = 0
                                                                 If AprovacaoAutomaticaIntegracao = True Then
-                                                                    rcode = 1
+                                                                    rcode = DialogResult.OK
                                                                 Else
                                                                     Dim FormExibirPedido As New FrmExibePedido
                                                                     FormExibirPedido.Text = "Pedido IFood Merchant"
@@ -451,7 +451,7 @@ ProcessaStatus:
                                                                 End If
                                                                 My.Computer.Audio.Stop()
 
-                                                                If rcode = 1 Then
+                                                                If rcode = DialogResult.OK Then
 
                                                                     InsereLogOperacional(Operador, "Integração", "IFoodMerchant", "Orders v3.0-" & MerchantsId, 3, "Orders", "", mCstr(order.id).Trim, "Pedido Aceito", "", mCstr(order.id).Trim, "", "", "", "", "", "", "", "", "", "")
 
@@ -1129,7 +1129,7 @@ ProcessaStatus:
 
                                                             Dim rcod As Integer = 0
                                                             If RejeicaoAutomaticaIntegracao = True Then
-                                                                rcod = 1
+                                                                rcod = DialogResult.OK
                                                             Else
                                                                 Dim FormExibirPedido As New FrmExibePedido
                                                                 FormExibirPedido.Text = "Pedido de Cancelamento do Consumidor"
@@ -1147,7 +1147,7 @@ ProcessaStatus:
                                                                 FormExibirPedido.Dispose()
                                                             End If
 
-                                                            If rcod = 1 Then
+                                                            If rcod = DialogResult.OK Then
 
                                                                 If AceitarCancelarEntrega(row3.Index, "Cancelamento do Cliente Aceito", "IFoodMerchant", True, True, "") Then
                                                                     Dim CMotivo As String = ""

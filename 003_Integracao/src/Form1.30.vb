@@ -260,7 +260,7 @@ Partial Public Class Form1
                                                     ' takes the reject branch below.
                                                     Dim Resposta As Integer = 0
                                                     If AprovacaoAutomaticaIntegracao Then
-                                                        Resposta = 1
+                                                        Resposta = DialogResult.OK
                                                     Else
                                                         Dim FrmExibePedido As FrmExibePedido = New FrmExibePedido
                                                         FrmExibePedido.Text = "Pedido UberEats"
@@ -284,7 +284,7 @@ Partial Public Class Form1
 
 
                                                     My.Computer.Audio.Stop()
-                                                    If Resposta = 1 Then
+                                                    If Resposta = DialogResult.OK Then
                                                         ' ArqJson is reused here to hold the re-serialized
                                                         ' order, not the raw reply. That text goes to the
                                                         ' grid row and the stored record.

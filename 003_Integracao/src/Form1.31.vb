@@ -217,7 +217,7 @@ Partial Public Class Form1
                                 ' With automatic approval the dialog is skipped and the order is
                                 ' treated as approved.
                                 If AprovacaoAutomaticaIntegracao = True Then
-                                    vResp = 1
+                                    vResp = DialogResult.OK
                                 Else
                                     Dim fExibePedido = New FrmExibePedido
                                     fExibePedido.Text = "Pedido ByFood"
@@ -242,7 +242,7 @@ Partial Public Class Form1
                                 ' ShowDialog returns a DialogResult, and 1 is DialogResult.OK. Any
                                 ' other result, such as Cancel or closing the window, is handled
                                 ' as a rejection.
-                                If vResp = 1 Then
+                                If vResp = DialogResult.OK Then
                                     ' The order is confirmed with the service before anything is
                                     ' written locally. If the confirmation status falls outside
                                     ' 200 to 205, no delivery, tab item, grid row or IFood record

@@ -396,7 +396,7 @@ pTokenAcessoOK:
                                                             End If
                                                             Dim Aprovar As Integer = 0
                                                             If AprovacaoAutomaticaIntegracao = True Then
-                                                                Aprovar = 1
+                                                                Aprovar = DialogResult.OK
                                                             Else
                                                                 Dim Frm As New FrmExibePedido
                                                                 Frm.Text = "Pedido AiqFome"
@@ -419,7 +419,7 @@ pTokenAcessoOK:
                                                             ' ShowDialog returns a DialogResult, and OK is 1.
                                                             ' Cancel (2), closing the window and every other
                                                             ' result count as a rejection.
-                                                            If Aprovar = 1 Then
+                                                            If Aprovar = DialogResult.OK Then
                                                                 IdEntrega = XEntrega.InsereEntrega(XEntrega, NumEntrega, TMovEntra, False, False, False, False, False, Nothing, False, False, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False)
                                                                 ' Success is judged by NumEntrega being above zero
                                                                 ' after the call. Only then are the IFood "T" row
@@ -937,7 +937,7 @@ pMontaAceso1:
                                                             End If
                                                             Dim Aprovar As Integer = 0
                                                             If AprovacaoAutomaticaIntegracao = True Then
-                                                                Aprovar = 1
+                                                                Aprovar = DialogResult.OK
                                                             Else
                                                                 Dim Frm As New FrmExibePedido
                                                                 Frm.Text = "Pedido AiqFome"
@@ -955,7 +955,7 @@ pMontaAceso1:
                                                             My.Computer.Audio.Stop()
                                                             ' ShowDialog returns a DialogResult, and OK is 1.
                                                             ' Every other result counts as a rejection.
-                                                            If Aprovar = 1 Then
+                                                            If Aprovar = DialogResult.OK Then
 
                                                                 IdEntrega = XEntrega.InsereEntrega(XEntrega, NumEntrega, TMovEntra, False, False, False, False, False, Nothing, False, False, False, False, False, False, False, False, False, False, False, False, False, True, False, False, False, False, False, False, False)
                                                                 If NumEntrega > 0 Then

@@ -245,7 +245,7 @@ Partial Public Class Form1
                                                                         ' (DialogResult.OK) imports the order; any other
                                                                         ' result rejects it and cancels it below.
                                                                         If AprovacaoAutomaticaIntegracao = True Then
-                                                                            vSimNao = 1
+                                                                            vSimNao = DialogResult.OK
                                                                         Else
                                                                             Dim VExibePedido As New FrmExibePedido
                                                                             VExibePedido.Text = "Pedido Meu Cardapio"
@@ -270,7 +270,7 @@ Partial Public Class Form1
                                                                         My.Computer.Audio.Stop()
                                                                         Dim INumero As Long = 0
                                                                         Dim INumeroPedido As Long = 0
-                                                                        If vSimNao = 1 Then
+                                                                        If vSimNao = DialogResult.OK Then
                                                                             Dim XCartao As New Cartao
                                                                             If mCint(XEntrega.Mesa) > 0 Then
                                                                                 XCartao = XCartao.RetornaCartao(XEntrega.Mesa)
