@@ -251,7 +251,7 @@ Partial Public Class Form1
 
                     ' Only 200 or 201 is accepted for the token. Any other status skips the
                     ' DeliveryMuch close entirely.
-                    If BuscaResposta.StatusCode = 200 Or BuscaResposta.StatusCode = 201 Then
+                    If BuscaResposta.StatusCode = HttpStatusCode.OK Or BuscaResposta.StatusCode = HttpStatusCode.Created Then
 
                         JsonRet = Newtonsoft.Json.JsonConvert.DeserializeObject(Of DeliveryMuch.token)(BuscaResposta.Content)
 

@@ -175,7 +175,7 @@ Partial Public Class Form1
                             Dim TokenDel As New DeliveryMuch.token
                             ' Only 200 or 201 count as a token success, which is narrower than the
                             ' 200–205 range accepted for the order calls.
-                            If restResponse.StatusCode = 200 Or restResponse.StatusCode = 201 Then
+                            If restResponse.StatusCode = HttpStatusCode.OK Or restResponse.StatusCode = HttpStatusCode.Created Then
                                 TokenDel = JsonConvert.DeserializeObject(Of DeliveryMuch.token)(restResponse.Content)
                                 If TokenDel IsNot Nothing Then
                                     If TokenDel.access_token.Length > 0 Then
