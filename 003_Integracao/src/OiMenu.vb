@@ -131,7 +131,6 @@ Public Class Funcoes
             If cmdW IsNot Nothing AndAlso cmdW.Connection IsNot Nothing Then If cmdW.Connection.State Then cmdW.Connection.Close
             If cmdItem IsNot Nothing AndAlso cmdItem.Connection IsNot Nothing Then If cmdItem.Connection.State Then cmdItem.Connection.Close
         End Try
-        Return Nothing
     End Function
     ''' <summary>
     ''' Lists transfers whose flag is exactly 'N'. A NULL flag becomes '' and is not picked up.
@@ -174,7 +173,6 @@ Public Class Funcoes
         Finally
             cmd.Connection.Close
         End Try
-        Return Nothing
     End Function
 
     ''' <summary>
