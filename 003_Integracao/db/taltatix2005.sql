@@ -1,5 +1,5 @@
 -- Schema of the point-of-sale database taltatix2005 as Integracao uses it: only the tables and
--- columns that the program's SQL reads or writes (see SQL-SURFACE.md §2), for SQLite.
+-- columns that the program's SQL reads or writes, for SQLite.
 -- Types: INTEGER PRIMARY KEY AUTOINCREMENT for identities, INT/BIGINT, DECIMAL(18,2) for money,
 -- DECIMAL(18,3) for quantities, DATETIME (stored as 'yyyy-mm-dd hh:mm:ss' text), and text
 -- columns with COLLATE NOCASE (SQL Server's case-insensitive collation; the SQL Server

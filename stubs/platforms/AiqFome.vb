@@ -1,5 +1,5 @@
 ' Stands in for aiqfome's partner API "alfredo", https://purple-box.aiqfome.com/alfredo and its
-' sandbox http://sandbox-raimundo.aiqfome.com:8889/alfredo (JOBS.md B19, A4, C3, D1), with the calls
+' sandbox http://sandbox-raimundo.aiqfome.com:8889/alfredo, with the calls
 ' Integracao makes: POST auth/token (Basic client id:secret, body {"username","password"}), POST
 ' auth/token/refresh (header RefreshToken), GET store, POST store/open and store/close {"store_id"},
 ' GET orders, GET orders/{id}, POST orders/mark-as-read and orders/mark-as-ready {"order_id"}, GET

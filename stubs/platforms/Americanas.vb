@@ -1,5 +1,5 @@
 ' Stands in for Americanas Delivery's merchant API (Packk), https://merchant.api.packk.com.br and
-' its sandbox https://plataforma.guaxinim.packk.com.br (JOBS.md B22, A4, C2, C3), with the calls
+' its sandbox https://plataforma.guaxinim.packk.com.br, with the calls
 ' Integracao makes: POST oauth/token (JSON client_credentials), PUT api/v2/stores/{s}/open and
 ' /close, GET api/v2/stores/{s}/orders, GET .../orders/{id}, POST .../orders/{id}/approve
 ' {"time"}, /cancel {"reason_id"} and /ready {"vehicle_type_for_delivery"}. Both hosts share one

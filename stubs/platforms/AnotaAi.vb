@@ -1,5 +1,5 @@
-' Stands in for Anota Aí's partner API, https://api-parceiros.anota.ai/partnerauth (JOBS.md B14,
-' C2, C3, C5), with the calls Integracao makes, the store's token as the whole Authorization
+' Stands in for Anota Aí's partner API, https://api-parceiros.anota.ai/partnerauth, with the
+' calls Integracao makes, the store's token as the whole Authorization
 ' header: GET ping/list, GET ping/get/{id}, POST order/accept/{id}, order/ready/{id},
 ' order/finalize/{id} and order/cancel/{id} (the reason as the body).
 '

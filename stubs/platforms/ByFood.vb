@@ -1,4 +1,4 @@
-' Stands in for ByFood's API, https://byfood.com.br/api (JOBS.md B12, C2, C3), which serves both
+' Stands in for ByFood's API, https://byfood.com.br/api, which serves both
 ' ByFood and PedeAgora accounts, with the calls Integracao makes: POST oauth/token.json (JSON body,
 ' grant_type password), and with that Bearer token GET orders.json, POST orders/{ref}/statuses/
 ' confirmation.json, GET orders/{ref}/statuses/cancellation and POST orders/{ref}/statuses/

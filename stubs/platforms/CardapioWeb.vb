@@ -1,5 +1,5 @@
 ' Stands in for Cardápio Web's partner API, https://integracao.cardapioweb.com/api/partner/v1 and
-' its sandbox https://integracao.sandbox.cardapioweb.com (JOBS.md B25, C2, C3, C5), with the calls
+' its sandbox https://integracao.sandbox.cardapioweb.com, with the calls
 ' Integracao makes, each with header X-API-KEY: GET orders, GET orders/{id}, POST orders/{id}/confirm,
 ' /cancel {"data":{"cancellation_reason"}}, /ready and /finalize. Both hosts share one state.
 '

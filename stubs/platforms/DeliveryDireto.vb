@@ -1,4 +1,4 @@
-' Stands in for Delivery Direto, https://deliverydireto.com.br (JOBS.md B7, C3, C5), with the calls
+' Stands in for Delivery Direto, https://deliverydireto.com.br, with the calls
 ' Integracao makes, each with the headers X-DeliveryDireto-ID (the store) and
 ' X-DeliveryDireto-Client-Id: POST /store-api/token {grant_type client_credentials, client_id,
 ' client_secret}; POST /admin-api/token {grant_type password, client_id, client_secret, username,

@@ -1,5 +1,5 @@
 ' Stands in for Delivery Much, https://auth.deliverymuch.com.br/oauth/token/ and
-' https://api.deliverymuch.com.br (JOBS.md B11, A4, C2, C3, C6, C7), with the calls Integracao
+' https://api.deliverymuch.com.br, with the calls Integracao
 ' makes: POST oauth/token/ (JSON body, grant_type password, scope offline_access), which answers
 ' a JWT signed with HS256 whose claim "https://deliverymuch.com.br/user_claims" lists the user's
 ' companies; and with that Bearer token PATCH companies/{id}/online, /offline and companies/{id}

@@ -1,4 +1,4 @@
-' Stands in for ELREBEX's order API, https://elrebex.com.br/api (JOBS.md B16, C2, C3, C5), with the
+' Stands in for ELREBEX's order API, https://elrebex.com.br/api, with the
 ' calls Integracao makes, the store's key in the query (chave): GET consulta_atendimento.php
 ' (answers 1 while the store attends), POST consulta_pedidos_xml.php (the XML order feed: a JSON
 ' list of {"xml":"<PEDIDO>...</PEDIDO>"}, empty when there is no order) and POST

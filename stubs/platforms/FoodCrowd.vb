@@ -1,5 +1,5 @@
 ' Stands in for FoodCrowd's fulfillment API (the program's Valvonex files),
-' https://apimktprod.foodcrowd.com.br/fulfillment (JOBS.md B8), with the calls Integracao makes,
+' https://apimktprod.foodcrowd.com.br/fulfillment, with the calls Integracao makes,
 ' each with the header api_key: GET order/list, PUT order/confirm/{orderId} and PUT
 ' order/cancel/{orderId} (body {"cancellationCode","reasonDescriptor"}).
 '

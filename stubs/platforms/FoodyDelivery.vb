@@ -1,5 +1,5 @@
 ' Stands in for Foody Delivery's courier logistics API, https://app.foodydelivery.com/rest/1.2
-' (JOBS.md B18, B27, C8), with the calls Integracao makes, the store's token as the whole
+' with the calls Integracao makes, the store's token as the whole
 ' Authorization header: POST orders (a delivery to carry, JSON as the program's FoodyDelivery.Pedido;
 ' answers it with its uid), PUT orders/{uid} (the delivery changed; only while open or ready) and
 ' GET orders/{uid}. Errors come as {"errorCode"}: E19 bad token, E17 a required field missing, E20

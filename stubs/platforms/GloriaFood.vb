@@ -1,4 +1,4 @@
-' Stands in for GloriaFood's POS API, https://pos.globalfoodsoft.com (JOBS.md B20), with the one
+' Stands in for GloriaFood's POS API, https://pos.globalfoodsoft.com, with the one
 ' call Integracao makes: POST pos/order/pop (header Authorization: the restaurant key, header
 ' Glf-Api-Version: 2), which hands out, once, every order waiting for that key: {"count","orders"}.
 ' Stand-in paths:

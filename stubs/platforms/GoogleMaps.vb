@@ -1,5 +1,5 @@
 ' Stands in for Google Maps' Place Details, https://maps.googleapis.com/maps/api/place/details/json
-' (JOBS.md B9: PegaEnderecoGoogleAPI looks up an Uber Eats delivery address by its place id), with
+' (PegaEnderecoGoogleAPI looks up an Uber Eats delivery address by its place id), with
 ' the one call Integracao makes: GET ?place_id=ID&key=KEY. It answers as Google does, always with
 ' status 200: {"result":{...},"status":"OK"}, or "NOT_FOUND", or "REQUEST_DENIED" for a key not
 ' registered. Stand-in paths on this host:

@@ -1,5 +1,5 @@
 ' Stands in for Goomer's integration API, https://api-integration.goomer.app and its development host
-' https://api-integration.goomer.ninja (JOBS.md B23, C2, C3, C5, C10), with the calls Integracao
+' https://api-integration.goomer.ninja, with the calls Integracao
 ' makes: POST auth/v1/authorize {"clientId","clientSecret","storeId","integrationToken"} and
 ' auth/v1/refresh {"refreshToken"} -> {"authToken","refreshToken"}; with header x-api-key: the
 ' authToken: GET orders/v1.1/list/new and list/cancelled -> {"orders":[ids]}, GET

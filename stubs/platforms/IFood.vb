@@ -1,5 +1,5 @@
-' Stands in for the iFood Merchant API, https://merchant-api.ifood.com.br (JOBS.md B1, C2, C3, C6,
-' C13, D1, D3, D4, D5), with the calls Integracao makes: authentication/v1.0 oauth/userCode and
+' Stands in for the iFood Merchant API, https://merchant-api.ifood.com.br, with the
+' calls Integracao makes: authentication/v1.0 oauth/userCode and
 ' oauth/token (grantType authorization_code and refresh_token), merchant/v1.0 merchants, merchant
 ' details, status, interruptions (list, delete), order/v1.0 events:polling, events/acknowledgment,
 ' orders/{id}, confirm, dispatch, readyToPickup, requestCancellation, accept/denyCancellation, and

@@ -1,4 +1,4 @@
-' Stands in for the JimiRobo table-ordering robot's local service (JOBS.md B24, D6), whose address is
+' Stands in for the JimiRobo table-ordering robot's local service, whose address is
 ' the store's setting Config.IpPortaJimiRobo: point it at http://jimirobo.stand-in (stubs/setup.sh
 ' maps the name to this machine). The calls Integracao makes, each with ?token=: GET
 ' robo/v3/buscapedidos (the tabs' items ordered at the tables, each handed out once), PUT

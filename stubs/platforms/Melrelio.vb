@@ -1,4 +1,4 @@
-' Stands in for Melrelio's API, https://api.melrelio.app (JOBS.md B4, C3), with the calls
+' Stands in for Melrelio's API, https://api.melrelio.app, with the calls
 ' Integracao makes: POST /v1/auth/login (form email, password, network), GET
 ' /v1/order/pending?date[$gte]=yyyy-MM-dd&date[$lte]=yyyy-MM-dd and POST /v1/order/{id}/next,
 ' both with "Authorization: Bearer" and X-NETWORK-ID.

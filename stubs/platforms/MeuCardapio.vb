@@ -1,4 +1,4 @@
-' Stands in for Meu Cardápio's API (JOBS.md B21, C2, C3, C5, D2), whose address is the store's
+' Stands in for Meu Cardápio's API, whose address is the store's
 ' setting Config.UrlMeuCardapio: point it at http://meucardapio.stand-in (stubs/setup.sh maps the
 ' name to this machine). The calls Integracao makes: POST api/registre/ (nome, identificador), POST
 ' api/token/ (client_id, client_secret, grant_type=client_credentials), GET

@@ -1,5 +1,5 @@
 ' Stands in for Neemo's integration API, https://deliveryapp.neemo.com.br/api/integration/v1/
-' (JOBS.md B3, C2, C3, C5), with the calls Integracao makes, each with the form field
+' with the calls Integracao makes, each with the form field
 ' token_account: POST order (created_at, status: the account's orders created since then in that
 ' status), POST order/{id} (one order) and PUT order/{id} (status 1 accepted, 2 finished,
 ' 3 cancelled, 4 dispatched).

@@ -1,5 +1,5 @@
 ' Stands in for OiMenu's API (table and card ordering), https://developers.oimenu.com.br/api/v1 or
-' the address in Config.OiMenuIPPorta, here http://oimenu.stand-in (JOBS.md B6), with the calls
+' the address in Config.OiMenuIPPorta, here http://oimenu.stand-in, with the calls
 ' Integracao makes: GET orders?token and PUT order/{id}/received?token; with "Authorization:
 ' Bearer token": GET events, PUT event/{id}/received, PUT table/{n}/close and card/{n}/close,
 ' PUT table/{n}/item/{id}/cancel, POST table/{n}/item {code,name,quantity,price}, PUT

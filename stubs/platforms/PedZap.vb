@@ -1,4 +1,4 @@
-' Stands in for PedZap's API, https://www.deeliv.app/apiv1 (JOBS.md B17, C2, C3, C5), with the
+' Stands in for PedZap's API, https://www.deeliv.app/apiv1, with the
 ' calls Integracao makes, the store's token in the Auth-Token header: GET pedidos/{status}/{page},
 ' GET pedido_completo/{id}, POST pedidos_status/{id} (the answer to a new order: ACE accepted, REJ
 ' refused) and PUT pedidos_status/{id} (later changes: REJ, PRE, LOC, ENT), both with the JSON body

@@ -1,4 +1,4 @@
-' Stands in for PediZap's order API (JOBS.md B13, C2, C3, C5), whose address is a store setting:
+' Stands in for PediZap's order API, whose address is a store setting:
 ' Config.URL2RS for the first account and URL2RS1 for the second; point them at
 ' http://pedizap.stand-in and http://pedizap2.stand-in (stubs/setup.sh maps the names to this
 ' machine). The calls Integracao makes, the account's token as the whole Authorization header:

@@ -1,5 +1,5 @@
-' Stands in for the delivery platforms' web APIs that Integracao calls with RestSharp (hosts:
-' ../shared/ref/JOBS.md section H). One Kestrel server on 127.0.0.1 listens on 443 (TLS, with the
+' Stands in for the delivery platforms' web APIs that Integracao calls with RestSharp.
+' One Kestrel server on 127.0.0.1 listens on 443 (TLS, with the
 ' server certificate that stubs/setup.sh makes for every platform host) and on 80 and 8889 (http),
 ' and hands each request to the platform whose host the Host header names: one file a platform
 ' (IFood.vb, Wabiz.vb, ...). A host with no file here gets 404. State is kept in memory.

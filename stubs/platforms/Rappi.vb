@@ -1,4 +1,4 @@
-' Stands in for Rappi's restaurant integration API (JOBS.md B15, C2, C3) in its two environments:
+' Stands in for Rappi's restaurant integration API in its two environments:
 ' production (token from https://rests-integrations.auth0.com, API at
 ' https://services.rappi.com.br) and development (rests-integrations-dev.auth0.com,
 ' microservices.dev.rappi.com), each with its own credentials, tokens and orders. The calls

@@ -1,4 +1,4 @@
-' Stands in for UaiRango's API, https://www.uairango.com/api2 (JOBS.md B10, C2, C3, D1, D2), with
+' Stands in for UaiRango's API, https://www.uairango.com/api2, with
 ' the calls Integracao makes: GET status, POST login ({"token"}), and with the login's Bearer token
 ' POST auth/estabelecimento/vincular/{tokenEstabelecimento}, GET auth/estabelecimentos, GET
 ' auth/pedidos/{idEstabelecimento}, GET auth/pedido/{cod}, POST auth/pedido/confirma/{cod},

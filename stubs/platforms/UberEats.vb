@@ -1,5 +1,5 @@
 ' Stands in for Uber Eats, https://login.uber.com/oauth/v2/token and https://api.uber.com
-' (JOBS.md B9, C2), with the calls Integracao makes: POST oauth/v2/token (client_id, client_secret,
+' with the calls Integracao makes: POST oauth/v2/token (client_id, client_secret,
 ' grant_type=client_credentials and scope in the query string), GET v1/eats/stores/{store}/
 ' created-orders and /canceled-orders, GET v2/eats/order/{id}, POST v1/eats/orders/{id}/
 ' accept_pos_order and /deny_pos_order (body {"reason"}).
@@ -97,7 +97,7 @@ Public Class UberEats
         Dim o = Find(r)
         If o Is Nothing Then Return Resp.Json(404, New JsonObject From {{"code", "not_found"}, {"message", "order not found"}})
         o.Reasons.Add(New JsonObject From {{"state", state}, {"body", r.Body}})
-        ' An accepted order can still be denied: that is how the program cancels it (C2).
+        ' An accepted order can still be denied: that is how the program cancels it ("Cancelar").
         If Str(o.Json, "current_state") <> "CREATED" AndAlso Not (state = "DENIED" AndAlso Str(o.Json, "current_state") = "ACCEPTED") Then Return Resp.Json(409, New JsonObject From {{"code", "conflict"}, {"message", "order is " & Str(o.Json, "current_state")}})
         o.Json("current_state") = state
         Return Resp.Empty(204)

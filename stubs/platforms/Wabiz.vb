@@ -1,5 +1,5 @@
-' Stands in for Wabiz's delivery API, https://delivery.wabiz.com.br/api/v1/ (JOBS.md B5, B27, C2,
-' C3, C5), with the calls Integracao makes: POST token (grant_type=password), GET orders/pending and
+' Stands in for Wabiz's delivery API, https://delivery.wabiz.com.br/api/v1/, with the
+' calls Integracao makes: POST token (grant_type=password), GET orders/pending and
 ' POST orders/status (internalKey, newOrderStatus 1-7, sendNotification, additionalMessage,
 ' isProcessed; 2 accepted, 3 in production, 5 dispatched, 6 finished, 7 cancelled).
 '

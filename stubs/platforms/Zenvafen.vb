@@ -1,5 +1,5 @@
 ' Stands in for ZENVAFEN (CCM Pedido Online), api.ccmpedidoonline.com.br over https and http
-' (JOBS.md B2, C2, C3, C5), with the calls Integracao makes, all GET with the token in the query:
+' with the calls Integracao makes, all GET with the token in the query:
 ' wsccm_v2.php?funcao=activePing|passivePing&codFilial&primeiraVerificacao (store heartbeat),
 ' wsccm_v2.php?codFilial (the branch's order feed, XML), wsccm.php?import={nro} (order taken),
 ' wsccm.php?funcao=pushCliente (message to the customer), funcao=recusarPedido&pedido&msg and

@@ -1,5 +1,5 @@
 ' One SQLite file per database, one shared connection behind a lock, so that two clients can
-' write at once as SQL Server lets them (SQL-SURFACE.md §4). A client's transaction is the
+' write at once as SQL Server lets them. A client's transaction is the
 ' SQLite transaction; writes that other clients make meanwhile are kept in a list and made
 ' again after a rollback, so a rollback undoes only the work of the client that asked for it.
 Imports System.Globalization

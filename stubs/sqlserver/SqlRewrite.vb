@@ -1,4 +1,4 @@
-' Turns the T-SQL that Integracao sends into SQLite statements (SQL-SURFACE.md §3.3): strips
+' Turns the T-SQL that Integracao sends into SQLite statements: strips
 ' SET DATEFORMAT, maps TOP, ISNULL, SUBSTRING, RIGHT, CONVERT, DATEDIFF, '+' on strings,
 ' SCOPE_IDENTITY/@@IDENTITY and dbo., turns dd/mm/yyyy literals into ISO text, compares
 ' literals and parameters with the case-insensitive collation, and splits the batch on ';'.
