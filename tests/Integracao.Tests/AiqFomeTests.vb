@@ -1,7 +1,7 @@
 Imports Newtonsoft.Json.Linq
 
-' aiqfome (JOBS.md B19, C3, D1, A4, C8) on its stand-in (stubs/platforms/AiqFome.vb), two accounts
-' of one application, behind the licence check.
+' aiqfome on its stand-in (stubs/platforms/AiqFome.vb), two accounts of one application, behind the
+' licence check: polling, dispatch, the store list, closing the stores at exit and saved-file import.
 <Collection("Programa")>
 Public Class AiqFomeTests
 
@@ -36,7 +36,7 @@ Public Class AiqFomeTests
                                      "AprovacaoAutomaticaIntegracaoIFoodAPI", Aprovacao)
     End Function
 
-    ' B19: token, stores read and opened, orders and detail, accept (dialog or automatic) with
+    ' The poll: token, stores read and opened, orders and detail, accept (dialog or automatic) with
     ' mark-as-read, or reject; a second pass refreshes the second account's token and takes nothing again.
     <Theory>
     <InlineData("N", True)>
@@ -79,7 +79,7 @@ Public Class AiqFomeTests
         Principal.Dispose()
     End Sub
 
-    ' B19 on the sandbox host ("Desenvolve", http on port 8889): an order cancelled on the platform
+    ' The poll on the sandbox host ("Desenvolve", http on port 8889): an order cancelled on the platform
     ' comes back in orders with is_cancelled and is cancelled in the database.
     <Fact>
     Public Sub OrderCancelledOnThePlatform_IsCancelledInTheDatabase()
@@ -97,7 +97,7 @@ Public Class AiqFomeTests
         Principal.Dispose()
     End Sub
 
-    ' C3: dispatching an order of each account marks it ready with that account's token.
+    ' Dispatching an order of each account marks it ready with that account's token.
     <Fact>
     Public Sub Dispatch_MarksReadyOnTheAccountOfTheOrder()
         Dim A = Plataformas.Novo, B = Plataformas.Novo
@@ -117,7 +117,7 @@ Public Class AiqFomeTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the order file the poll saved (the order rejected) is imported by "Importar Json".
+    ' The order file the poll saved (the order rejected) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()
         Dim A = Plataformas.Novo
@@ -130,7 +130,7 @@ Public Class AiqFomeTests
         Principal.Dispose()
     End Sub
 
-    ' D1: "Exibir Lojas" lists the stores of both accounts.
+    ' "Exibir Lojas" lists the stores of both accounts.
     <Fact>
     Public Sub ShowStores_ListsTheStoresOfBothAccounts()
         Dim Principal = Prepara("S")
@@ -143,7 +143,7 @@ Public Class AiqFomeTests
         Principal.Dispose()
     End Sub
 
-    ' A4: "Sair" with the operator's password closes the AiqFome and Americanas stores the polls opened.
+    ' "Sair" with the operator's password closes the AiqFome and Americanas stores the polls opened.
     <Fact>
     Public Sub Exit_ClosesTheOpenStores()
         AmericanasTests.Prepara("S").Dispose()

@@ -1,5 +1,5 @@
-' Americanas Delivery (JOBS.md B22, C4, C8) on its stand-in (stubs/platforms/Americanas.vb), behind
-' the licence check.
+' Americanas Delivery on its stand-in (stubs/platforms/Americanas.vb), behind the licence check:
+' polling, saved-file import and counter pickups.
 <Collection("Programa")>
 Public Class AmericanasTests
 
@@ -22,7 +22,7 @@ Public Class AmericanasTests
                                      "AprovacaoAutomaticaIntegracaoIFoodAPI", Aprovacao)
     End Function
 
-    ' B22: token, store opened, orders and detail, approve (dialog or automatic) or cancel (the
+    ' The poll: token, store opened, orders and detail, approve (dialog or automatic) or cancel (the
     ' ledger row of a rejected order then turns C); the approved order leaves the list.
     <Theory>
     <InlineData("N", True)>
@@ -44,7 +44,7 @@ Public Class AmericanasTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the order file the poll saved (the order rejected) is imported by "Importar Json".
+    ' The order file the poll saved (the order rejected) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()
         Dim A = Plataformas.Novo
@@ -57,7 +57,7 @@ Public Class AmericanasTests
         Principal.Dispose()
     End Sub
 
-    ' C4: "Retirar" on a counter pickup sends ready.
+    ' "Retirar" on a counter pickup sends ready.
     <Fact>
     Public Sub Pickup_SendsReady()
         Dim A = Plataformas.Novo

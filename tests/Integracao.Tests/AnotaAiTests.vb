@@ -1,5 +1,5 @@
-' Anota Aí (JOBS.md B14, C2, C3, C4, C5, C8) on its stand-in (stubs/platforms/AnotaAi.vb), behind the
-' licence check.
+' Anota Aí on its stand-in (stubs/platforms/AnotaAi.vb), behind the licence check: polling,
+' saved-file import, cancel, dispatch, finish and counter pickups.
 <Collection("Programa")>
 Public Class AnotaAiTests
 
@@ -35,7 +35,7 @@ Public Class AnotaAiTests
         Return NaPlataforma(Id)("calls").Select(Function(C) CStr(C)).ToArray
     End Function
 
-    ' B14: the ping list, each order's detail, a delivery into Entrega and a table's order into
+    ' The poll: the ping list, each order's detail, a delivery into Entrega and a table's order into
     ' Termin1, both accepted; or both rejected with cancel (the ledger row turns C). A second poll
     ' finds nothing new.
     <Theory>
@@ -85,7 +85,7 @@ Public Class AnotaAiTests
         Principal.Dispose()
     End Sub
 
-    ' B14: an order cancelled on the platform (check 6) is cancelled in the database and
+    ' The poll: an order cancelled on the platform (check 6) is cancelled in the database and
     ' acknowledged with finalize.
     <Fact>
     Public Sub OrderCancelledOnThePlatform_IsCancelledInTheDatabase()
@@ -102,7 +102,7 @@ Public Class AnotaAiTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the order file the poll saved (the order rejected) is imported by "Importar Json".
+    ' The order file the poll saved (the order rejected) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()
         Dim D = Plataformas.Novo
@@ -115,7 +115,7 @@ Public Class AnotaAiTests
         Principal.Dispose()
     End Sub
 
-    ' C2: "Cancelar" with the operator's password and a reason sends cancel with the reason.
+    ' "Cancelar" with the operator's password and a reason sends cancel with the reason.
     <Fact>
     Public Sub Cancel_SendsCancel()
         Dim D = Plataformas.Novo
@@ -133,7 +133,7 @@ Public Class AnotaAiTests
         Principal.Dispose()
     End Sub
 
-    ' C3 then C5: "Expedir" sends ready, "Finalizar" sends finalize.
+    ' "Expedir" sends ready, "Finalizar" sends finalize.
     <Fact>
     Public Sub DispatchThenFinish_SendReadyAndFinalize()
         Dim D = Plataformas.Novo
@@ -151,7 +151,7 @@ Public Class AnotaAiTests
         Principal.Dispose()
     End Sub
 
-    ' C4: "Retirar" marks a counter pickup collected: ready on the platform, ledger E.
+    ' "Retirar" marks a counter pickup collected: ready on the platform, ledger E.
     <Fact>
     Public Sub Pickup_SendsReady()
         Dim D = Plataformas.Novo

@@ -32,7 +32,7 @@ Public Class ApiPlataforma
     End Sub
 
     ' An order saved in the platform's folder as the program saves it on Windows (lines ending in
-    ' CRLF), read back as Button9 (C8) reads the chosen file.
+    ' CRLF), read back as Button9 ("Importar Json") reads the chosen file.
     Public Shared Function Arquivo(Pasta As String, Nome As String, Texto As String) As String
         Dim Caminho = IO.Path.Combine(Application.StartupPath, Pasta, Nome)
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Caminho))

@@ -1,6 +1,6 @@
 Public Class Bancada
 
-    ' C8: "Importar Json" with the daily password, the platform chosen in ComboBox1, the file picked.
+    ' "Importar Json" with the daily password, the platform chosen in ComboBox1, the file picked.
     Public Shared Sub ImportaArquivo(Frm As Form1, Plataforma As String, Arquivo As String)
         Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)
         Programa.Arquivo = Arquivo

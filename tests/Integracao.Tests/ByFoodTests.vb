@@ -1,5 +1,5 @@
-' B12 ByFood and PedeAgora (one function, two accounts), table orders into Termin1, C2, C3 and C8
-' behind the licence check, on the stand-in stubs/platforms/ByFood.vb.
+' ByFood and PedeAgora (one function, two accounts): import, table orders into Termin1, status
+' updates and saved-file import, behind the licence check, on the stand-in stubs/platforms/ByFood.vb.
 <Collection("Programa")>
 Public Class ByFoodTests
 
@@ -23,7 +23,7 @@ Public Class ByFoodTests
         Return ApiPlataforma.Principal(Posicao, Letra)
     End Function
 
-    ' STD-IMPORT for each account: accepted (by the operator or automatically) the order is
+    ' The poll of each account: accepted (by the operator or automatically) the order is
     ' confirmed and inserted under the account's letter; rejected it is cancelled on the platform.
     <Theory>
     <InlineData(True, "N", True)>
@@ -63,7 +63,7 @@ Public Class ByFoodTests
         Frm.Dispose()
     End Sub
 
-    ' C2 cancel (ByFood) and C3 dispatch with a courier (PedeAgora): the status call, then the
+    ' Cancel (ByFood) and dispatch with a courier (PedeAgora): the status call, then the
     ' database.
     <Theory>
     <InlineData(True)>
@@ -84,7 +84,7 @@ Public Class ByFoodTests
         Frm.Dispose()
     End Sub
 
-    ' C8: a saved order list is imported, its first order inserted with no platform call.
+    ' A saved order list is imported, its first order inserted with no platform call.
     <Fact>
     Public Sub SavedOrderFileIsImported()
         Dim Ref = CStr(Now.Ticks Mod 1000000000)

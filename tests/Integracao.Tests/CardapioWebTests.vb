@@ -1,5 +1,5 @@
-' Cardápio Web (JOBS.md B25, C2, C3, C5, C8) on its stand-in (stubs/platforms/CardapioWeb.vb), behind
-' the licence check.
+' Cardápio Web on its stand-in (stubs/platforms/CardapioWeb.vb), behind the licence check: polling,
+' saved-file import, cancel, dispatch and finish.
 <Collection("Programa")>
 Public Class CardapioWebTests
 
@@ -24,7 +24,7 @@ Public Class CardapioWebTests
         Return CStr(Plataformas.Stub("GET", Base & "/_stub/state")("orders")(0)("status"))
     End Function
 
-    ' B25: orders and detail, confirm (dialog or automatic) or reject with a cancel (the ledger row,
+    ' The poll: orders and detail, confirm (dialog or automatic) or reject with a cancel (the ledger row,
     ' App 1, then turns C); the order is taken once.
     <Theory>
     <InlineData("N", True)>
@@ -55,7 +55,7 @@ Public Class CardapioWebTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the order file the poll saved (the order rejected) is imported by "Importar Json".
+    ' The order file the poll saved (the order rejected) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()
         Dim A = Plataformas.Novo
@@ -68,7 +68,7 @@ Public Class CardapioWebTests
         Principal.Dispose()
     End Sub
 
-    ' C2: "Cancelar" sends cancel with its reason and cancels the delivery in the point of sale.
+    ' "Cancelar" sends cancel with its reason and cancels the delivery in the point of sale.
     <Fact>
     Public Sub Cancel_SendsCancel()
         Dim A = Plataformas.Novo
@@ -85,7 +85,7 @@ Public Class CardapioWebTests
         Principal.Dispose()
     End Sub
 
-    ' C3 then C5: "Expedir" sends ready, "Finalizar" sends finalize.
+    ' "Expedir" sends ready, "Finalizar" sends finalize.
     <Fact>
     Public Sub DispatchThenFinish_SendReadyAndFinalize()
         Dim A = Plataformas.Novo

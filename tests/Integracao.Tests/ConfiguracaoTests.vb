@@ -1,8 +1,8 @@
-' E1 and E2 (JOBS.md): the settings forms of the Configuração and Utilitarios menus.
+' The settings forms of the Configuração and Utilitarios menus.
 <Collection("Programa")>
 Public Class ConfiguracaoTests
 
-    ' E1: the item pauses Timer1 while its form is open; every field and box the form saves is
+    ' Each Configuração item pauses Timer1 while its form is open; every field and box the form saves is
     ' shown again when the form is opened anew, so Load reads each value where Save wrote it.
     <Theory>
     <InlineData("IFood")>
@@ -82,7 +82,7 @@ Public Class ConfiguracaoTests
                                            Select(Function(C) C.Name & "=" & If(TypeOf C Is CheckBox, DirectCast(C, CheckBox).Checked.ToString, If(TypeOf C Is RadioButton, DirectCast(C, RadioButton).Checked.ToString, C.Text))))
     End Function
 
-    ' E2: FrmMacAddress saves the polling interval and the table/card range; BuscaTempoPooling
+    ' FrmMacAddress saves the polling interval and the table/card range; BuscaTempoPooling
     ' splits the interval among the platforms ticked at login (two here: 45 s / 2).
     <Fact>
     Public Sub PollingIntervalAndTransferRangeAreSavedAndUsed()
@@ -117,7 +117,7 @@ Public Class ConfiguracaoTests
         End Try
     End Sub
 
-    ' E2: "Exibir" shows this machine's adapters (name, IP, MAC) in the window's grid.
+    ' FrmMacAddress's "Exibir" shows this machine's adapters (name, IP, MAC) in the window's grid.
     <Fact>
     Public Sub ShowListsThisMachinesAdapters()
         Dim Principal = Tela.Principal()

@@ -1,4 +1,5 @@
-' Delivery Direto (JOBS.md B7, C3, C5, C8) against the stand-in of stubs/platforms/DeliveryDireto.vb.
+' Delivery Direto against the stand-in of stubs/platforms/DeliveryDireto.vb: polling, dispatch,
+' finish and saved-file import.
 <Collection("Programa")>
 Public Class DeliveryDiretoTests
 
@@ -30,7 +31,7 @@ Public Class DeliveryDiretoTests
         Return String.Join(",", Plataformas.Chamadas(Url, "/orders/" & Id & "/status", True).Select(Function(C) C.Substring(C.IndexOf("""status"":""") + 10).TrimEnd("}"c, """"c)))
     End Function
 
-    ' B7: store and admin tokens, the waiting orders since the login date; the delivery is saved and
+    ' The poll: store and admin tokens, the waiting orders since the login date; the delivery is saved and
     ' the table order goes onto its tab, both APPROVED on the platform; the last id kept in Config.
     <Fact>
     Public Sub B7_PollSavesDeliveryAndTableOrdersAndApprovesThem()
@@ -55,7 +56,7 @@ Public Class DeliveryDiretoTests
         End Try
     End Sub
 
-    ' C3 then C5: dispatched with a courier (IN_TRANSIT), then finished (DONE).
+    ' Dispatched with a courier (IN_TRANSIT), then finished (DONE).
     <Fact>
     Public Sub C3_C5_DispatchAndFinishSendInTransitAndDone()
         Dim Id = Plataformas.Novo
@@ -75,7 +76,7 @@ Public Class DeliveryDiretoTests
         End Try
     End Sub
 
-    ' C8: the saved PedSimplificado file, with its partner of the same name in the DeliveryDireto
+    ' The saved PedSimplificado file, with its partner of the same name in the DeliveryDireto
     ' folder, is imported with no call to the platform.
     <Fact>
     Public Sub C8_SavedOrderFilesAreImported()

@@ -1,5 +1,6 @@
-' B11 Delivery Much (password-grant JWT, company read from it, store online), C2, C3, C6, C7, C8
-' and A4 behind the licence check, on the stand-in stubs/platforms/DeliveryMuch.vb.
+' Delivery Much polling (password-grant JWT, company read from it, store online), cancel, dispatch,
+' courier logistics, delivery times, saved-file import and exit, behind the licence check, on the
+' stand-in stubs/platforms/DeliveryMuch.vb.
 <Collection("Programa")>
 Public Class DeliveryMuchTests
 
@@ -62,7 +63,7 @@ Public Class DeliveryMuchTests
         Frm.Dispose()
     End Sub
 
-    ' C2 cancel and C3 dispatch with a courier: PATCH cancel / ready, then the database.
+    ' Cancel and dispatch with a courier: PATCH cancel / ready, then the database.
     <Theory>
     <InlineData("Cancelar")>
     <InlineData("Expedir")>
@@ -81,7 +82,7 @@ Public Class DeliveryMuchTests
         Frm.Dispose()
     End Sub
 
-    ' C6: "Requisitar Logística" posts the delivery as an offline order of the open company and
+    ' "Requisitar Logística" posts the delivery as an offline order of the open company and
     ' records the request ('L'); "Cancelar Logística" cancels that request and marks it, not the order, 'X'.
     <Fact>
     Public Sub LogisticsRequestPostsAnOfflineOrder()
@@ -105,7 +106,7 @@ Public Class DeliveryMuchTests
         Frm.Dispose()
     End Sub
 
-    ' C7: "Tempo Entrega" sends the delivery and pickup times to the company.
+    ' "Tempo Entrega" sends the delivery and pickup times to the company.
     <Fact>
     Public Sub DeliveryTimeButtonPatchesTheCompany()
         Dim Frm = Abre()
@@ -119,7 +120,7 @@ Public Class DeliveryMuchTests
         Frm.Dispose()
     End Sub
 
-    ' C8: a saved order list is imported as Delivery Much deliveries, with no platform call.
+    ' A saved order list is imported as Delivery Much deliveries, with no platform call.
     <Fact>
     Public Sub SavedOrderFileIsImported()
         Dim Id = CStr(Now.Ticks Mod 1000000000)
@@ -132,7 +133,7 @@ Public Class DeliveryMuchTests
         Frm.Dispose()
     End Sub
 
-    ' A4: "Sair" with the operator's password sets the open store offline before the exit.
+    ' "Sair" with the operator's password sets the open store offline before the exit.
     <Fact>
     Public Sub ExitSetsTheStoreOffline()
         Dim Frm = Abre()

@@ -1,5 +1,6 @@
-' ELREBEX (JOBS.md B16, C2, C3, C5, C8) on its stand-in (stubs/platforms/Elrebex.vb), behind the
-' licence check. ELREBEX gives no cancellation of its own: its feed only hands out new orders.
+' ELREBEX on its stand-in (stubs/platforms/Elrebex.vb), behind the licence check: polling, saved-file
+' import, cancel, dispatch and finish. ELREBEX gives no cancellation of its own: its feed only hands
+' out new orders.
 <Collection("Programa")>
 Public Class ElrebexTests
 
@@ -30,7 +31,7 @@ Public Class ElrebexTests
         Return Plataformas.Stub("GET", Base & "/_stub/state")("orders").Single(Function(O) CStr(O("numeropedido")) = Numero)("statusCalls").Select(Function(C) CStr(C)).ToArray
     End Function
 
-    ' B16: the attendance check, then the XML feed; each order accepted with PREPARO, or rejected
+    ' The poll: the attendance check, then the XML feed; each order accepted with PREPARO, or rejected
     ' with CANCELADO (the ledger row turns C); a third poll finds nothing new.
     <Theory>
     <InlineData("N", True)>
@@ -52,7 +53,7 @@ Public Class ElrebexTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the feed file the poll saved (the order rejected) is imported by "Importar Json". The
+    ' The feed file the poll saved (the order rejected) is imported by "Importar Json". The
     ' import takes a file's first order, and the others not yet in the ledger: files of earlier
     ' polls (one a minute) are removed first.
     <Fact>
@@ -69,7 +70,7 @@ Public Class ElrebexTests
         Principal.Dispose()
     End Sub
 
-    ' C2: "Cancelar" with the operator's password and a reason sends CANCELADO.
+    ' "Cancelar" with the operator's password and a reason sends CANCELADO.
     <Fact>
     Public Sub Cancel_SendsCancelado()
         Dim A = Plataformas.Novo
@@ -85,7 +86,7 @@ Public Class ElrebexTests
         Principal.Dispose()
     End Sub
 
-    ' C3 then C5: "Expedir" sends ENTREGA, "Finalizar" sends FINALIZADO.
+    ' "Expedir" sends ENTREGA, "Finalizar" sends FINALIZADO.
     <Fact>
     Public Sub DispatchThenFinish_SendTheirStatuses()
         Dim A = Plataformas.Novo

@@ -1,12 +1,12 @@
 Imports MySql.Data.MySqlClient
 
-' Store 2204's order mirror (JOBS.md STD-IMPORT step 5): an accepted order is also written to
+' Store 2204's order mirror: an accepted order is also written to
 ' EntregaAPI and MoventraAPI on MySQL (pedidos.example, BANCO), the MariaDB that
 ' 003_Integracao/db/mariadb.sh starts.
 <Collection("Programa")>
 Public Class EspelhoMySqlTests
 
-    ' B3 (Neemo, accepted automatically) with the store code 2204: the order and its two items.
+    ' A Neemo order, accepted automatically, with the store code 2204: the order and its two items.
     <Fact>
     Public Sub Loja2204_ImportWritesEntregaAPIAndMoventraAPI()
         Dim Id = Plataformas.Novo

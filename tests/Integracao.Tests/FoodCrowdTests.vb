@@ -1,4 +1,4 @@
-' B8 FoodCrowd (the Valvonex files), behind the licence check as Timer1_Tick calls it: orders
+' FoodCrowd (the Valvonex files) polling, behind the licence check as Timer1_Tick calls it: orders
 ' from the stand-in (stubs/platforms/FoodCrowd.vb) read back from the database and its record.
 <Collection("Programa")>
 Public Class FoodCrowdTests

@@ -1,5 +1,6 @@
-' Foody Delivery (JOBS.md B18, B27, C8), the courier logistics the point of sale's deliveries are
-' sent to, on its stand-in (stubs/platforms/FoodyDelivery.vb), behind the licence check.
+' Foody Delivery, the courier logistics the point of sale's deliveries are sent to (by the poll,
+' the status sync and "Importar Json"), on its stand-in (stubs/platforms/FoodyDelivery.vb), behind
+' the licence check.
 <Collection("Programa")>
 Public Class FoodyDeliveryTests
     Implements IDisposable
@@ -7,8 +8,8 @@ Public Class FoodyDeliveryTests
     Private Const Base As String = "https://app.foodydelivery.com"
 
     ' A delivery of today typed in the point of sale (NumeroPedidoDelivery holds the test's own
-    ' id), numbered past the small ids of other platforms' orders (B27 finds the ledger row by the
-    ' id alone, and Foody Delivery's id is the Numero); returns its Numero.
+    ' id), numbered past the small ids of other platforms' orders (the status sync finds the ledger
+    ' row by the id alone, and Foody Delivery's id is the Numero); returns its Numero.
     Private Shared Function Entrega(Id As String, Optional Retirar As String = "N", Optional Expedido As String = "N") As Integer
         Programa.Executa("Insert Into Entrega (Empresa, Numero, Cliente, DataC, DataEntrega, Hora, SubTotal, Desconto, Tarifa, Total, Troco, Forma, SituacaoPgto, " &
                          "NomCliente, Nome, Fone, Endereco, Bairro, Cidade, UF, Obs, ObsCli, Baixa, Tipo, RetirarBalcao, Expedido, PedidoFinalizado, NumeroPedidoDelivery, " &
@@ -39,9 +40,10 @@ Public Class FoodyDeliveryTests
         Return CStr(Programa.Valor("Select EnviadaFoodyDelivery From Entrega Where Numero=@p0", Numero)) & " " & CStr(Programa.Valor("Select UIdFoodDelivery From Entrega Where Numero=@p0", Numero))
     End Function
 
-    ' B18: the day's deliveries but counter pickups are sent (with FoodDeliveryEnviarEntregaAposExpedicao
-    ' only dispatched ones), each marked sent with its uid and a ledger row L, App Y; a delivery
-    ' changed in the point of sale afterwards (EnviadaFoodyDelivery A) is sent again with PUT.
+    ' The poll: the day's deliveries but counter pickups are sent (with
+    ' FoodDeliveryEnviarEntregaAposExpedicao only dispatched ones), each marked sent with its uid and a
+    ' ledger row L, App Y; a delivery changed in the point of sale afterwards (EnviadaFoodyDelivery A)
+    ' is sent again with PUT.
     <Theory>
     <InlineData("N")>
     <InlineData("S")>
@@ -63,7 +65,7 @@ Public Class FoodyDeliveryTests
         Principal.Dispose()
     End Sub
 
-    ' B27: once the courier is on the way (status dispatched, with the courier), the status sync
+    ' Once the courier is on the way (status dispatched, with the courier), the status sync
     ' dispatches the delivery in the point of sale with the courier of that name.
     <Fact>
     Public Sub StatusSync_DispatchesWhenTheCourierIsOnTheWay()
@@ -82,7 +84,7 @@ Public Class FoodyDeliveryTests
         Principal.Dispose()
     End Sub
 
-    ' C8 "FoodyDelivery": the ticked row's delivery is sent again, as a new order.
+    ' "Importar Json" with "FoodyDelivery": the ticked row's delivery is sent again, as a new order.
     <Fact>
     Public Sub ImportJson_ResendsTheTickedRows()
         Dim Numero = Entrega(Plataformas.Novo)

@@ -1,4 +1,5 @@
-' GloriaFood (JOBS.md B20, C8) on its stand-in (stubs/platforms/GloriaFood.vb), behind the licence check.
+' GloriaFood on its stand-in (stubs/platforms/GloriaFood.vb), behind the licence check: polling and
+' saved-file import.
 <Collection("Programa")>
 Public Class GloriaFoodTests
 
@@ -18,7 +19,7 @@ Public Class GloriaFoodTests
         Return Plataformas.Principal("L"c, "AuthorizationGloriaFood", "gfkey10", "AprovacaoAutomaticaIntegracaoIFoodAPI", Aprovacao)
     End Function
 
-    ' B20: the pop hands out the orders once; only accepted and pending ones are taken, accepted
+    ' The poll: the pop hands out the orders once; only accepted and pending ones are taken, accepted
     ' (dialog or automatic) or rejected.
     <Theory>
     <InlineData("N", True)>
@@ -54,7 +55,7 @@ Public Class GloriaFoodTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the order file the pop saved (the order rejected) is imported by "Importar Json".
+    ' The order file the pop saved (the order rejected) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()
         Dim Principal = Prepara("N")

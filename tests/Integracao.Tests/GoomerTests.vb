@@ -1,5 +1,5 @@
-' Goomer (JOBS.md B23, C2, C3, C5, C8, C10) on its stand-in (stubs/platforms/Goomer.vb), behind the
-' licence check.
+' Goomer on its stand-in (stubs/platforms/Goomer.vb), behind the licence check: polling, saved-file
+' import, cancel, dispatch, finish and the table's pre-bill.
 <Collection("Programa")>
 Public Class GoomerTests
 
@@ -34,7 +34,7 @@ Public Class GoomerTests
         Return Plataformas.Stub("GET", Base & "/_stub/state")("orders").Single(Function(O) CStr(O("id")) = Id)
     End Function
 
-    ' B23: authorize (refresh token kept in Config), new orders and details; a delivery preparing
+    ' The poll: authorize (refresh token kept in Config), new orders and details; a delivery preparing
     ' (dialog or automatic) or denied, a table's and a tab's orders into Termin1 and accepted. The
     ' program started again refreshes with the kept token.
     <Theory>
@@ -63,7 +63,7 @@ Public Class GoomerTests
         Principal.Dispose()
     End Sub
 
-    ' B23: an order cancelled on the platform (list/cancelled) is cancelled in the database.
+    ' The poll: an order cancelled on the platform (list/cancelled) is cancelled in the database.
     <Fact>
     Public Sub OrderCancelledOnThePlatform_IsCancelledInTheDatabase()
         Dim D = Plataformas.Novo
@@ -77,7 +77,7 @@ Public Class GoomerTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the order file the poll saved (the order denied), its lines ended with CRLF as on Windows
+    ' The order file the poll saved (the order denied), its lines ended with CRLF as on Windows
     ' (the import takes the text before the first CRLF), is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()
@@ -93,7 +93,7 @@ Public Class GoomerTests
         Principal.Dispose()
     End Sub
 
-    ' C2: "Cancelar" sends cancel.
+    ' "Cancelar" sends cancel.
     <Fact>
     Public Sub Cancel_SendsCancel()
         Dim D = Plataformas.Novo
@@ -110,7 +110,7 @@ Public Class GoomerTests
         Principal.Dispose()
     End Sub
 
-    ' C3 then C5: "Expedir" sends delivering, "Finalizar" sends finished.
+    ' "Expedir" sends delivering, "Finalizar" sends finished.
     <Fact>
     Public Sub DispatchThenFinish_SendTheirStatuses()
         Dim D = Plataformas.Novo
@@ -128,7 +128,7 @@ Public Class GoomerTests
         Principal.Dispose()
     End Sub
 
-    ' C10: "Enviar Pré-Conta" sends the table's bill with its items and service; a card without
+    ' "Enviar Pré-Conta" sends the table's bill with its items and service; a card without
     ' service (Comissao 'N') still sends its items and subtotal, with no service.
     <Theory>
     <InlineData("S", "2,59", "28,49")>

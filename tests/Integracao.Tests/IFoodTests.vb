@@ -1,8 +1,10 @@
 Imports Newtonsoft.Json.Linq
 
-' iFood Merchant API (JOBS.md B1, C2-C4, C6, C8, C13, D1, D3-D5, B27) against the stand-in of
-' stubs/platforms/IFood.vb: each test registers its own app and store, leaves the store's
-' authorisation (code and verifier) in Config as D5 does, and opens Form1 with code "1".
+' iFood Merchant API against the stand-in of stubs/platforms/IFood.vb: polling, cancel, dispatch,
+' counter pickup, courier logistics, saved-file import, disputes, the store list, interruptions and
+' details, the user-code authorisation and the status sync. Each test registers its own app and
+' store, leaves the store's authorisation (code and verifier) in Config as the user-code
+' authorisation does, and opens Form1 with code "1".
 <Collection("Programa")>
 Public Class IFoodTests
     Implements IDisposable
@@ -56,7 +58,7 @@ Public Class IFoodTests
         Return Plataformas.Stub("GET", "https://" & Host & "/_stub/state")("events").Count(Function(E) CStr(E("orderId")) = Id And CStr(E("code")).StartsWith(Codigo) And Not CBool(E("acknowledged")))
     End Function
 
-    ' B1 and D5: the code and verifier left in Config are exchanged for tokens, written to Config;
+    ' The poll: the code and verifier left in Config are exchanged for tokens, written to Config;
     ' the store's status is read, a new order saved (Entrega, Moventra, ObsLancada, Clientes, IFood
     ' 'T'), confirmed and its event acknowledged; when the access token runs out, or iFood refuses
     ' it (401), the refresh token renews it on the next poll, which imports the new order.
@@ -84,7 +86,7 @@ Public Class IFoodTests
         Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Seguinte)))
     End Sub
 
-    ' STD-IMPORT: the operator rejects the order in FrmExibePedido (ledger 'R', cancellation 509),
+    ' A new order: the operator rejects it in FrmExibePedido (ledger 'R', cancellation 509),
     ' or the automatic approval accepts it with no dialog.
     <Theory>
     <InlineData(False, "R")>
@@ -98,7 +100,7 @@ Public Class IFoodTests
         Assert.Equal(Automatica, Chamou($"/orders/{Id}/confirm"))
     End Sub
 
-    ' B1: an order of a customer the store blocked is rejected (code 507), not saved.
+    ' The poll: an order of a customer the store blocked is rejected (code 507), not saved.
     <Fact>
     Public Sub B1_BlockedCustomerIsRejected()
         Dim Cliente = Novo()
@@ -110,7 +112,7 @@ Public Class IFoodTests
         Assert.Contains(Plataformas.Chamadas(Host, $"/orders/{Id}/requestCancellation", True), Function(C) C.Contains("""cancellationCode"" : 507"))
     End Sub
 
-    ' B1: the platform's events move the ledger (the program's confirm already gave a CFM).
+    ' The poll: the platform's events move the ledger (the program's confirm already gave a CFM).
     <Theory>
     <InlineData("CFM", "D")>
     <InlineData("DSP", "E")>
@@ -123,7 +125,7 @@ Public Class IFoodTests
         Assert.Equal(0, NaoLidos(Id))
     End Sub
 
-    ' B1: CLT keeps the courier's pickup code of the order's details.
+    ' The poll: CLT keeps the courier's pickup code of the order's details.
     <Fact>
     Public Sub B1_CollectedStoresThePickupCode()
         Dim Id = Importa()
@@ -132,7 +134,7 @@ Public Class IFoodTests
         Assert.Equal("4321", Programa.Valor("Select CodigoColeta From Entrega Where NumeroPedidoDelivery=@p0", Id))
     End Sub
 
-    ' B1: the customer's cancellation request, accepted in FrmExibePedido or by the automatic
+    ' The poll: the customer's cancellation request, accepted in FrmExibePedido or by the automatic
     ' rule, cancels the delivery; denied, it stays.
     <Theory>
     <InlineData(True, False)>
@@ -150,7 +152,7 @@ Public Class IFoodTests
         Assert.Equal(If(Cancela, "C", "D"), Situacao(Id))
     End Sub
 
-    ' B1: an indoor TABLE order goes to the table's tab (Termin1), with kitchen printing; its
+    ' The poll: an indoor TABLE order goes to the table's tab (Termin1), with kitchen printing; its
     ' later events are read and a delivery order after it is imported.
     <Fact>
     Public Sub B1_TableOrderGoesToTermin1()
@@ -165,7 +167,7 @@ Public Class IFoodTests
         Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Seguinte)))
     End Sub
 
-    ' C13: a dispute (HSD) opens FrmNegociacao; accept, reject and the alternative answer the
+    ' A dispute (HSD) opens FrmNegociacao; accept, reject and the alternative answer the
     ' platform, and so do the automatic rules, rejection first.
     <Theory>
     <InlineData("Button2", "/accept")>
@@ -197,7 +199,7 @@ Public Class IFoodTests
         Frm.ComboBox5.SelectedItem = Loja
     End Sub
 
-    ' D1: after a poll (which exchanged the authorisation), "Exibir Lojas" lists the app's stores.
+    ' After a poll (which exchanged the authorisation), "Exibir Lojas" lists the app's stores.
     <Fact>
     Public Sub D1_StoresAreListed()
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
@@ -206,7 +208,7 @@ Public Class IFoodTests
         Assert.Contains(Frm.DataGridRequisicao.Rows.Cast(Of DataGridViewRow), Function(L) CStr(L.Cells(2).Value) = $"IdLoja: {Loja}  -  Nome Loja: LOJA TESTE")
     End Sub
 
-    ' D3: the store's interruptions are listed, and the one covering today deleted.
+    ' The store's interruptions are listed, and the one covering today deleted.
     <Fact>
     Public Sub D3_InterruptionIsListedAndDeleted()
         Plataformas.Stub("POST", "https://" & Host & "/_stub/interruptions", $"{{""merchantId"":""{Loja}"",""id"":""int1"",""description"":""Feriado"",""start"":""{Today:s}"",""end"":""{Today.AddHours(23):s}""}}")
@@ -219,7 +221,7 @@ Public Class IFoodTests
         Assert.Empty(Plataformas.Stub("GET", "https://" & Host & "/_stub/state")("interruptions").Where(Function(I) CStr(I("merchantId")) = Loja))
     End Sub
 
-    ' D4: the store's details go to the request grid.
+    ' The store's details go to the request grid.
     <Fact>
     Public Sub D4_StoreDetailsAreShown()
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
@@ -228,7 +230,7 @@ Public Class IFoodTests
         Assert.Contains(Frm.DataGridRequisicao.Rows.Cast(Of DataGridViewRow), Function(L) CStr(L.Cells(2).Value).StartsWith($"Loja - IdLoja: {Loja} Detalhes: {{""id"":""{Loja}"""))
     End Sub
 
-    ' D5: "Gerar UserCode Manual" asks for a user code, shows it, opens the chosen browser at the
+    ' "Gerar UserCode Manual" asks for a user code, shows it, opens the chosen browser at the
     ' verification address, takes the authorisation code the merchant approved in the portal, and
     ' writes code, verifier and tokens to Config.
     <Fact>
@@ -259,7 +261,7 @@ Public Class IFoodTests
         Assert.Contains(Plataformas.Chamadas(Host, "/oauth/userCode", True), Function(C) C.EndsWith("clientId=" & App & "&undefined="))
     End Sub
 
-    ' C2: "Cancelar" asks the permission password and a reason, then requests the cancellation.
+    ' "Cancelar" asks the permission password and a reason, then requests the cancellation.
     <Fact>
     Public Sub C2_CancelRequestsCancellation()
         Dim Id = Importa()
@@ -272,7 +274,7 @@ Public Class IFoodTests
         Assert.Equal("C", Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0", Id))
     End Sub
 
-    ' C3: "Expedir" a confirmed order with a courier: dispatch on iFood, courier in Entrega, and
+    ' "Expedir" a confirmed order with a courier: dispatch on iFood, courier in Entrega, and
     ' with CFe ticked the pending SAT row for the fiscal service.
     <Fact>
     Public Sub C3_DispatchWithCourierAndSat()
@@ -293,7 +295,7 @@ Public Class IFoodTests
         Assert.Equal("X", Programa.Valor("Select StatusEnvio From SAT Where IdEntrega=@p0", IdEntrega))
     End Sub
 
-    ' C4: "Retirar" a confirmed counter pickup tells iFood it is ready to be picked up.
+    ' "Retirar" a confirmed counter pickup tells iFood it is ready to be picked up.
     <Fact>
     Public Sub C4_PickupIsReady()
         Dim Id = Novo()
@@ -305,7 +307,7 @@ Public Class IFoodTests
         Assert.Equal("E", Situacao(Id))
     End Sub
 
-    ' C6: "Requisitar Logística" on a confirmed order: readyToPickup and a ledger 'L' row.
+    ' "Requisitar Logística" on a confirmed order: readyToPickup and a ledger 'L' row.
     <Fact>
     Public Sub C6_LogisticsIsRequested()
         Dim Id = Importa()
@@ -316,7 +318,7 @@ Public Class IFoodTests
         Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From IFood Where App='H' And Situacao='L' And NumEntrega=(Select Numero From Entrega Where NumeroPedidoDelivery=@p0)", Id)))
     End Sub
 
-    ' B27: an order cancelled or dispatched in the POS is cancelled or dispatched on iFood.
+    ' Status sync: an order cancelled or dispatched in the POS is cancelled or dispatched on iFood.
     <Theory>
     <InlineData("Baixa='C'", "/requestCancellation", "C")>
     <InlineData("Expedido='S'", "/dispatch", "E")>
@@ -329,7 +331,7 @@ Public Class IFoodTests
         Assert.Equal(Ledger, Situacao(Id))
     End Sub
 
-    ' C8: "Importar Json" (super-restricted password, a saved order file) saves the order with no
+    ' "Importar Json" (super-restricted password, a saved order file) saves the order with no
     ' platform call.
     <Fact>
     Public Sub C8_SavedOrderFileIsImported()

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Threading
 
-' The start (JOBS.md A1 and G): the program finds its SQL Server in TALTATIX.UDL beside its executable.
+' The start: the program finds its SQL Server in TALTATIX.UDL beside its executable.
 <Collection("Programa")>
 Public Class InicioTests
 

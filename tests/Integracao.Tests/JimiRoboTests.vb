@@ -1,5 +1,5 @@
-' JimiRobo (JOBS.md B24, D6) on its stand-in (stubs/platforms/JimiRobo.vb), Config.IpPortaJimiRobo
-' pointed at it, behind the licence check.
+' JimiRobo (polling and the catalogue sync) on its stand-in (stubs/platforms/JimiRobo.vb),
+' Config.IpPortaJimiRobo pointed at it, behind the licence check.
 <Collection("Programa")>
 Public Class JimiRoboTests
 
@@ -15,7 +15,7 @@ Public Class JimiRoboTests
         Return Plataformas.Principal("P"c, "TokenJimiRobo", "jr10", "IpPortaJimiRobo", Base)
     End Function
 
-    ' B24: the items ordered at the table go onto the tab in Termin1 with the kitchen's print flags
+    ' The poll: the items ordered at the table go onto the tab in Termin1 with the kitchen's print flags
     ' and an IFood row (App 0); a tab closed in the point of sale is sent back once.
     <Fact>
     Public Sub Polling_PutsTheTablesItemsOnTheTabAndSendsClosedTabs()
@@ -36,7 +36,7 @@ Public Class JimiRoboTests
         Principal.Dispose()
     End Sub
 
-    ' D6: the robot's catalogue listed, a local product transferred to it, then deleted from it.
+    ' The robot's catalogue listed, a local product transferred to it, then deleted from it.
     <Fact>
     Public Sub Catalogue_ListTransferAndDelete()
         Dim Principal = Prepara()

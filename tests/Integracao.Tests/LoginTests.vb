@@ -1,4 +1,4 @@
-' A1 log in (JOBS.md A1, G): FrmLogin is the start, as the program runs it, on the seed's operator.
+' Log in: FrmLogin is the start, as the program runs it, on the seed's operator.
 <Collection("Programa")>
 Public Class LoginTests
 

@@ -1,6 +1,6 @@
 Imports Newtonsoft.Json.Linq
 
-' Melrelio (JOBS.md B4, C3, C8) against the stand-in of stubs/platforms/Melrelio.vb.
+' Melrelio (polling, dispatch and saved-file import) against the stand-in of stubs/platforms/Melrelio.vb.
 <Collection("Programa")>
 Public Class MelrelioTests
 
@@ -33,7 +33,7 @@ Public Class MelrelioTests
         Return String.Join(",", CType(CType(Plataformas.Stub("GET", Url & "/_stub/state"), JObject)("orders"), JArray).Where(Function(O) CStr(O("_id")) = Id).Single()("status").Select(Function(E) CStr(E)))
     End Function
 
-    ' B4: login, the day's pending orders saved with no dialog and moved to the next status; an
+    ' The poll: login, the day's pending orders saved with no dialog and moved to the next status; an
     ' order made before the search date is rejected and not saved.
     <Fact>
     Public Sub B4_PollSavesTodaysOrdersAndRejectsOlderOnes()
@@ -53,7 +53,7 @@ Public Class MelrelioTests
         End Try
     End Sub
 
-    ' C3: dispatched with a courier: a new login and the next-status call.
+    ' Dispatched with a courier: a new login and the next-status call.
     <Fact>
     Public Sub C3_DispatchMovesTheOrderToItsNextStatus()
         Dim Id = Plataformas.Novo
@@ -87,7 +87,7 @@ Public Class MelrelioTests
         End Try
     End Sub
 
-    ' C8: a saved order list is imported with no call to the platform.
+    ' A saved order list is imported with no call to the platform.
     <Fact>
     Public Sub C8_SavedOrderListIsImported()
         Dim Id = Plataformas.Novo

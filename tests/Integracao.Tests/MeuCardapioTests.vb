@@ -1,5 +1,6 @@
-' Meu Cardápio (JOBS.md B21, B27, C2, C3, C5, C8, D2) on its stand-in (stubs/platforms/MeuCardapio.vb),
-' Config.UrlMeuCardapio pointed at it, behind the licence check.
+' Meu Cardápio (polling, saved-file import, cancel, dispatch, finish, status sync and store
+' registration) on its stand-in (stubs/platforms/MeuCardapio.vb), Config.UrlMeuCardapio pointed at
+' it, behind the licence check.
 <Collection("Programa")>
 Public Class MeuCardapioTests
 
@@ -33,7 +34,7 @@ Public Class MeuCardapioTests
         Return CStr(Plataformas.Stub("GET", Base & "/_stub/state")("orders").Single(Function(O) CStr(O("codigo")) = Codigo)("status"))
     End Function
 
-    ' B21: token, the latest orders from NumeroUltimoPedidoMeuCardapio (kept in Config), detail, a
+    ' The poll: token, the latest orders from NumeroUltimoPedidoMeuCardapio (kept in Config), detail, a
     ' delivery into Entrega and a table's order into Termin1, emPreparacao sent; or both rejected
     ' (cancelado sent, and the ledger row turns C).
     <Theory>
@@ -56,7 +57,7 @@ Public Class MeuCardapioTests
         Principal.Dispose()
     End Sub
 
-    ' B21: an item of quantity 2 whose product comes as a sub-item (produto) gives one line of
+    ' The poll: an item of quantity 2 whose product comes as a sub-item (produto) gives one line of
     ' quantity 1 per unit.
     <Fact>
     Public Sub Polling_ProductSubItemGivesOneLinePerUnit()
@@ -77,7 +78,7 @@ Public Class MeuCardapioTests
         Principal.Dispose()
     End Sub
 
-    ' B21: the last order listed again, cancelled on the platform, is cancelled in the database.
+    ' The poll: the last order listed again, cancelled on the platform, is cancelled in the database.
     <Fact>
     Public Sub OrderCancelledOnThePlatform_IsCancelledInTheDatabase()
         Dim D = Plataformas.Novo
@@ -91,7 +92,7 @@ Public Class MeuCardapioTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the order file the poll saved (the order rejected) is imported by "Importar Json".
+    ' The order file the poll saved (the order rejected) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()
         Dim D = Plataformas.Novo
@@ -104,7 +105,7 @@ Public Class MeuCardapioTests
         Principal.Dispose()
     End Sub
 
-    ' C2: "Cancelar" with the operator's password and a reason sends status cancelado.
+    ' "Cancelar" with the operator's password and a reason sends status cancelado.
     <Fact>
     Public Sub Cancel_SendsCancelado()
         Dim D = Plataformas.Novo
@@ -121,7 +122,7 @@ Public Class MeuCardapioTests
         Principal.Dispose()
     End Sub
 
-    ' C3 then C5: "Expedir" sends pronto and saiuParaEntrega, "Finalizar" sends entregue.
+    ' "Expedir" sends pronto and saiuParaEntrega, "Finalizar" sends entregue.
     <Fact>
     Public Sub DispatchThenFinish_SendTheirStatuses()
         Dim D = Plataformas.Novo
@@ -140,7 +141,7 @@ Public Class MeuCardapioTests
         Principal.Dispose()
     End Sub
 
-    ' B27 (shared by every platform): an order cancelled in the point of sale is cancelled on the
+    ' Shared by every platform: an order cancelled in the point of sale is cancelled on the
     ' platform by the status sync that follows each poll.
     <Fact>
     Public Sub StatusSync_SendsTheCancelMadeInThePointOfSale()
@@ -155,7 +156,7 @@ Public Class MeuCardapioTests
         Principal.Dispose()
     End Sub
 
-    ' D2: "Vincular/Gerar Token" registers the store and keeps the client id and secret in Config.
+    ' "Vincular/Gerar Token" registers the store and keeps the client id and secret in Config.
     <Fact>
     Public Sub LinkStore_KeepsTheNewCredentialsInConfig()
         Dim Principal = Prepara("S")

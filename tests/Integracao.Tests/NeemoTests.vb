@@ -1,4 +1,5 @@
-' Neemo (JOBS.md B3, C2, C3, C5, C8) against the stand-in of stubs/platforms/Neemo.vb.
+' Neemo (polling, cancel, dispatch, finish and saved-file import) against the stand-in of
+' stubs/platforms/Neemo.vb.
 <Collection("Programa")>
 Public Class NeemoTests
 
@@ -30,7 +31,7 @@ Public Class NeemoTests
         Return Plataformas.Chamadas(Url, "/order/" & Id, True).Where(Function(C) C.StartsWith("PUT ")).Select(Function(C) C.Substring(C.IndexOf(" 200 ") + 5)).ToList
     End Function
 
-    ' B3: list and detail, then accepted by the operator (or automatically) with status 1, saved with
+    ' The poll: list and detail, then accepted by the operator (or automatically) with status 1, saved with
     ' its items and the ledger row 'T'; a rejected one is cancelled on the platform (status 3).
     <Theory>
     <InlineData(True, False)>
@@ -58,7 +59,7 @@ Public Class NeemoTests
         End Try
     End Sub
 
-    ' B3: with a second token, the polls take the two accounts in turn.
+    ' With a second token, the polls take the two accounts in turn.
     <Fact>
     Public Sub B3_TwoTokensArePolledInTurn()
         Dim Id = Plataformas.Novo, Id2 = (CLng(Id) + 1).ToString
@@ -75,7 +76,7 @@ Public Class NeemoTests
         End Try
     End Sub
 
-    ' B3: a convênio payment (tender 06) of a customer not authorised is cancelled on the platform
+    ' The poll: a convênio payment (tender 06) of a customer not authorised is cancelled on the platform
     ' and in the ledger, and no delivery is saved.
     <Fact>
     Public Sub B3_ConvenioNotAuthorisedIsCancelled()
@@ -101,7 +102,7 @@ Public Class NeemoTests
         Return Frm
     End Function
 
-    ' C2: the operator cancels; status 3 on the platform, the delivery and the ledger cancelled.
+    ' The operator cancels; status 3 on the platform, the delivery and the ledger cancelled.
     <Fact>
     Public Sub C2_CancelSendsStatus3AndCancelsTheDelivery()
         Dim Id = Plataformas.Novo
@@ -118,7 +119,7 @@ Public Class NeemoTests
         End Try
     End Sub
 
-    ' C3 then C5: dispatched with a courier (status 4), then finished (status 2).
+    ' Dispatched with a courier (status 4), then finished (status 2).
     <Fact>
     Public Sub C3_C5_DispatchAndFinishSendStatus4And2()
         Dim Id = Plataformas.Novo
@@ -159,7 +160,7 @@ Public Class NeemoTests
         End Try
     End Sub
 
-    ' C8: a saved order file ({"code","Order"} a line) is imported with its nested lists: the
+    ' A saved order file ({"code","Order"} a line) is imported with its nested lists: the
     ' complement with a product code becomes an item, the one without is a note on its item.
     <Fact>
     Public Sub C8_SavedOrderFileIsImportedWithItsComplements()

@@ -1,6 +1,6 @@
 Imports Newtonsoft.Json.Linq
 
-' OiMenu (JOBS.md B6) against the stand-in of stubs/platforms/OiMenu.vb, reached as Config's
+' OiMenu polling against the stand-in of stubs/platforms/OiMenu.vb, reached as Config's
 ' OiMenuIPPorta points: http://oimenu.stand-in on this machine.
 <Collection("Programa")>
 Public Class OiMenuTests
@@ -42,7 +42,7 @@ Public Class OiMenuTests
         Return CType(Plataformas.Stub("GET", Url & "/_stub/state"), JObject)
     End Function
 
-    ' B6: a table order and a card order go onto their tabs (Termin1) with the kitchen print flags
+    ' The poll: a table order and a card order go onto their tabs (Termin1) with the kitchen print flags
     ' set, the ledger gets them, and OiMenu is told each was received.
     <Fact>
     Public Sub B6_TableAndCardOrdersGoOntoTheirTabs()
@@ -61,7 +61,7 @@ Public Class OiMenuTests
         End Try
     End Sub
 
-    ' B6: THE-CHECK asks the point of sale for the bill (Poc_EnviaConta) and marks the tab in use;
+    ' The poll: THE-CHECK asks the point of sale for the bill (Poc_EnviaConta) and marks the tab in use;
     ' CALL-WAITER flags the tab with the customer's options; both events are received.
     <Fact>
     Public Sub B6_BillAndWaiterEventsReachTheTab()
@@ -80,7 +80,7 @@ Public Class OiMenuTests
         End Try
     End Sub
 
-    ' B6 with UtilizaOiMenuNaMesa: an item typed in the point of sale is sent to OiMenu, then its
+    ' The poll with UtilizaOiMenuNaMesa: an item typed in the point of sale is sent to OiMenu, then its
     ' cancellation; the tab's transfer to another table and that table's closing follow.
     <Fact>
     Public Sub B6_PointOfSaleItemsTransfersAndClosedTabsAreSent()

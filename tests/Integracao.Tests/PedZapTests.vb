@@ -1,5 +1,5 @@
-' PedZap (JOBS.md B17, C2, C3, C5, C8) on its stand-in (stubs/platforms/PedZap.vb), behind the
-' licence check.
+' PedZap on its stand-in (stubs/platforms/PedZap.vb), behind the licence check: polling, saved-file
+' import, cancel, dispatch and finish.
 <Collection("Programa")>
 Public Class PedZapTests
 
@@ -26,7 +26,7 @@ Public Class PedZapTests
         Return Plataformas.Stub("GET", Base & "/_stub/state")("orders").Single(Function(O) CStr(O("ped_id")) = Id)("statusCalls").Select(Function(C) CStr(C)).ToArray
     End Function
 
-    ' B17: the pending list, each order in full, answered ACE (dialog or automatic) or REJ; an
+    ' The poll: the pending list, each order in full, answered ACE (dialog or automatic) or REJ; an
     ' order answered is no longer pending.
     <Theory>
     <InlineData("N", True)>
@@ -48,7 +48,7 @@ Public Class PedZapTests
         Principal.Dispose()
     End Sub
 
-    ' B17: an order the customer gave up (DES) is cancelled in the database.
+    ' The poll: an order the customer gave up (DES) is cancelled in the database.
     <Fact>
     Public Sub OrderCancelledOnThePlatform_IsCancelledInTheDatabase()
         Dim A = Plataformas.Novo
@@ -76,7 +76,7 @@ Public Class PedZapTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the order file the poll saved (the order rejected) is imported by "Importar Json".
+    ' The order file the poll saved (the order rejected) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()
         Dim A = Plataformas.Novo
@@ -89,7 +89,7 @@ Public Class PedZapTests
         Principal.Dispose()
     End Sub
 
-    ' C2: "Cancelar" with the operator's password and a reason sends REJ.
+    ' "Cancelar" with the operator's password and a reason sends REJ.
     <Fact>
     Public Sub Cancel_SendsRej()
         Dim A = Plataformas.Novo
@@ -106,7 +106,7 @@ Public Class PedZapTests
         Principal.Dispose()
     End Sub
 
-    ' C3 then C5: "Expedir" sends PRE, "Finalizar" sends LOC then ENT.
+    ' "Expedir" sends PRE, "Finalizar" sends LOC then ENT.
     <Fact>
     Public Sub DispatchThenFinish_SendTheirStatuses()
         Dim A = Plataformas.Novo

@@ -1,5 +1,6 @@
-' PediZap (JOBS.md B13, C2, C3, C5, C8) on its stand-in (stubs/platforms/PediZap.vb), both accounts:
-' Config.URL2RS and URL2RS1 pointed at its two hosts, behind the licence check.
+' PediZap (polling, saved-file import, cancel, dispatch and finish) on its stand-in
+' (stubs/platforms/PediZap.vb), both accounts: Config.URL2RS and URL2RS1 pointed at its two hosts,
+' behind the licence check.
 <Collection("Programa")>
 Public Class PediZapTests
 
@@ -35,7 +36,7 @@ Public Class PediZapTests
         Return Entregas.Situacao("Z", Id)
     End Function
 
-    ' B13: new orders of both accounts, detail, accepted (dialog or automatic) with status 4 on the
+    ' The poll: new orders of both accounts, detail, accepted (dialog or automatic) with status 4 on the
     ' account's own host, or not accepted with status 3; then acknowledged with 6 as cancelled.
     <Theory>
     <InlineData("N", True)>
@@ -89,7 +90,7 @@ Public Class PediZapTests
         Principal.Dispose()
     End Sub
 
-    ' B13: an order cancelled on the platform (status 3) is cancelled in the database and
+    ' The poll: an order cancelled on the platform (status 3) is cancelled in the database and
     ' acknowledged with 6.
     <Fact>
     Public Sub OrderCancelledOnThePlatform_IsCancelledInTheDatabase()
@@ -105,7 +106,7 @@ Public Class PediZapTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the order file the poll saved (the order not accepted) is imported by "Importar Json".
+    ' The order file the poll saved (the order not accepted) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()
         Dim A = Plataformas.Novo
@@ -118,7 +119,7 @@ Public Class PediZapTests
         Principal.Dispose()
     End Sub
 
-    ' C2: "Cancelar" with the operator's password and a reason sends status 3.
+    ' "Cancelar" with the operator's password and a reason sends status 3.
     <Fact>
     Public Sub Cancel_SendsStatus3()
         Dim A = Plataformas.Novo
@@ -135,7 +136,7 @@ Public Class PediZapTests
         Principal.Dispose()
     End Sub
 
-    ' C3 then C5: "Expedir" sends 5, "Finalizar" sends 6.
+    ' "Expedir" sends 5, "Finalizar" sends 6.
     <Fact>
     Public Sub DispatchThenFinish_SendTheirStatuses()
         Dim A = Plataformas.Novo

@@ -1,6 +1,7 @@
 Imports System.Reflection
 
-' The main window (JOBS.md A2, A3, C1, C11, A5, B26, B29), opened with the globals FrmLogin leaves.
+' The main window (start without importing, load, search, raw JSON, pause, the deliveries typed in
+' the point of sale, the licence heartbeat), opened with the globals FrmLogin leaves.
 <Collection("Programa")>
 Public Class PrincipalTests
 
@@ -65,7 +66,7 @@ Public Class PrincipalTests
         F.ExibeEntrega(0)
         Assert.Equal("X-BURGUER", F.DataGridProd.Rows(0).Cells(1).Value)
         Assert.Equal("CREDITO", F.DataGridPgto.Rows(0).Cells(1).Value)
-        ' C11: the ticked row's raw JSON is shown.
+        ' "Visualizar JSon": the ticked row's raw JSON is shown.
         F.DataGridView1.Rows(0).Cells(0).Value = True
         F.Button21.PerformClick()
         Assert.True(Programa.Viu("{""orderNumber"":""" & Id & """}"))
@@ -83,7 +84,7 @@ Public Class PrincipalTests
         F.Dispose()
     End Sub
 
-    ' B26: a tick with no platform due lists the deliveries typed in the point of sale.
+    ' A tick with no platform due lists the deliveries typed in the point of sale.
     <Fact>
     Public Sub TickListsDeliveriesTypedInThePointOfSale()
         Dim Numero = CLng(Programa.Valor("Select IsNull(Max(Numero),0) + 1 From Entrega"))
@@ -98,7 +99,7 @@ Public Class PrincipalTests
         F.Dispose()
     End Sub
 
-    ' B29: the licence heartbeat runs on the tenth tick; the stand-in refuses its xp_cmdshell batch
+    ' The licence heartbeat runs on the tenth tick; the stand-in refuses its xp_cmdshell batch
     ' and there is no vendor server, so it fails and is logged, and it is asked again later.
     <Fact>
     Public Sub LicenceHeartbeatFailsAndIsLogged()

@@ -1,5 +1,5 @@
-' Rappi (JOBS.md B15, C2, C3, C8) on its stand-in (stubs/platforms/Rappi.vb), production and
-' development hosts, behind the licence check.
+' Rappi (polling, saved-file import, cancel and dispatch) on its stand-in (stubs/platforms/Rappi.vb),
+' production and development hosts, behind the licence check.
 <Collection("Programa")>
 Public Class RappiTests
 
@@ -34,7 +34,7 @@ Public Class RappiTests
         Return CStr(Plataformas.Stub("GET", If(Producao, Api, ApiDev) & "/_stub/state")("orders").Single(Function(O) CStr(O("order_id")) = Id)("state"))
     End Function
 
-    ' B15 on production: one token for both polls, the orders, each taken, or rejected (the
+    ' The poll on production: one token for both polls, the orders, each taken, or rejected (the
     ' ledger row turns C); a taken order is no longer listed.
     <Theory>
     <InlineData("N", True)>
@@ -56,7 +56,7 @@ Public Class RappiTests
         Principal.Dispose()
     End Sub
 
-    ' B15 on development: an order cancelled on the platform (a CANCEL_BY_USER event) is cancelled
+    ' The poll on development: an order cancelled on the platform (a CANCEL_BY_USER event) is cancelled
     ' in the database.
     <Fact>
     Public Sub OrderCancelledOnThePlatform_IsCancelledInTheDatabase()
@@ -86,7 +86,7 @@ Public Class RappiTests
         Principal.Dispose()
     End Sub
 
-    ' C8: the order file the poll saved (the order rejected) is imported by "Importar Json".
+    ' The order file the poll saved (the order rejected) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()
         Dim A = Plataformas.Novo
@@ -99,7 +99,7 @@ Public Class RappiTests
         Principal.Dispose()
     End Sub
 
-    ' C2: "Cancelar" with the operator's password and a reason rejects the taken order.
+    ' "Cancelar" with the operator's password and a reason rejects the taken order.
     <Fact>
     Public Sub Cancel_SendsReject()
         Dim A = Plataformas.Novo
@@ -116,7 +116,7 @@ Public Class RappiTests
         Principal.Dispose()
     End Sub
 
-    ' C3: "Expedir" sends ready-for-pickup (Rappi has no finish call, JOBS.md C5).
+    ' "Expedir" sends ready-for-pickup (Rappi has no finish call).
     <Fact>
     Public Sub Dispatch_SendsReadyForPickup()
         Dim A = Plataformas.Novo

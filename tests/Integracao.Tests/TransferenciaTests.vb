@@ -1,5 +1,5 @@
-' C9 and B28 (JOBS.md): an integrated delivery moved onto a table/card tab by
-' Termin1.TransformaEntregaEmTermin1, by hand (Button17) and on each tick (B28).
+' An integrated delivery moved onto a table/card tab by Termin1.TransformaEntregaEmTermin1, by
+' hand (Button17) and on each tick (the automatic transfer).
 <Collection("Programa")>
 Public Class TransferenciaTests
 
@@ -25,7 +25,7 @@ Public Class TransferenciaTests
         Return Id
     End Function
 
-    ' C9: one ticked row, the password of an operator allowed to post on tables, the card typed
+    ' One ticked row, the password of an operator allowed to post on tables, the card typed
     ' next: the items go to the card's tab (Termin1, and vmx_pedido/_item in PreVendaConfianca
     ' when the start was given a Vmx store), the delivery is closed (Entrega, Moventra, MOVIM) and
     ' the ledger and grid say "Transferida".
@@ -60,7 +60,7 @@ Public Class TransferenciaTests
         End Try
     End Sub
 
-    ' B28: with automatic transfer on (Config, read at login) each integrated row goes to the next
+    ' With automatic transfer on (Config, read at login) each integrated row goes to the next
     ' usable card of the range: the deactivated 9061 is passed over, 9062 takes it, and the
     ' current number wraps to the start of the range.
     <Fact>

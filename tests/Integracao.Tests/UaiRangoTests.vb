@@ -1,5 +1,5 @@
-' B10 UaiRango (two establishments), C2, C3, C4, C8, D1 and D2 behind the licence check, on the
-' stand-in stubs/platforms/UaiRango.vb.
+' UaiRango polling (two establishments), cancel, dispatch, counter pickup, saved-file import, the
+' store list and store linking, behind the licence check, on the stand-in stubs/platforms/UaiRango.vb.
 <Collection("Programa")>
 Public Class UaiRangoTests
 
@@ -27,7 +27,7 @@ Public Class UaiRangoTests
         Return Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='R'", Cod)
     End Function
 
-    ' STD-IMPORT on both establishments: accepted (by the operator or automatically) the order is
+    ' The poll of both establishments: accepted (by the operator or automatically) the order is
     ' inserted and confirmed; rejected it is recorded 'R' and cancelled on the platform, so the
     ' next poll does not bring it back.
     <Theory>
@@ -63,7 +63,7 @@ Public Class UaiRangoTests
         Frm.Dispose()
     End Sub
 
-    ' C2: the operator cancels an order of the second establishment.
+    ' The operator cancels an order of the second establishment.
     <Fact>
     Public Sub CancelButtonCancelsOnThePlatformAndInTheDatabase()
         Dim Frm = Abre()
@@ -79,7 +79,7 @@ Public Class UaiRangoTests
         Frm.Dispose()
     End Sub
 
-    ' C3 with a courier and C4 for a counter pickup: the platform gets the dispatch notice.
+    ' Dispatch with a courier and a counter pickup collected: the platform gets the dispatch notice.
     <Theory>
     <InlineData("delivery", "S")>
     <InlineData("retirada", "N")>
@@ -114,7 +114,7 @@ Public Class UaiRangoTests
         Frm.Dispose()
     End Sub
 
-    ' C8: the saved detail (a JSON string on the first line, as polling writes it) is imported.
+    ' The saved detail (a JSON string on the first line, as polling writes it) is imported.
     <Fact>
     Public Sub SavedOrderFileIsImported()
         Dim Cod = CStr(Now.Ticks Mod 1000000000)
@@ -126,7 +126,7 @@ Public Class UaiRangoTests
         Frm.Dispose()
     End Sub
 
-    ' D1: "Exibir Lojas" lists the linked establishments.
+    ' "Exibir Lojas" lists the linked establishments.
     <Fact>
     Public Sub ShowStoresListsTheLinkedEstablishments()
         Dim Frm = Abre()
@@ -140,7 +140,7 @@ Public Class UaiRangoTests
         Frm.Dispose()
     End Sub
 
-    ' D2: a store is linked by the token typed in; linking it again is refused by the platform.
+    ' A store is linked by the token typed in; linking it again is refused by the platform.
     <Fact>
     Public Sub LinkStoreByTokenLinksItOnce()
         Dim Frm = Abre()

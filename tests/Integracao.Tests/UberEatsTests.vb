@@ -1,4 +1,4 @@
-' B9 Uber Eats behind the licence check, as Timer1_Tick calls it (created and cancelled orders in
+' Uber Eats behind the licence check, as Timer1_Tick calls it (created and cancelled orders in
 ' turn, the two stores in turn), on the stand-ins stubs/platforms/UberEats.vb and GoogleMaps.vb.
 <Collection("Programa")>
 Public Class UberEatsTests
@@ -29,7 +29,7 @@ Public Class UberEatsTests
         Return Plataformas.Stub("POST", Api & "/_stub/orders?store=" & Loja, JToken.Parse(Pedido.Replace("UE-PLACE1", Lugar)))(0)("id").ToString
     End Function
 
-    ' STD-IMPORT: accepted by the operator or automatically, the order is inserted with the address
+    ' The poll: accepted by the operator or automatically, the order is inserted with the address
     ' looked up by its place id and accepted on the platform; rejected, it is denied there.
     <Theory>
     <InlineData("N", True)>
@@ -82,7 +82,7 @@ Public Class UberEatsTests
         Frm.Dispose()
     End Sub
 
-    ' C2: "Cancelar" with the permission password and a reason denies the accepted order on the
+    ' "Cancelar" with the permission password and a reason denies the accepted order on the
     ' platform and cancels it in the database.
     <Fact>
     Public Sub CancelDeniesTheAcceptedOrder()
@@ -99,7 +99,7 @@ Public Class UberEatsTests
         Frm.Dispose()
     End Sub
 
-    ' C8: a saved order file is imported as an Uber Eats delivery, with no platform call.
+    ' A saved order file is imported as an Uber Eats delivery, with no platform call.
     <Fact>
     Public Sub SavedOrderFileIsImported()
         Dim Id = "UE-MANUAL-" & Now.Ticks

@@ -1,13 +1,14 @@
 Imports System.IO
 Imports System.Reflection
 
-' E3, E4, E5 (the Utilitarios menu), A6 (production/sandbox), C7 (delivery and pickup times) and
-' A4 (exit) in JOBS.md, from the main window the operator reaches by logging in.
+' The Utilitarios menu (operational log, integrated-orders report, corrections), the
+' production/sandbox switch, the delivery and pickup times and the exit, from the main window the
+' operator reaches by logging in.
 <Collection("Programa")>
 Public Class UtilitariosTests
 
-    ' E3: "Procurar" finds the Integração log rows by date, entity and text; "Exportar" appends
-    ' them to LogOperacional.txt beside the executable.
+    ' "Log Operacional": "Procurar" finds the Integração log rows by date, entity and text;
+    ' "Exportar" appends them to LogOperacional.txt beside the executable.
     <Fact>
     Public Sub OperationalLogIsSearchedAndExported()
         Dim Principal = Tela.Principal()
@@ -35,7 +36,7 @@ Public Class UtilitariosTests
         Assert.True(Programa.Viu("Arquivo Gerado: "))
     End Sub
 
-    ' E4: the integrated-orders report lists the IFood ledger of the chosen days with the platform
+    ' The integrated-orders report lists the IFood ledger of the chosen days with the platform
     ' and the status decoded.
     <Fact>
     Public Sub IntegratedOrdersAreListedWithPlatformAndStatus()
@@ -55,7 +56,7 @@ Public Class UtilitariosTests
         Assert.Equal({"Wabiz Transferida 4711 Transferido"}, Linhas)
     End Sub
 
-    ' E5: "Correçoes" fills the blank sale-time windows of Produto and keeps the filled ones.
+    ' "Correçoes" fills the blank sale-time windows of Produto and keeps the filled ones.
     <Fact>
     Public Sub CorrectionsFillBlankProductTimeWindows()
         Dim Principal = Tela.Principal()
@@ -68,7 +69,7 @@ Public Class UtilitariosTests
         Assert.Equal("11:00 15:00 18:00 23:00", Programa.Valor("Select HorarioInicial1 + ' ' + HorarioFinal1 + ' ' + HorarioInicial2 + ' ' + HorarioFinal2 From Produto Where Codigo = 9502"))
     End Sub
 
-    ' A6: choosing "Desenvolve" asks for the day's super-restricted password of the store's CNPJ;
+    ' Choosing "Desenvolve" asks for the day's super-restricted password of the store's CNPJ;
     ' with it the choice stays, with a wrong one the combo goes back to "Produçao".
     <Theory>
     <InlineData(True, "Desenvolve")>
@@ -90,7 +91,7 @@ Public Class UtilitariosTests
         End Try
     End Sub
 
-    ' C7: the delivery and pickup times typed in the main window are saved as each box is left.
+    ' The delivery and pickup times typed in the main window are saved as each box is left.
     <Fact>
     Public Sub DeliveryAndPickupTimesAreSavedOnLeavingTheBoxes()
         Dim Principal = Tela.Principal()
@@ -112,7 +113,7 @@ Public Class UtilitariosTests
         End Try
     End Sub
 
-    ' A4: "Sair" asks for a password: one without Util[26] is refused and the program stays; the
+    ' "Sair" asks for a password: one without Util[26] is refused and the program stays; the
     ' operator's (Util[26] = 'X') ends it.
     <Fact>
     Public Sub ExitNeedsAnOperatorAllowedToClose()

@@ -1,7 +1,8 @@
 Imports Newtonsoft.Json.Linq
 
-' Wabiz (JOBS.md B5, C2-C5, C8, B27) against the stand-in of stubs/platforms/Wabiz.vb: each test
-' registers its own account and opens Form1 with code "5".
+' Wabiz (polling, cancel, dispatch, counter pickup, finish, saved-file import and status sync)
+' against the stand-in of stubs/platforms/Wabiz.vb: each test registers its own account and opens
+' Form1 with code "5".
 <Collection("Programa")>
 Public Class WabizTests
     Implements IDisposable
@@ -48,7 +49,7 @@ Public Class WabizTests
         Return CStr(Programa.Valor("Select Baixa From Entrega Where NumeroPedidoDelivery=@p0", Numero))
     End Function
 
-    ' B5 and STD-IMPORT: a new order is accepted in FrmExibePedido or by the automatic approval
+    ' The poll: a new order is accepted in FrmExibePedido or by the automatic approval
     ' (saved, status 2, ledger 'T', no longer pending), or rejected (ledger 'R', status 7).
     <Theory>
     <InlineData(True, False, "2", "T")>
@@ -65,7 +66,7 @@ Public Class WabizTests
         Assert.Equal(Estado, Estados(Numero))
     End Sub
 
-    ' STD-IMPORT step 7 in one tick: an order cancelled on the platform is cancelled in the POS,
+    ' In one tick: an order cancelled on the platform is cancelled in the POS,
     ' and by the tick's status sync in the ledger; a new order listed after it is still taken.
     <Fact>
     Public Sub B5_OrderCancelledOnThePlatformIsCancelled()
@@ -78,7 +79,7 @@ Public Class WabizTests
         Assert.Equal("2", Estados(Outro.ToString))
     End Sub
 
-    ' C2: "Cancelar" (permission password and reason) posts status 7.
+    ' "Cancelar" (permission password and reason) posts status 7.
     <Fact>
     Public Sub C2_CancelPostsStatus7()
         Dim Numero = Importa()
@@ -91,7 +92,7 @@ Public Class WabizTests
         Assert.Equal("C", Baixa(Numero))
     End Sub
 
-    ' C3 and C5: "Expedir" with a courier posts status 5 (and with CFe ticked leaves the pending
+    ' "Expedir" with a courier posts status 5 (and with CFe ticked leaves the pending
     ' NFCe row); "Finalizar" then posts status 6.
     <Fact>
     Public Sub C3_C5_DispatchThenFinish()
@@ -113,7 +114,7 @@ Public Class WabizTests
         Assert.Equal("F", Situacao(Numero))
     End Sub
 
-    ' C4: "Retirar" a pickup order posts status 5.
+    ' "Retirar" a pickup order posts status 5.
     <Fact>
     Public Sub C4_PickupIsCollected()
         Dim Numero = Importa("pickup")
@@ -123,7 +124,7 @@ Public Class WabizTests
         Assert.Equal("E", Situacao(Numero))
     End Sub
 
-    ' B27: an order cancelled, started in the kitchen (Moventra.WinVideo), dispatched or finished
+    ' Status sync: an order cancelled, started in the kitchen (Moventra.WinVideo), dispatched or finished
     ' in the POS gets the matching status on Wabiz.
     <Theory>
     <InlineData("Update Entrega Set Baixa='C' Where NumeroPedidoDelivery=@p0", "2,7", "C")>
@@ -139,7 +140,7 @@ Public Class WabizTests
         Assert.Equal(Ledger, Situacao(Numero))
     End Sub
 
-    ' C8: "Importar Json" (super-restricted password, a saved order list) saves the order with no
+    ' "Importar Json" (super-restricted password, a saved order list) saves the order with no
     ' platform call.
     <Fact>
     Public Sub C8_SavedOrderFileIsImported()

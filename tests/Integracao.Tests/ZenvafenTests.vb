@@ -1,4 +1,5 @@
-' ZENVAFEN (JOBS.md B2, C2, C3, C5, C8) against the stand-in of stubs/platforms/Zenvafen.vb.
+' ZENVAFEN (polling, cancel, dispatch, counter pickup, finish and saved-file import) against the
+' stand-in of stubs/platforms/Zenvafen.vb.
 <Collection("Programa")>
 Public Class ZenvafenTests
 
@@ -27,7 +28,7 @@ Public Class ZenvafenTests
         Return Plataformas.Chamadas(Url, "/wsccm", True).Where(Function(C) C.Contains(Nro)).ToList
     End Function
 
-    ' B2: heartbeat and feed; the operator accepts (or the automatic approval does) and the order is
+    ' The poll: heartbeat and feed; the operator accepts (or the automatic approval does) and the order is
     ' saved with its items, the ledger row 'T', the import confirmed and the customer told; a
     ' rejected order is refused on the platform and its ledger row ends cancelled. The emptied feed
     ' then reads as no orders.
@@ -66,7 +67,7 @@ Public Class ZenvafenTests
         End Try
     End Sub
 
-    ' B2: a scheduled order (a day past the 12th) is saved with that day and hour for the delivery.
+    ' The poll: a scheduled order (a day past the 12th) is saved with that day and hour for the delivery.
     <Fact>
     Public Sub B2_ScheduledOrderKeepsItsDayAndHour()
         Dim Nro = Plataformas.Novo, Mes = Today.AddMonths(1), Dia = New Date(Mes.Year, Mes.Month, 20)
@@ -92,7 +93,7 @@ Public Class ZenvafenTests
         Return CStr(Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='C'", Nro))
     End Function
 
-    ' C2: the operator cancels with the password and a reason; the order is refused on the platform,
+    ' The operator cancels with the password and a reason; the order is refused on the platform,
     ' the customer told, and the delivery cancelled in the point of sale.
     <Fact>
     Public Sub C2_CancelRefusesOnThePlatformAndCancelsTheDelivery()
@@ -112,7 +113,7 @@ Public Class ZenvafenTests
         End Try
     End Sub
 
-    ' C3 then C5: dispatched with a courier (updateStatus 5), then finished (updateStatus 6).
+    ' Dispatched with a courier (updateStatus 5), then finished (updateStatus 6).
     <Fact>
     Public Sub C3_C5_DispatchAndFinishUpdateTheStatusOnThePlatform()
         Dim Nro = Plataformas.Novo
@@ -133,7 +134,7 @@ Public Class ZenvafenTests
         End Try
     End Sub
 
-    ' C4: a counter pickup marked collected makes the dispatch call without a courier.
+    ' A counter pickup marked collected makes the dispatch call without a courier.
     <Fact>
     Public Sub C4_PickupCollectedUpdatesTheStatusOnThePlatform()
         Dim Nro = Plataformas.Novo
@@ -147,7 +148,7 @@ Public Class ZenvafenTests
         End Try
     End Sub
 
-    ' C8: a saved feed file is imported with no call to the platform.
+    ' A saved feed file is imported with no call to the platform.
     <Fact>
     Public Sub C8_SavedFeedFileIsImported()
         Dim Nro = Plataformas.Novo
