@@ -34,7 +34,7 @@ Public Class DeliveryDiretoTests
     ' The poll: store and admin tokens, the waiting orders since the login date; the delivery is saved and
     ' the table order goes onto its tab, both APPROVED on the platform; the last id kept in Config.
     <Fact>
-    Public Sub B7_PollSavesDeliveryAndTableOrdersAndApprovesThem()
+    Public Sub PollSavesDeliveryAndTableOrdersAndApprovesThem()
         Dim Id = Plataformas.Novo, Mesa = 5000 + CInt(Id) Mod 4000, IdMesa = (CLng(Id) + 1).ToString
         Programa.Executa("Insert Into Cartao (Cartao, Situac, Sequencia, Tipo, Codloja, Comissao) Values (@p0, 'L', 0, '0', 2300, 'S')", Mesa.ToString)
         Dim Frm = Abre("dd" & Id, Pedido(Id), Pedido(IdMesa, "TABLE", Mesa))
@@ -58,7 +58,7 @@ Public Class DeliveryDiretoTests
 
     ' Dispatched with a courier (IN_TRANSIT), then finished (DONE).
     <Fact>
-    Public Sub C3_C5_DispatchAndFinishSendInTransitAndDone()
+    Public Sub DispatchAndFinishSendInTransitAndDone()
         Dim Id = Plataformas.Novo
         Dim Frm = Abre("dd" & Id, Pedido(Id))
         Try
@@ -79,7 +79,7 @@ Public Class DeliveryDiretoTests
     ' The saved PedSimplificado file, with its partner of the same name in the DeliveryDireto
     ' folder, is imported with no call to the platform.
     <Fact>
-    Public Sub C8_SavedOrderFilesAreImported()
+    Public Sub SavedOrderFilesAreImported()
         Dim Id = Plataformas.Novo
         Dim Pasta = IO.Path.Combine(Application.StartupPath, "DeliveryDireto")
         Dim Arquivo = IO.Path.Combine(Pasta, "PedSimplificado_" & Id & ".Json")

@@ -63,7 +63,7 @@ Public Class IFoodTests
     ' 'T'), confirmed and its event acknowledged; when the access token runs out, or iFood refuses
     ' it (401), the refresh token renews it on the next poll, which imports the new order.
     <Fact>
-    Public Sub B1_NewOrderIsSavedConfirmedAndTokenRefreshed()
+    Public Sub NewOrderIsSavedConfirmedAndTokenRefreshed()
         Dim Id = Importa()
         Dim IdEntrega = Programa.Valor("Select IdEntrega From Entrega Where NumeroPedidoDelivery=@p0", Id)
         Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra Where Id_Entrega=@p0 And Produto=1", IdEntrega)))
@@ -91,7 +91,7 @@ Public Class IFoodTests
     <Theory>
     <InlineData(False, "R")>
     <InlineData(True, "T")>
-    Public Sub B1_OrderRejectedOrApprovedAutomatically(Automatica As Boolean, Ledger As String)
+    Public Sub OrderRejectedOrApprovedAutomatically(Automatica As Boolean, Ledger As String)
         If Automatica Then Configura("AprovacaoAutomaticaIntegracaoIFoodAPI", "S")
         Programa.AceitarPedido = False
         Dim Id = Importa()
@@ -102,7 +102,7 @@ Public Class IFoodTests
 
     ' The poll: an order of a customer the store blocked is rejected (code 507), not saved.
     <Fact>
-    Public Sub B1_BlockedCustomerIsRejected()
+    Public Sub BlockedCustomerIsRejected()
         Dim Cliente = Novo()
         Programa.Executa("Insert Into Clientes(Codigo,NOME,SITUACAO,IdClienteIFoodMerchant) Select Coalesce(Max(Codigo),0)+1,'BLOQUEADO','I',@p0 From Clientes", Cliente)
         Dim Id = Novo()
@@ -118,7 +118,7 @@ Public Class IFoodTests
     <InlineData("DSP", "E")>
     <InlineData("CON", "F")>
     <InlineData("CAN", "C")>
-    Public Sub B1_EventsMoveTheLedger(Codigo As String, Esperada As String)
+    Public Sub EventsMoveTheLedger(Codigo As String, Esperada As String)
         Dim Id = Importa()
         Evento(Id, Codigo)
         Assert.Equal(Esperada, Situacao(Id))
@@ -127,7 +127,7 @@ Public Class IFoodTests
 
     ' The poll: CLT keeps the courier's pickup code of the order's details.
     <Fact>
-    Public Sub B1_CollectedStoresThePickupCode()
+    Public Sub CollectedStoresThePickupCode()
         Dim Id = Importa()
         Plataformas.Stub("POST", "https://" & Host & "/_stub/orders", Pedido(Id).Replace("""mode"":""DEFAULT""", """mode"":""DEFAULT"",""pickupCode"":""4321"""))
         Evento(Id, "CLT")
@@ -140,7 +140,7 @@ Public Class IFoodTests
     <InlineData(True, False)>
     <InlineData(False, False)>
     <InlineData(False, True)>
-    Public Sub B1_CustomerCancellationRequest(Aceita As Boolean, Automatica As Boolean)
+    Public Sub CustomerCancellationRequest(Aceita As Boolean, Automatica As Boolean)
         Dim Id = Importa()
         If Automatica Then Configura("RejeicaoAutomaticaIntegracaoIFoodAPI", "S")
         Programa.AceitarPedido = Aceita
@@ -155,7 +155,7 @@ Public Class IFoodTests
     ' The poll: an indoor TABLE order goes to the table's tab (Termin1), with kitchen printing; its
     ' later events are read and a delivery order after it is imported.
     <Fact>
-    Public Sub B1_TableOrderGoesToTermin1()
+    Public Sub TableOrderGoesToTermin1()
         Programa.Executa("Insert Into Cartao(Cartao,Situac,Sequencia,Codloja) Select @p0,'L',1,2300 Where Not Exists (Select 1 From Cartao Where Cartao=@p0)", ColocaEspaco("87", 4))
         Dim Id = Novo()
         Importa(Pedido(Id, , """orderType"":""INDOOR"",""indoor"":{""mode"":""TABLE"",""table"":""87"",""deliveryDateTime"":""" & Date.UtcNow.ToString("s") & "Z""}").Replace("""quantity"":2", """quantity"":3"), Id)
@@ -175,7 +175,7 @@ Public Class IFoodTests
     <InlineData("Button3", "/alternatives/alt1")>
     <InlineData("AprovacaoAutomaticaDaAcaoAutomaticaPlataformaNegociacao", "/accept")>
     <InlineData("RejeicaoAutomaticaDaPlataformaNegociacao", "/reject")>
-    Public Sub C13_DisputeIsAnswered(Acao As String, Esperado As String)
+    Public Sub DisputeIsAnswered(Acao As String, Esperado As String)
         Dim Id = Importa(), Disputa = Novo()
         If Acao.StartsWith("Rejeicao") Then Configura("AprovacaoAutomaticaDaAcaoAutomaticaPlataformaNegociacao", "S")
         If Not Acao.StartsWith("Button") Then Configura(Acao, "S")
@@ -201,7 +201,7 @@ Public Class IFoodTests
 
     ' After a poll (which exchanged the authorisation), "Exibir Lojas" lists the app's stores.
     <Fact>
-    Public Sub D1_StoresAreListed()
+    Public Sub StoresAreListed()
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
         Frm.ComboBox3.SelectedItem = "IFoodMerchant"
         Frm.Button13.PerformClick()
@@ -210,7 +210,7 @@ Public Class IFoodTests
 
     ' The store's interruptions are listed, and the one covering today deleted.
     <Fact>
-    Public Sub D3_InterruptionIsListedAndDeleted()
+    Public Sub InterruptionIsListedAndDeleted()
         Plataformas.Stub("POST", "https://" & Host & "/_stub/interruptions", $"{{""merchantId"":""{Loja}"",""id"":""int1"",""description"":""Feriado"",""start"":""{Today:s}"",""end"":""{Today.AddHours(23):s}""}}")
         Loja5()
         Frm.Button15.PerformClick()
@@ -223,7 +223,7 @@ Public Class IFoodTests
 
     ' The store's details go to the request grid.
     <Fact>
-    Public Sub D4_StoreDetailsAreShown()
+    Public Sub StoreDetailsAreShown()
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
         Loja5()
         Frm.Button20.PerformClick()
@@ -234,7 +234,7 @@ Public Class IFoodTests
     ' verification address, takes the authorisation code the merchant approved in the portal, and
     ' writes code, verifier and tokens to Config.
     <Fact>
-    Public Sub D5_UserCodeAuthorisationWritesConfig()
+    Public Sub UserCodeAuthorisationWritesConfig()
         Dim Codigo = ""
         Programa.Atende = Function(F)
                               If Not (TypeOf F Is FrmSenha AndAlso F.Text.Contains("Autorização")) Then Return False
@@ -263,7 +263,7 @@ Public Class IFoodTests
 
     ' "Cancelar" asks the permission password and a reason, then requests the cancellation.
     <Fact>
-    Public Sub C2_CancelRequestsCancellation()
+    Public Sub CancelRequestsCancellation()
         Dim Id = Importa()
         Programa.Senha = "123"
         Programa.Atende = Function(F) Responde(F, "Cliente desistiu do pedido")
@@ -277,7 +277,7 @@ Public Class IFoodTests
     ' "Expedir" a confirmed order with a courier: dispatch on iFood, courier in Entrega, and
     ' with CFe ticked the pending SAT row for the fiscal service.
     <Fact>
-    Public Sub C3_DispatchWithCourierAndSat()
+    Public Sub DispatchWithCourierAndSat()
         Dim Id = Importa()
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
         Programa.Executa("Update Empresa Set Marca='SAT'")
@@ -297,7 +297,7 @@ Public Class IFoodTests
 
     ' "Retirar" a confirmed counter pickup tells iFood it is ready to be picked up.
     <Fact>
-    Public Sub C4_PickupIsReady()
+    Public Sub PickupIsReady()
         Dim Id = Novo()
         Importa(Pedido(Id).Replace("""mode"":""DEFAULT""", """mode"":""TAKEOUT"""), Id)
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
@@ -309,7 +309,7 @@ Public Class IFoodTests
 
     ' "Requisitar Logística" on a confirmed order: readyToPickup and a ledger 'L' row.
     <Fact>
-    Public Sub C6_LogisticsIsRequested()
+    Public Sub LogisticsIsRequested()
         Dim Id = Importa()
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
         Plataformas.Linha(Frm, Id, True)
@@ -322,7 +322,7 @@ Public Class IFoodTests
     <Theory>
     <InlineData("Baixa='C'", "/requestCancellation", "C")>
     <InlineData("Expedido='S'", "/dispatch", "E")>
-    Public Sub B27_PosStateReachesIFood(Mudanca As String, Esperado As String, Ledger As String)
+    Public Sub PosStateReachesIFood(Mudanca As String, Esperado As String, Ledger As String)
         Dim Id = Importa()
         Frm.ProcuraPedidosPendentesIFoodMerchant("")
         Programa.Executa("Update Entrega Set " & Mudanca & " Where NumeroPedidoDelivery=@p0", Id)
@@ -334,7 +334,7 @@ Public Class IFoodTests
     ' "Importar Json" (super-restricted password, a saved order file) saves the order with no
     ' platform call.
     <Fact>
-    Public Sub C8_SavedOrderFileIsImported()
+    Public Sub SavedOrderFileIsImported()
         Dim Id = Novo(), Arquivo = IO.Path.Combine(IO.Path.GetTempPath, Id & ".Json")
         IO.File.WriteAllText(Arquivo, Pedido(Id).Replace("""salesChannel""", """createdAt"":""" & Date.UtcNow.ToString("s") & "Z"",""preparationStartDateTime"":""" & Date.UtcNow.ToString("s") & "Z"",""salesChannel"""))
         Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)

@@ -36,7 +36,7 @@ Public Class MelrelioTests
     ' The poll: login, the day's pending orders saved with no dialog and moved to the next status; an
     ' order made before the search date is rejected and not saved.
     <Fact>
-    Public Sub B4_PollSavesTodaysOrdersAndRejectsOlderOnes()
+    Public Sub PollSavesTodaysOrdersAndRejectsOlderOnes()
         Dim Id = Plataformas.Novo, Velho = "v" & Id
         Dim Frm = Abre(Id, Pedido(Id, Today), Pedido(Velho, Today.AddDays(-1)))
         Try
@@ -55,7 +55,7 @@ Public Class MelrelioTests
 
     ' Dispatched with a courier: a new login and the next-status call.
     <Fact>
-    Public Sub C3_DispatchMovesTheOrderToItsNextStatus()
+    Public Sub DispatchMovesTheOrderToItsNextStatus()
         Dim Id = Plataformas.Novo
         Dim Frm = Abre(Id, Pedido(Id, Today))
         Try
@@ -89,7 +89,7 @@ Public Class MelrelioTests
 
     ' A saved order list is imported with no call to the platform.
     <Fact>
-    Public Sub C8_SavedOrderListIsImported()
+    Public Sub SavedOrderListIsImported()
         Dim Id = Plataformas.Novo
         Dim Arquivo = IO.Path.Combine(IO.Path.GetTempPath, "Melrelio" & Id & ".Json")
         IO.File.WriteAllText(Arquivo, "[" & Pedido(Id, Today) & "]" & vbCrLf)

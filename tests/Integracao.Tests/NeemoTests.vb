@@ -37,7 +37,7 @@ Public Class NeemoTests
     <InlineData(True, False)>
     <InlineData(False, False)>
     <InlineData(False, True)>
-    Public Sub B3_PollAcceptsOrCancelsTheOrder(Aceita As Boolean, Automatica As Boolean)
+    Public Sub PollAcceptsOrCancelsTheOrder(Aceita As Boolean, Automatica As Boolean)
         Dim Id = Plataformas.Novo
         Dim Frm = Abre(Id, Automatica)
         Try
@@ -61,7 +61,7 @@ Public Class NeemoTests
 
     ' With a second token, the polls take the two accounts in turn.
     <Fact>
-    Public Sub B3_TwoTokensArePolledInTurn()
+    Public Sub TwoTokensArePolledInTurn()
         Dim Id = Plataformas.Novo, Id2 = (CLng(Id) + 1).ToString
         Dim Frm = Abre(Id, True, Token2:=True)
         Try
@@ -79,7 +79,7 @@ Public Class NeemoTests
     ' The poll: a convênio payment (tender 06) of a customer not authorised is cancelled on the platform
     ' and in the ledger, and no delivery is saved.
     <Fact>
-    Public Sub B3_ConvenioNotAuthorisedIsCancelled()
+    Public Sub ConvenioNotAuthorisedIsCancelled()
         Dim Id = Plataformas.Novo
         Programa.Executa("Insert Into Ticket (Codigo, Nome, CodFinalizadora, CodFinalizadoraNeemo, PagamentoOnLineNeemo) Values (@p0, 'CONVENIO', '06', @p1, 'N')", CInt(Id) Mod 100000, "CONV" & Id)
         Dim Frm = Abre(Id, True, "CONV" & Id)
@@ -104,7 +104,7 @@ Public Class NeemoTests
 
     ' The operator cancels; status 3 on the platform, the delivery and the ledger cancelled.
     <Fact>
-    Public Sub C2_CancelSendsStatus3AndCancelsTheDelivery()
+    Public Sub CancelSendsStatus3AndCancelsTheDelivery()
         Dim Id = Plataformas.Novo
         Dim Frm = Importado(Id)
         Try
@@ -121,7 +121,7 @@ Public Class NeemoTests
 
     ' Dispatched with a courier (status 4), then finished (status 2).
     <Fact>
-    Public Sub C3_C5_DispatchAndFinishSendStatus4And2()
+    Public Sub DispatchAndFinishSendStatus4And2()
         Dim Id = Plataformas.Novo
         Dim Frm = Importado(Id)
         Try
@@ -163,7 +163,7 @@ Public Class NeemoTests
     ' A saved order file ({"code","Order"} a line) is imported with its nested lists: the
     ' complement with a product code becomes an item, the one without is a note on its item.
     <Fact>
-    Public Sub C8_SavedOrderFileIsImportedWithItsComplements()
+    Public Sub SavedOrderFileIsImportedWithItsComplements()
         Dim Id = Plataformas.Novo
         Dim Itens = "[{""title"":""X-BURGUER"",""name"":""X-BURGUER"",""quantity"":""1"",""price"":""25.90"",""total"":""25.90"",""ref"":""1"",""ComplementCategories"":[" &
                     "{""title"":""Bebida"",""Complements"":[{""quantity"":""1"",""title"":""REFRIGERANTE LATA"",""price_un"":""0"",""total"":""0"",""ref"":""3""}]}," &

@@ -45,7 +45,7 @@ Public Class OiMenuTests
     ' The poll: a table order and a card order go onto their tabs (Termin1) with the kitchen print flags
     ' set, the ledger gets them, and OiMenu is told each was received.
     <Fact>
-    Public Sub B6_TableAndCardOrdersGoOntoTheirTabs()
+    Public Sub TableAndCardOrdersGoOntoTheirTabs()
         Dim T = Mesa(), C = T + 1, Id = "o" & T
         Dim Frm = Abre("om" & T, {T, C}, False, Pedido(Id, T, 0), Pedido(Id & "c", 0, C))
         Try
@@ -64,7 +64,7 @@ Public Class OiMenuTests
     ' The poll: THE-CHECK asks the point of sale for the bill (Poc_EnviaConta) and marks the tab in use;
     ' CALL-WAITER flags the tab with the customer's options; both events are received.
     <Fact>
-    Public Sub B6_BillAndWaiterEventsReachTheTab()
+    Public Sub BillAndWaiterEventsReachTheTab()
         Dim T = Mesa()
         Dim Frm = Abre("om" & T, {T}, False)
         Try
@@ -83,7 +83,7 @@ Public Class OiMenuTests
     ' The poll with UtilizaOiMenuNaMesa: an item typed in the point of sale is sent to OiMenu, then its
     ' cancellation; the tab's transfer to another table and that table's closing follow.
     <Fact>
-    Public Sub B6_PointOfSaleItemsTransfersAndClosedTabsAreSent()
+    Public Sub PointOfSaleItemsTransfersAndClosedTabsAreSent()
         Dim T = Mesa(), D = T + 1
         Dim Frm = Abre("om" & T, {T, D}, True)
         Try

@@ -51,8 +51,8 @@ Public Class PrincipalTests
 
     <Fact>
     Public Sub LoadListsTodaysOrders_SearchFiltersThem_RowShowsItemsAndPayments()
-        Dim Id = "A3-" & Now.Ticks
-        Dim Numero = NovoPedido(Id, "CLIENTE A3")
+        Dim Id = "PT-" & Now.Ticks
+        Dim Numero = NovoPedido(Id, "CLIENTE PT")
         Dim F = Abre()
         Dim Linha = F.DataGridView1.Rows.Cast(Of DataGridViewRow).Single(Function(R) CStr(R.Cells(10).Value) = Id)
         Assert.Equal("Wabiz", Linha.Cells(1).Value)

@@ -17,7 +17,7 @@ Public Class TransferenciaTests
         Programa.Executa("Insert Into Entrega (NUMERO, EMPRESA, CLIENTE, DATAC, SUBTOTAL, DESCONTO, TOTAL, TARIFA, BAIXA, TIPO, NOMCLIENTE, CODLOJA, SITUACAOPGTO, Aplicacao) Values (@p0, '2', 0, @p1, 51.8, 0, 56.8, 5, 'N', 'E', 'CLIENTE MESA', 2300, 'S', 'I')", Numero, Now)
         Dim Id = CInt(Programa.Valor("Select IdEntrega From Entrega Where NUMERO = @p0", Numero))
         Programa.Executa("Insert Into Moventra (id_entrega, NUMERO, PRODUTO, EMPRESA, DATAC, VALOR, QUANT, VALORREAL, NOMEPROD, CANCELA, IMPRESSO, CODLOJA) Values (@p0, @p1, 1, '2', @p2, 25.9, 2, 25.9, 'X-BURGUER', '', 'S', 2300)", Id, Numero, Now)
-        Programa.Executa("Insert Into IFood (DataLeitura, DataEfetivacao, Situacao, NumEntrega, IdEntrega, App, IdDelivery, TipoLcto) Values (@p0, @p0, 'T', @p1, @p2, 'W', @p3, 'E')", Now, Numero, Id, "C9-" & Numero)
+        Programa.Executa("Insert Into IFood (DataLeitura, DataEfetivacao, Situacao, NumEntrega, IdEntrega, App, IdDelivery, TipoLcto) Values (@p0, @p0, 'T', @p1, @p2, 'W', @p3, 'E')", Now, Numero, Id, "TR-" & Numero)
         Principal.TxNumeroEntrega.Text = Numero.ToString
         Principal.Button3.PerformClick()
         Principal.TxNumeroEntrega.Text = ""

@@ -41,7 +41,7 @@ Public Class UtilitariosTests
     <Fact>
     Public Sub IntegratedOrdersAreListedWithPlatformAndStatus()
         Dim Principal = Tela.Principal()
-        Dim Id = "E4-" & Now.Ticks
+        Dim Id = "RP-" & Now.Ticks
         Programa.Executa("Insert Into IFood (DataLeitura, DataEfetivacao, Situacao, Motivo, NumEntrega, IdEntrega, App, IdDelivery) Values (@p0, @p0, 'A', 'Transferido', 4711, 0, 'W', @p1)", Now, Id)
         Dim Linhas As New List(Of String)
         Tela.NoDialogo(Sub(F)

@@ -55,7 +55,7 @@ Public Class WabizTests
     <InlineData(True, False, "2", "T")>
     <InlineData(False, False, "7", "R")>
     <InlineData(False, True, "2", "T")>
-    Public Sub B5_NewOrderIsAcceptedOrRejected(Aceita As Boolean, Automatica As Boolean, Estado As String, Ledger As String)
+    Public Sub NewOrderIsAcceptedOrRejected(Aceita As Boolean, Automatica As Boolean, Estado As String, Ledger As String)
         If Automatica Then Configura("AprovacaoAutomaticaIntegracaoIFoodAPI", "S")
         Programa.AceitarPedido = Aceita
         Dim Numero = Importa()
@@ -69,7 +69,7 @@ Public Class WabizTests
     ' In one tick: an order cancelled on the platform is cancelled in the POS,
     ' and by the tick's status sync in the ledger; a new order listed after it is still taken.
     <Fact>
-    Public Sub B5_OrderCancelledOnThePlatformIsCancelled()
+    Public Sub OrderCancelledOnThePlatformIsCancelled()
         Dim Numero = Importa(), Outro = New Random().Next(100000000, 999999999)
         Plataformas.Stub("POST", "https://" & Host & $"/_stub/orders/{Numero}/status", "{""status"":""7""}")
         Plataformas.Stub("POST", "https://" & Host & "/_stub/orders?account=" & Conta, Pedido(Outro))
@@ -81,7 +81,7 @@ Public Class WabizTests
 
     ' "Cancelar" (permission password and reason) posts status 7.
     <Fact>
-    Public Sub C2_CancelPostsStatus7()
+    Public Sub CancelPostsStatus7()
         Dim Numero = Importa()
         Programa.Senha = "123"
         Programa.Atende = Function(F) Responde(F, "Cliente desistiu do pedido")
@@ -95,7 +95,7 @@ Public Class WabizTests
     ' "Expedir" with a courier posts status 5 (and with CFe ticked leaves the pending
     ' NFCe row); "Finalizar" then posts status 6.
     <Fact>
-    Public Sub C3_C5_DispatchThenFinish()
+    Public Sub DispatchThenFinish()
         Dim Numero = Importa()
         Programa.Executa("Update Empresa Set NFCe='S'")
         Try
@@ -116,7 +116,7 @@ Public Class WabizTests
 
     ' "Retirar" a pickup order posts status 5.
     <Fact>
-    Public Sub C4_PickupIsCollected()
+    Public Sub PickupIsCollected()
         Dim Numero = Importa("pickup")
         Plataformas.Linha(Frm, Numero, True)
         Frm.Button19.PerformClick()
@@ -131,7 +131,7 @@ Public Class WabizTests
     <InlineData("Update Moventra Set WinVideo='S' Where Id_Entrega=(Select IdEntrega From Entrega Where NumeroPedidoDelivery=@p0)", "2,3", "P")>
     <InlineData("Update Entrega Set Expedido='S' Where NumeroPedidoDelivery=@p0", "2,5", "E")>
     <InlineData("Update Entrega Set Baixa='P' Where NumeroPedidoDelivery=@p0", "2,5,6", "F")>
-    Public Sub B27_PosStateReachesWabiz(Mudanca As String, Esperado As String, Ledger As String)
+    Public Sub PosStateReachesWabiz(Mudanca As String, Esperado As String, Ledger As String)
         Dim Numero = Importa()
         Programa.Executa(Mudanca, Numero)
         Frm.ProcuraEntregasParaCancelarExpedirFinalizar()
@@ -143,7 +143,7 @@ Public Class WabizTests
     ' "Importar Json" (super-restricted password, a saved order list) saves the order with no
     ' platform call.
     <Fact>
-    Public Sub C8_SavedOrderFileIsImported()
+    Public Sub SavedOrderFileIsImported()
         Dim Numero = New Random().Next(100000000, 999999999), Arquivo = IO.Path.Combine(IO.Path.GetTempPath, Numero & ".Json")
         IO.File.WriteAllText(Arquivo, "[" & Pedido(Numero) & "]")
         Programa.Senha = RetornaSenhaSuperRestrita(CNPJ)

@@ -36,7 +36,7 @@ Public Class ZenvafenTests
     <InlineData(True, False)>
     <InlineData(False, False)>
     <InlineData(False, True)>
-    Public Sub B2_PollImportsAcceptedOrRefusesRejectedOrder(Aceita As Boolean, Automatica As Boolean)
+    Public Sub PollImportsAcceptedOrRefusesRejectedOrder(Aceita As Boolean, Automatica As Boolean)
         Dim Nro = Plataformas.Novo
         Dim Frm = Abre(Nro, Automatica)
         Try
@@ -69,7 +69,7 @@ Public Class ZenvafenTests
 
     ' The poll: a scheduled order (a day past the 12th) is saved with that day and hour for the delivery.
     <Fact>
-    Public Sub B2_ScheduledOrderKeepsItsDayAndHour()
+    Public Sub ScheduledOrderKeepsItsDayAndHour()
         Dim Nro = Plataformas.Novo, Mes = Today.AddMonths(1), Dia = New Date(Mes.Year, Mes.Month, 20)
         Dim Frm = Abre(Nro, True, , $"<Agendamento>1</Agendamento><DataAgendamento>{Dia:yyyy-MM-dd}</DataAgendamento><HoraAgendamento>20:30</HoraAgendamento>")
         Try
@@ -96,7 +96,7 @@ Public Class ZenvafenTests
     ' The operator cancels with the password and a reason; the order is refused on the platform,
     ' the customer told, and the delivery cancelled in the point of sale.
     <Fact>
-    Public Sub C2_CancelRefusesOnThePlatformAndCancelsTheDelivery()
+    Public Sub CancelRefusesOnThePlatformAndCancelsTheDelivery()
         Dim Nro = Plataformas.Novo
         Dim Frm = Importado(Nro)
         Try
@@ -115,7 +115,7 @@ Public Class ZenvafenTests
 
     ' Dispatched with a courier (updateStatus 5), then finished (updateStatus 6).
     <Fact>
-    Public Sub C3_C5_DispatchAndFinishUpdateTheStatusOnThePlatform()
+    Public Sub DispatchAndFinishUpdateTheStatusOnThePlatform()
         Dim Nro = Plataformas.Novo
         Dim Frm = Importado(Nro)
         Try
@@ -136,7 +136,7 @@ Public Class ZenvafenTests
 
     ' A counter pickup marked collected makes the dispatch call without a courier.
     <Fact>
-    Public Sub C4_PickupCollectedUpdatesTheStatusOnThePlatform()
+    Public Sub PickupCollectedUpdatesTheStatusOnThePlatform()
         Dim Nro = Plataformas.Novo
         Dim Frm = Importado(Nro, "1")
         Try
@@ -150,7 +150,7 @@ Public Class ZenvafenTests
 
     ' A saved feed file is imported with no call to the platform.
     <Fact>
-    Public Sub C8_SavedFeedFileIsImported()
+    Public Sub SavedFeedFileIsImported()
         Dim Nro = Plataformas.Novo
         Dim Arquivo = IO.Path.Combine(IO.Path.GetTempPath, "Ped" & Nro & ".Json")
         IO.File.WriteAllText(Arquivo, "<pedidos>" & vbLf & Pedido(Nro, "F0") & vbLf & "</pedidos>")
