@@ -1,6 +1,6 @@
 ' Stand-in for Windows Management Instrumentation (WMI) through its "winmgmts:" moniker, which
 ' Mono's GetObject cannot bind. It is compiled into the program, so GetObject("winmgmts:...")
-' (Module1.8.vb, EnderecoMac) gets this service instead of a COM object. ExecQuery answers the one
+' (Module1.Senhas.vb, EnderecoMac) gets this service instead of a COM object. ExecQuery answers the one
 ' query the program sends, the adapters of Win32_NetworkAdapterConfiguration with IPEnabled, from
 ' the System.Management stand-in (stubs/management), which reads this machine's interfaces.
 Public Module Wmi

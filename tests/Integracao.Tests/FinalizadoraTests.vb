@@ -1,4 +1,4 @@
-' Payments (Module1.6.vb): a platform payment code with no Ticket row is registered by
+' Payments (Module1.Finalizadoras.vb): a platform payment code with no Ticket row is registered by
 ' InsereTicket under tender 05, and the next order with the same code finds that row.
 <Collection("Programa")>
 Public Class FinalizadoraTests
