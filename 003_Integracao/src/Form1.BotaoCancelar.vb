@@ -83,22 +83,22 @@ Partial Public Class Form1
                                         ' in cell 1. It must stay identical to the grid text for
                                         ' the matching branch.
                                         If CancelarEntrega(I, MotivoCancelamento, "IFoodMerchant", True, True, "") Then
-                                            ' Assigned rather than appended, so the final success
-                                            ' box names only the most recent delivery. Chr(13) &
-                                            ' Chr(10) is a CR LF line break.
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - IFoodMerchant " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            ' Appended, so the final success box names every
+                                            ' cancelled delivery, one a line. Chr(13) & Chr(10) is
+                                            ' a CR LF line break.
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - IFoodMerchant " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            ' Also assigned rather than appended, so when several
-                                            ' rows fail, only the last failure is reported.
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - IFoodMerchant - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            ' Also appended, so when several rows fail, every
+                                            ' failure is reported.
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - IFoodMerchant - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
                                         ' This is reached when the delivery exists but its status
                                         ' is not one of the accepted letters. No cancellation is
                                         ' attempted for it.
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - IFoodMerchant - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - IFoodMerchant - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ElseIf (.Rows(I).Cells(1).Value = "Neemo") And (.Rows(I).Cells(10).Value.ToString.Length > 0) Then
@@ -109,14 +109,14 @@ Partial Public Class Form1
                                     ' are "T" and "E". This differs from the IFoodMerchant branch.
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "Neemo", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - Neemo " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - Neemo " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - Neemo - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - Neemo - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - Neemo - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - Neemo - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ElseIf (.Rows(I).Cells(1).Value = "ZENVAFEN") And (.Rows(I).Cells(10).Value.ToString.Length > 0) Then
@@ -125,14 +125,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "ZENVAFEN", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - ZENVAFEN " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - ZENVAFEN " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - ZENVAFEN - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - ZENVAFEN - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - ZENVAFEN - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - ZENVAFEN - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ElseIf (.Rows(I).Cells(1).Value = "Wabiz") And (.Rows(I).Cells(10).Value.ToString.Length > 0) Then
@@ -141,14 +141,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "Wabiz", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - Wabiz " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - Wabiz " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - Wabiz - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - Wabiz - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - Wabiz - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - Wabiz - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ElseIf (.Rows(I).Cells(1).Value = "UberEats") And (.Rows(I).Cells(10).Value.ToString.Length > 0) Then
@@ -157,14 +157,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "UberEats", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - UberEats " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - UberEats " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - UberEats - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - UberEats - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - UberEats - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - UberEats - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ElseIf (.Rows(I).Cells(1).Value = "UaiRango") And (.Rows(I).Cells(10).Value.ToString.Length > 0) Then
@@ -173,14 +173,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "UaiRango", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - UaiRango " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - UaiRango " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - UaiRango - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - UaiRango - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - UaiRango - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - UaiRango - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ElseIf (.Rows(I).Cells(1).Value = "Delivery Much") And (.Rows(I).Cells(10).Value.ToString.Length > 0) Then
@@ -189,14 +189,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "Delivery Much", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - Delivery Much " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - Delivery Much " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - Delivery Much - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - Delivery Much - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - Delivery Much - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - Delivery Much - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ElseIf (.Rows(I).Cells(1).Value = "ByFood") And (.Rows(I).Cells(10).Value.ToString.Length > 0) Then
@@ -205,14 +205,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "ByFood", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - ByFood " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - ByFood " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - ByFood - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - ByFood - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - ByFood - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - ByFood - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                                 ' Some branches uncheck their row here as well, and the
@@ -225,14 +225,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "PediZap", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - PediZap " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - PediZap " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - PediZap - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - PediZap - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - PediZap - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - PediZap - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                                 .Rows(I).Cells(0).Value = False
@@ -242,14 +242,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "AnotaAi", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - AnotaAi " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - AnotaAi " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - AnotaAi - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - AnotaAi - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - AnotaAi - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - AnotaAi - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ' Without parentheses the test still works, because in VB "=" binds
@@ -260,14 +260,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "Rappi", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - Rappi " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - Rappi " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - Rappi - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - Rappi - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - Rappi - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - Rappi - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ElseIf (.Rows(I).Cells(1).Value = "PedZap") And (.Rows(I).Cells(10).Value.ToString.Length > 0) Then
@@ -276,14 +276,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "PedZap", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - PedZap " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - PedZap " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - PedZap - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - PedZap - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - PedZap - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - PedZap - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ElseIf .Rows(I).Cells(1).Value = "ELREBEX" And (.Rows(I).Cells(10).Value.ToString.Length > 0) Then
@@ -292,14 +292,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "ELREBEX", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - ELREBEX " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - ELREBEX " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - ELREBEX - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - ELREBEX - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - ELREBEX - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - ELREBEX - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                             ElseIf .Rows(I).Cells(1).Value = "PedeAgora" And (.Rows(I).Cells(10).Value.ToString.Length > 0) Then
@@ -308,14 +308,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "PedeAgora", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - PedeAgora " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - PedeAgora " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - PedeAgora - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - PedeAgora - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - PedeAgora - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - PedeAgora - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                                 .Rows(I).Cells(0).Value = False
@@ -325,14 +325,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "Meu Cardapio", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - MeuCardapio " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - MeuCardapio " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - MeuCardapio - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - MeuCardapio - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - MeuCardapio - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - MeuCardapio - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                                 .Rows(I).Cells(0).Value = False
@@ -342,14 +342,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "Goomer", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - Goomer " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - Goomer " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - Goomer - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - Goomer - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - Goomer - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - Goomer - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                                 .Rows(I).Cells(0).Value = False
@@ -359,14 +359,14 @@ Partial Public Class Form1
                                 If Entrega IsNot Nothing Then
                                     If Entrega.Situacao = "T" Or Entrega.Situacao = "E" Then
                                         If CancelarEntrega(I, MotivoCancelamento, "CardapioWeb", True, True, "") Then
-                                            Resultado = "Operação Efetuada Com Sucesso Na Entrega - CardapioWeb " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            Resultado &= "Operação Efetuada Com Sucesso Na Entrega - CardapioWeb " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         Else
                                             ResultadoTotal = False
-                                            MsgResultado = "Operação Não Efetuada Na Entrega - CardapioWeb - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
+                                            MsgResultado &= "Operação Não Efetuada Na Entrega - CardapioWeb - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10)
                                         End If
                                     Else
                                         ResultadoTotal = False
-                                        MsgResultado = "Operação Não Efetuada Na Entrega - CardapioWeb - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
+                                        MsgResultado &= "Operação Não Efetuada Na Entrega - CardapioWeb - " & .Rows(I).Cells(8).Value & Chr(13) & Chr(10) & "Entrega Deve Estar Integrada e Não Finalizada"
                                     End If
                                 End If
                                 .Rows(I).Cells(0).Value = False

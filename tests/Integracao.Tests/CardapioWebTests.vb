@@ -85,6 +85,24 @@ Public Class CardapioWebTests
         Principal.Dispose()
     End Sub
 
+    ' Two deliveries cancelled in one run are both named in the summary.
+    <Fact>
+    Public Sub TwoCancelledInOneRun_SummaryNamesBoth()
+        Dim A = Plataformas.Novo, B = Plataformas.Novo
+        Dim Principal = Prepara("S", A)
+        Plataformas.Stub("POST", Base & "/_stub/orders", Pedido(B))
+        Principal.ProcuraPedidosPendentesCardapioWeb("")
+        Dim Numeros = {Plataformas.Linha(Principal, A, True).Cells(8).Value, Plataformas.Linha(Principal, B, True).Cells(8).Value}
+        Programa.Senha = "123"
+        Programa.Resposta = "Cliente desistiu do pedido"
+        Principal.Button6.PerformClick()
+
+        For Each Numero In Numeros
+            Assert.True(Programa.Viu("Sucesso Na Entrega - CardapioWeb " & CStr(Numero) & vbCrLf))
+        Next
+        Principal.Dispose()
+    End Sub
+
     ' "Expedir" sends ready, "Finalizar" sends finalize.
     <Fact>
     Public Sub DispatchThenFinish_SendReadyAndFinalize()
