@@ -90,7 +90,8 @@ Partial Public Class Form1
 
                     End While
 
-                    DataGridView2.CurrentCell = DataGridView2.Rows(DataGridView2.Rows.Count - 1).Cells(0)
+                    ' Rows that match none of the branches above add nothing, so the grid may be empty.
+                    If DataGridView2.Rows.Count > 0 Then DataGridView2.CurrentCell = DataGridView2.Rows(DataGridView2.Rows.Count - 1).Cells(0)
                     Refresh()
                 End If
             End Using

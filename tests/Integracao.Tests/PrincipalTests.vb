@@ -99,6 +99,22 @@ Public Class PrincipalTests
         F.Dispose()
     End Sub
 
+    ' A day whose deliveries none of the list's branches shows leaves the list empty, with no error.
+    <Fact>
+    Public Sub TickWithOnlyUnlistedDeliveries_ShowsNoError()
+        Dim Numero = CLng(Programa.Valor("Select IsNull(Max(Numero),0) + 1 From Entrega"))
+        Dim Dia = Now.AddYears(5).Date
+        Programa.Executa("Insert Into Entrega (Numero, NomCliente, DataC, Aplicacao, Baixa) Values (@p0, 'BALCAO', @p1, 'W', 'N')", Numero, Dia)
+        Dim F = Abre()
+        F.DataNeemo.Text = Dia.ToShortDateString
+        F.Button5.PerformClick()
+        Tique(F)
+        Programa.Executa("Delete From Entrega Where Numero=@p0", Numero)
+        Assert.Equal(0, F.DataGridView2.Rows.Count)
+        Assert.False(Programa.Viu("Erro ao Carregar"))
+        F.Dispose()
+    End Sub
+
     ' The licence heartbeat runs on the tenth tick; the stand-in refuses its xp_cmdshell batch
     ' and there is no vendor server, so it fails and is logged, and it is asked again later.
     <Fact>
