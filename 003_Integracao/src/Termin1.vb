@@ -793,7 +793,7 @@ Public Class Termin1
                     ElseIf LctosNaoIntegradosOiMenu Then
                         ' Unlike RetornaListaTermin1ParaLancarNoOiMenu, this mode does not check
                         ' TransferidoCancelamentoAPIOiMenu.
-                        cmd.CommandText = "Set DateFormat DMY Select A.* From Termin1 A Inner Join Cartao B On (A.Cartao=B.Cartao+Right(Space(4) + LTrim(RTrim(Convert(VarChar(4),B.Sequencia))),4) Where IsNull(A.TransferidoAPIOiMenu,'')<>'S' And IsNull(A.Cancela,'')<>'C' And A.Quant>0 And A.INDICEAGRU NOT IN ('CONT','ESTO','REPI','TROC','AVIS','BAIX','ENTR')"
+                        cmd.CommandText = "Set DateFormat DMY Select A.* From Termin1 A Inner Join Cartao B On (A.Cartao=B.Cartao+Right(Space(4) + LTrim(RTrim(Convert(VarChar(4),B.Sequencia))),4)) Where IsNull(A.TransferidoAPIOiMenu,'')<>'S' And IsNull(A.Cancela,'')<>'C' And A.Quant>0 And A.INDICEAGRU NOT IN ('CONT','ESTO','REPI','TROC','AVIS','BAIX','ENTR')"
                     End If
                 End If
 

@@ -42,6 +42,20 @@ Public Class OiMenuTests
         Return CType(Plataformas.Stub("GET", Url & "/_stub/state"), JObject)
     End Function
 
+    ' The tabs' items not yet sent to OiMenu are listed.
+    <Fact>
+    Public Sub ItemsNotYetSent_AreListed()
+        Dim T = Mesa()
+        Programa.Executa("Insert Into Cartao (Cartao, Situac, Sequencia, Tipo, Codloja, Comissao) Values (@p0, 'L', 0, '0', 2300, 'S')", T.ToString)
+        Programa.Executa("Insert Into Termin1 (Cartao, Mesa, Prod, NomeProd, Quant, Valor, IndiceAgru, Cancela) Values (@p0, @p1, 3, 'REFRIGERANTE LATA', 2, 6, 'A', '')", T & "   0", T)
+        Try
+            Assert.Contains(New Termin1().RetornaListaTermin1("", "", Nothing, True), Function(I) I.MESA = T And I.PROD = 3)
+        Finally
+            Programa.Executa("Delete From Termin1 Where Mesa=@p0", T)
+            Programa.Executa("Delete From Cartao Where Cartao=@p0", T.ToString)
+        End Try
+    End Sub
+
     ' The poll: a table order and a card order go onto their tabs (Termin1) with the kitchen print flags
     ' set, the ledger gets them, and OiMenu is told each was received.
     <Fact>
