@@ -424,7 +424,9 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-
+            Timer2.Enabled = True
+            MsgBox("Erro ao Exibir Entrega - " & ex.Message, MsgBoxStyle.Critical)
+            Timer2.Enabled = False
         End Try
     End Function
 
