@@ -1,3 +1,5 @@
+Imports Newtonsoft.Json.Linq
+
 ' GloriaFood on its stand-in (stubs/platforms/GloriaFood.vb), behind the licence check: polling and
 ' saved-file import.
 <Collection("Programa")>
@@ -52,6 +54,23 @@ Public Class GloriaFoodTests
         Principal.ProcuraPedidosPendentesGloriaFood("")
 
         Assert.Equal(5.0, CDbl(Programa.Valor("Select Desconto From Entrega Where Plataforma='GloriaFood' And NumeroPedidoDelivery=@p0", A)), 2)
+        Principal.Dispose()
+    End Sub
+
+    ' An order whose mapping fails (no item list) is logged as a failure and inserts no delivery; the
+    ' next order of the same pop is still taken.
+    <Fact>
+    Public Sub OrderThatFailsToMap_IsLoggedAndNotInserted()
+        Dim Principal = Prepara("S")
+        Dim A = Plataformas.Novo, B = Plataformas.Novo
+        Dim SemItens = JObject.FromObject(Pedido(A, "accepted"))
+        SemItens("items") = Nothing
+        Plataformas.Stub("POST", Base & "/_stub/orders", New JArray(SemItens, JObject.FromObject(Pedido(B, "accepted"))))
+        Principal.ProcuraPedidosPendentesGloriaFood("")
+
+        Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From Entrega Where Plataforma='GloriaFood' And NumeroPedidoDelivery=@p0", A)))
+        Assert.Contains(Principal.DataGridRequisicao.Rows.Cast(Of DataGridViewRow), Function(L) CStr(L.Cells(2).Value).StartsWith("FALHA - "))
+        Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From Entrega Where Plataforma='GloriaFood' And NumeroPedidoDelivery=@p0", B)))
         Principal.Dispose()
     End Sub
 

@@ -10,8 +10,8 @@ Public Class Funcoes
     ''' <summary>
     ''' Fills XEntrega and appends lines to TMoventra in place; nothing useful is returned. XCliente
     ''' is passed ByVal, so the reassignment below is not seen by the caller, and the customer
-    ''' reaches the order only through XEntrega.CLIENTE. Any exception stops processing silently,
-    ''' and the fields and lines set before it stay as they are.
+    ''' reaches the order only through XEntrega.CLIENTE. Any exception is rethrown to the caller,
+    ''' so a half-filled delivery is not passed on.
     ''' </summary>
     Public Function RetornaEntregaGloriaFood(XPedido As Order, XEntrega As Entrega, TMoventra As List(Of MovEntra), XCliente As Clientes)
         Try
@@ -713,7 +713,7 @@ Public Class Funcoes
                 End If
             Next
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 
