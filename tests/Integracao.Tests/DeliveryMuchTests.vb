@@ -63,6 +63,24 @@ Public Class DeliveryMuchTests
         Frm.Dispose()
     End Sub
 
+    ' A pizza whose group lists an observation before the flavour keeps the observation on the
+    ' flavour's line (ObsLancada of that Moventra row).
+    <Fact>
+    Public Sub ObservationListedBeforeTheFlavourIsKeptOnItsLine()
+        Programa.Executa("Insert Into Produto (Codigo, Nome, PVenda, Finalidade, CodLoja, Vinculado) Select 9331, 'SABOR', 49.9, 'VENDA/PRODUÇAO', 2300, 'PIZZAS' Where Not Exists (Select 1 From Produto Where Codigo=9331)")
+        Programa.Executa("Insert Into ObsLancada (CodObs, Descricao, idmoventra) Select 77000001, 'BORDA CATUPIRY', 0 Where Not Exists (Select 1 From ObsLancada Where CodObs=77000001)")
+        Dim Pizza = JObject.Parse(Pedido(""))
+        Pizza("products") = JArray.Parse("[{'id_erp':'','name':'PIZZA GRANDE','description':'Grande','quantity':1,'total_price':49.9,'groups':[{'subgroups':[{'name':'Sabores','items':[" &
+            "{'id_erp':'O77000001','name':'Borda Catupiry','quantity':1,'price':0},{'id_erp':'9331','name':'Calabresa','quantity':1,'price':49.9}]}]}]}]")
+        Dim Frm = Abre()
+        Dim Id = Plataformas.Stub("POST", Api & "/_stub/orders?company=DM-CO1", Pizza)(0)("id").ToString
+        Frm.ProcuraPedidosPendentesDeliveryMuch("")
+
+        Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From ObsLancada O Join Moventra M On M.IdMoventra=O.idmoventra Join Entrega E On E.IdEntrega=M.Id_Entrega " &
+                                            "Where E.NumeroPedidoDelivery=@p0 And E.Delivery='M' And M.Produto=9331", "DM" & Id)))
+        Frm.Dispose()
+    End Sub
+
     ' Cancel and dispatch with a courier: PATCH cancel / ready, then the database.
     <Theory>
     <InlineData("Cancelar")>

@@ -658,7 +658,7 @@ Mid(mCstr(d.name), 1, 3) <> "1/4" AndAlso Mid(mCstr(d.name), 1, 3) <> "1/5" AndA
                                                         ' attaches them.
                                                         XMovEntra1.InserirListaObsLancada = True
                                                         If ListaObsLancada.Count > 0 Then
-                                                            XMovEntra1.ListaObsLancada = ListaObsLancada
+                                                            XMovEntra1.ListaObsLancada = New List(Of ObsLancada)(ListaObsLancada)
                                                             XMovEntra1.InserirListaObsLancada = False
                                                             ListaObsLancada.Clear()
                                                         End If
