@@ -320,7 +320,7 @@ Partial Public Class Form1
                                             registroIFood.NumEntrega = 0
                                             registroIFood.PastaLeitura = ""
                                             registroIFood.Situacao = "C"
-                                            registroIFood.IdEntrega = mCint(UltimoPedido, 0)
+                                            registroIFood.IdEntrega = mCint(Pedido.orderId, 0)
                                             registroIFood.AppDelivery = "O"
                                             registroIFood.Code = Pedido.orderId
                                             registroIFood.CancelarIFood(registroIFood)

@@ -70,4 +70,21 @@ Public Class FoodCrowdTests
         Frm.Dispose()
     End Sub
 
+    ' An order cancelled on the platform after another order was integrated in the same poll:
+    ' the cancelled order's record turns 'C', the one just integrated stays 'T'.
+    <Fact>
+    Public Sub CancellationAfterAnIntegrationInTheSamePollMarksTheCancelledOrder()
+        Dim Cancelada = Plataformas.Stub("POST", Host & "/_stub/orders", JToken.Parse(Pedido("22")))(0)("orderId").ToString
+        Dim Frm = Abre()
+        Frm.ProcuraPedidosPendentesValvonex()
+        Dim Mudada = JObject.Parse(Pedido("22"))
+        Mudada("orderId") = Cancelada : Mudada("status") = "005"
+        Dim Nova = Plataformas.Stub("POST", Host & "/_stub/orders", New JArray(JObject.Parse(Pedido("22")), Mudada))(0)("orderId").ToString
+        Frm.ProcuraPedidosPendentesValvonex()
+
+        Assert.Equal("C", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='O'", Cancelada))
+        Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where Code=@p0 And App='O'", Nova))
+        Frm.Dispose()
+    End Sub
+
 End Class
