@@ -170,17 +170,16 @@ Public Class MovEntra
             If IdRes > 0 Then
                 XMoventra.IdMoventra = IdRes
                 ' Each note is tied to the new row before it is inserted. The notes go in before
-                ' the commit, so if the note insert throws, a transaction owned here also undoes
-                ' the item.
+                ' the commit, on this command's connection and transaction, so if the note insert
+                ' throws, a transaction owned here also undoes the item, and a rollback undoes the
+                ' notes too.
                 If XMoventra.ListaObsLancada IsNot Nothing Then
                     If XMoventra.ListaObsLancada.Count > 0 Then
                         For Each Obs As ObsLancada In XMoventra.ListaObsLancada
                             Obs.idmoventra = IdRes
                         Next
                         Dim DAOobs As New ObsLancada
-                        ' Only the list is passed, not cmd, so this call is not handed this
-                        ' command or its transaction.
-                        DAOobs.InsereObsLancada(XMoventra.ListaObsLancada)
+                        DAOobs.InsereObsLancada(XMoventra.ListaObsLancada, cmd)
                     End If
                 End If
 

@@ -20,10 +20,12 @@ Public Class ObsLancada
 
     ''' <summary>
     ''' Inserts the items one by one, using one command on one connection. It returns False at the
-    ''' first insert that affects no rows. Rows already inserted stay in the table because no
-    ''' transaction wraps the loop. An empty list returns True and inserts nothing.
+    ''' first insert that affects no rows. Without a caller's command, rows already inserted stay in
+    ''' the table because no transaction wraps the loop. With one, the inserts run on its connection
+    ''' and inside its transaction, and that connection is left open. An empty list returns True and
+    ''' inserts nothing.
     ''' </summary>
-    Public Function InsereObsLancada(XObsLancada As List(Of ObsLancada)) As Boolean
+    Public Function InsereObsLancada(XObsLancada As List(Of ObsLancada), Optional cmd As SqlClient.SqlCommand = Nothing) As Boolean
 
         Dim cmdSql As New SqlClient.SqlCommand
         Dim mCartao As New Cartao
@@ -32,9 +34,14 @@ Public Class ObsLancada
         Try
 
 
-            cmdSql.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
+            If cmd Is Nothing Then
+                cmdSql.Connection = New SqlClient.SqlConnection(ConexaoTaltatix)
 
-            cmdSql.Connection.Open()
+                cmdSql.Connection.Open()
+            Else
+                cmdSql.Connection = cmd.Connection
+                cmdSql.Transaction = cmd.Transaction
+            End If
 
             For Each Item In XObsLancada
 
@@ -69,8 +76,8 @@ Public Class ObsLancada
         Catch exSql As Exception
             Throw New Exception(exSql.Message)
         Finally
-            ' A nonzero State means the connection is not Closed.
-            If cmdSql.Connection.State Then cmdSql.Connection.Close()
+            ' A nonzero State means the connection is not Closed. A caller's connection stays open.
+            If cmd Is Nothing AndAlso cmdSql.Connection.State Then cmdSql.Connection.Close()
         End Try
 
     End Function
