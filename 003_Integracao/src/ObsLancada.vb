@@ -85,7 +85,7 @@ Public Class ObsLancada
     ''' <summary>
     ''' The code text goes through RetornaSomenteNumero and then mCint, with 0 as the fallback,
     ''' before it is bound as an Int. Only the first matching row is copied. If nothing matches, a
-    ''' new ObsLancada with its defaults is returned.
+    ''' new ObsLancada with its defaults is returned. MObsLancada is given the same result.
     ''' </summary>
     Public Function RetornaObsLancada(XCodObsLancada As String, Optional ByRef MObsLancada As ObsLancada = Nothing) As ObsLancada
 
@@ -129,6 +129,7 @@ Public Class ObsLancada
 
             End Using
 
+            MObsLancada = mObsLancadaRetorno
             Return mObsLancadaRetorno
 
         Catch exSql As Exception

@@ -63,8 +63,8 @@ Public Class DeliveryMuchTests
         Frm.Dispose()
     End Sub
 
-    ' A pizza whose group lists an observation before the flavour keeps the observation on the
-    ' flavour's line (ObsLancada of that Moventra row).
+    ' A pizza whose group lists an observation before the flavour keeps the observation, with its
+    ' catalogue description, on the flavour's line (ObsLancada of that Moventra row).
     <Fact>
     Public Sub ObservationListedBeforeTheFlavourIsKeptOnItsLine()
         Programa.Executa("Insert Into Produto (Codigo, Nome, PVenda, Finalidade, CodLoja, Vinculado) Select 9331, 'SABOR', 49.9, 'VENDA/PRODUÇAO', 2300, 'PIZZAS' Where Not Exists (Select 1 From Produto Where Codigo=9331)")
@@ -76,7 +76,7 @@ Public Class DeliveryMuchTests
         Dim Id = Plataformas.Stub("POST", Api & "/_stub/orders?company=DM-CO1", Pizza)(0)("id").ToString
         Frm.ProcuraPedidosPendentesDeliveryMuch("")
 
-        Assert.Equal(1, CInt(Programa.Valor("Select Count(*) From ObsLancada O Join Moventra M On M.IdMoventra=O.idmoventra Join Entrega E On E.IdEntrega=M.Id_Entrega " &
+        Assert.Equal("BORDA CATUPIRY", CStr(Programa.Valor("Select O.Descricao From ObsLancada O Join Moventra M On M.IdMoventra=O.idmoventra Join Entrega E On E.IdEntrega=M.Id_Entrega " &
                                             "Where E.NumeroPedidoDelivery=@p0 And E.Delivery='M' And M.Produto=9331", "DM" & Id)))
         Frm.Dispose()
     End Sub
