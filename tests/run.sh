@@ -16,9 +16,7 @@ for i in $(seq 60); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; 
 printf 'Provider=SQLOLEDB.1;Persist Security Info=False;User ID=sa;Initial Catalog=taltatix2005;Data Source=127.0.0.1,14330\r\n' > "$out/TALTATIX.UDL"
 # The tests run in the program's folder, as the start runs the program (it reads TALTATIX.UDL there).
 # MONO_DEBUG=no-gdb-backtrace: a native crash ends the run at once instead of hanging in Mono's crash dump.
-# MONO_GC_PARAMS: a larger nursery means fewer collections, which Mono's TLS stream can lose mid-call
-# ("Error writing headers", MobileAuthenticatedStream disposed).
-(cd "$out" && PATH="$OLDPWD/stubs/windows:$PATH" LANG=pt_BR.UTF-8 MONO_IOMAP=all MONO_DEBUG=no-gdb-backtrace MONO_GC_PARAMS=nursery-size=64m xvfb-run -a -s "-screen 0 1280x1024x24" mono xunit.console.exe Integracao.Tests.dll -noappdomain -noshadow "$@") 2>&1 | tee "$log"
+(cd "$out" && PATH="$OLDPWD/stubs/windows:$PATH" LANG=pt_BR.UTF-8 MONO_IOMAP=all MONO_DEBUG=no-gdb-backtrace xvfb-run -a -s "-screen 0 1280x1024x24" mono xunit.console.exe Integracao.Tests.dll -noappdomain -noshadow "$@") 2>&1 | tee "$log"
 read -r total errors failed skipped < <(grep -oE 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' "$log" | tail -1 | tr -dc '0-9 ' | awk '{print $1, $2, $3, $4}')
 total=${total:-0}; errors=${errors:-1}; failed=${failed:-0}; skipped=${skipped:-0}
 echo "$((total - failed - skipped)) passed, $((failed + errors)) failed"
