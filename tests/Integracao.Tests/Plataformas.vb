@@ -12,20 +12,26 @@ Public Class Plataformas
 
     ' A call to a stand-in; Corpo is text sent as it is (JSON or not), a JToken sent on one line (so
     ' JToken.Parse lets a body be written with single quotes: 'a':'b'), or an object written as JSON.
-    Public Shared Function Stub(Metodo As String, Url As String, Optional Corpo As Object = Nothing) As JToken
+    Public Shared Function Stub(Metodo As String, Url As String, Optional Corpo As Object = Nothing, Optional Tentativa As Integer = 1) As JToken
         Dim Pedido = CType(WebRequest.Create(Url), HttpWebRequest)
         Pedido.Method = Metodo : Pedido.KeepAlive = False
-        If Corpo IsNot Nothing Then
-            Dim Bytes = Encoding.UTF8.GetBytes(If(TypeOf Corpo Is String, CStr(Corpo), If(TypeOf Corpo Is JToken, DirectCast(Corpo, JToken).ToString(Formatting.None), JToken.FromObject(Corpo).ToString)))
-            Pedido.ContentType = "application/json"
-            Using Fluxo = Pedido.GetRequestStream
-                Fluxo.Write(Bytes, 0, Bytes.Length)
+        Try
+            If Corpo IsNot Nothing Then
+                Dim Bytes = Encoding.UTF8.GetBytes(If(TypeOf Corpo Is String, CStr(Corpo), If(TypeOf Corpo Is JToken, DirectCast(Corpo, JToken).ToString(Formatting.None), JToken.FromObject(Corpo).ToString)))
+                Pedido.ContentType = "application/json"
+                Using Fluxo = Pedido.GetRequestStream
+                    Fluxo.Write(Bytes, 0, Bytes.Length)
+                End Using
+            End If
+            Using Resposta = Pedido.GetResponse, Leitor As New StreamReader(Resposta.GetResponseStream)
+                Dim Texto = Leitor.ReadToEnd
+                Return If(Texto.Length = 0, Nothing, JToken.Parse(Texto))
             End Using
-        End If
-        Using Resposta = Pedido.GetResponse, Leitor As New StreamReader(Resposta.GetResponseStream)
-            Dim Texto = Leitor.ReadToEnd
-            Return If(Texto.Length = 0, Nothing, JToken.Parse(Texto))
-        End Using
+        Catch Ex As WebException When Ex.Status = WebExceptionStatus.SendFailure AndAlso Tentativa < 3
+            ' Mono now and then loses its TLS stream while it writes the headers ("Error writing
+            ' headers"): the request never reached the stand-in, so it is sent again.
+            Return Stub(Metodo, Url, Corpo, Tentativa + 1)
+        End Try
     End Function
 
     ' The calls the program made on a stand-in (a base URL, or a host reached by https) whose path
