@@ -749,7 +749,7 @@ Public Class Termin1
         Catch ex As Exception
             Throw New Exception(ex.Message)
         Finally
-            cmm.Connection.Close()
+            If cmm.Connection IsNot Nothing Then cmm.Connection.Close()
         End Try
     End Function
 
@@ -904,7 +904,7 @@ Public Class Termin1
         Catch ex As Exception
             Throw New Exception(ex.Message)
         Finally
-            cmm.Connection.Close()
+            If cmm.Connection IsNot Nothing Then cmm.Connection.Close()
         End Try
     End Function
 
@@ -1132,7 +1132,7 @@ Public Class Termin1
         Catch ex As Exception
             Throw New Exception(ex.Message)
         Finally
-            cmm.Connection.Close()
+            If cmm.Connection IsNot Nothing Then cmm.Connection.Close()
         End Try
     End Function
 
