@@ -81,6 +81,34 @@ Public Class DeliveryMuchTests
         Frm.Dispose()
     End Sub
 
+    ' A pizza of three "1/3" flavours (and a crust) makes a whole: the first third is 0.334.
+    <Fact>
+    Public Sub ThreeThirdsMakeAWholePizza()
+        Programa.Executa("Insert Into Produto (Codigo, Nome, PVenda, Finalidade, CodLoja, Vinculado) Select 9331, 'SABOR', 49.9, 'VENDA/PRODUÇAO', 2300, 'PIZZAS' Where Not Exists (Select 1 From Produto Where Codigo=9331)")
+        Programa.Executa("Insert Into Produto (Codigo, Nome, PVenda, Finalidade, CodLoja) Select 9332, 'BORDA', 5, 'VENDA/PRODUÇAO', 2300 Where Not Exists (Select 1 From Produto Where Codigo=9332)")
+        Dim Pizza = JObject.Parse(Pedido(""))
+        Pizza("products") = JArray.Parse("[{'id_erp':'','name':'PIZZA GRANDE','description':'Grande','quantity':1,'total_price':54.9,'groups':[{'subgroups':[{'name':'Sabores','items':[" &
+            "{'id_erp':'9331','name':'1/3 Calabresa','quantity':1,'price':16.6},{'id_erp':'9331','name':'1/3 Mussarela','quantity':1,'price':16.6}," &
+            "{'id_erp':'9331','name':'1/3 Atum','quantity':1,'price':16.7},{'id_erp':'9332','name':'Borda','quantity':1,'price':5}]}]}]}]")
+        Dim Frm = Abre()
+        Dim Id = Plataformas.Stub("POST", Api & "/_stub/orders?company=DM-CO1", Pizza)(0)("id").ToString
+        Frm.ProcuraPedidosPendentesDeliveryMuch("")
+
+        Assert.Equal(1D, Math.Round(CDec(Programa.Valor("Select Sum(M.Quant) From Moventra M Join Entrega E On E.IdEntrega=M.Id_Entrega Where E.NumeroPedidoDelivery=@p0 And E.Delivery='M' And M.Produto=9331", "DM" & Id)), 3))
+        Frm.Dispose()
+    End Sub
+
+    ' A product sent without a description is imported with the rest of the order.
+    <Fact>
+    Public Sub ProductWithoutDescriptionIsImported()
+        Dim Frm = Abre()
+        Dim Id = Plataformas.Stub("POST", Api & "/_stub/orders?company=DM-CO1", JToken.Parse(Pedido("REFRIGERANTE LATA").Replace("'description':'500 ml',", "")))(0)("id").ToString
+        Frm.ProcuraPedidosPendentesDeliveryMuch("")
+
+        Assert.Equal("T", Programa.Valor("Select Situacao From IFood Where IdDelivery=@p0 And App='M'", Id))
+        Frm.Dispose()
+    End Sub
+
     ' Cancel and dispatch with a courier: PATCH cancel / ready, then the database.
     <Theory>
     <InlineData("Cancelar")>

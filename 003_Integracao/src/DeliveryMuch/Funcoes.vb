@@ -185,7 +185,7 @@ Namespace DeliveryMuch
 
                         ' A description equal to the name (trimmed, case-insensitive) is cleared
                         ' so the pizza note does not repeat it.
-                        If a.name.Trim.ToUpper = a.description.Trim.ToUpper Then a.description = ""
+                        If a.name.Trim.ToUpper = mCstr(a.description).Trim.ToUpper Then a.description = ""
 
                         ' Values are normalised in place on the order objects. The second pass and
                         ' the line builders read these converted values, not the raw ones.
@@ -515,6 +515,7 @@ Mid(mCstr(d.name), 1, 3) <> "1/4" AndAlso Mid(mCstr(d.name), 1, 3) <> "1/5" AndA
 
                                                         Dim XMovEntra1 As New MovEntra()
                                                         XMovEntra1.idvinculo = mCint(Itens.IdVinculo, 0)
+                                                        ContItem += 1
                                                         XMovEntra1.NUMERO = ContItem
                                                         XMovEntra1.PRODUTO = ProdutoTaltatix1.CODIGO
                                                         XMovEntra1.MAIOR = ProdutoTaltatix1.Maior
