@@ -76,6 +76,22 @@ Public Class PedZapTests
         Principal.Dispose()
     End Sub
 
+    ' An item with no product of its own keeps its price beside a priced answer that does not make
+    ' up that price (a base of 15.00 and an add-on of 3.00 give 18.00).
+    <Fact>
+    Public Sub ItemWithoutProduct_KeepsItsPriceBesideItsPricedAnswer()
+        Dim A = Plataformas.Novo
+        Dim Principal = Prepara("S")
+        Dim P = JObject.FromObject(Pedido(A))
+        P("pedidos_itens") = JArray.Parse("[{'ite_id':'1','ite_codigo':'','ite_sku':'','ite_titulo':'ACAI 500 ML','ite_preco':'15.00','ite_quantidade':'1'," &
+                                          "'perguntas':[{'per_mediaponderada':true,'respostas':[{'res_sku':'1','res_titulo':'ADICIONAL','res_preco':'3.00'}]}]}]")
+        Plataformas.Stub("POST", Base & "/_stub/orders", P)
+        Principal.ProcuraPedidosPendentesPedZap("")
+
+        Assert.Equal(18D, CDec(Programa.Valor("Select Sum(M.Valor) From Moventra M Join Entrega E On E.IdEntrega=M.Id_Entrega Where E.NumeroPedidoDelivery=@p0", A)))
+        Principal.Dispose()
+    End Sub
+
     ' The order file the poll saved (the order rejected) is imported by "Importar Json".
     <Fact>
     Public Sub SavedOrderFile_IsImported()

@@ -663,10 +663,11 @@ Public Class Funcoes
                 ' the code is numeric.
                 Dim YNaoTemCod = Not TemNumeroESomenteNumero(vitemp.CodigoPDV) Or If(TemNumeroESomenteNumero(vitemp.CodigoPDV), TProduto.RetornaProduto(vitemp.CodigoPDV, 1, "", 0, "", Nothing, False, False).CODIGO = 0, False)
 
-                ' For a line without a product that has its own total and priced sub-items, the
-                ' test below zeroes the parent. The amount is then carried by the sub-items.
+                ' For a line without a product that has its own total and priced sub-items that
+                ' make up that total (within 2%), the test below zeroes the parent. The amount is
+                ' then carried by the sub-items; otherwise the parent keeps its own amount.
                 If (YNaoTemCod) And vitemp.ValorTotal > 0 And ValSub > 0 Then
-                    If vitemp.ValorTotal - mCdec(ValSub) <= ((vitemp.ValorTotal - mCdec(ValSub)) * 98 / 100) Or ((vitemp.ValorTotal - mCdec(ValSub)) * 98 / 100) <= vitemp.ValorTotal - mCdec(ValSub) Then
+                    If Math.Abs(vitemp.ValorTotal - mCdec(ValSub)) <= (vitemp.ValorTotal * 2 / 100) Then
                         vitemp.PrecoUnitario = 0
                         vitemp.ValorTotal = 0
                     End If
