@@ -112,6 +112,19 @@ Public Class IFoodTests
         Assert.Contains(Plataformas.Chamadas(Host, $"/orders/{Id}/requestCancellation", True), Function(C) C.Contains("""cancellationCode"" : 507"))
     End Sub
 
+    ' The poll: an order that fails to map (a benefit without its sponsors) is shown as not
+    ' integrated and not saved; an option without an external code is kept on its item.
+    <Fact>
+    Public Sub OrderThatFailsToMapIsNotSaved()
+        Dim Id = Novo(), Outro = Novo()
+        Importa(Pedido(Id).Replace(",""payments""", ",""benefits"":[{""value"":5,""target"":""CART""}],""payments"""), Id)
+        Assert.Equal(0, CInt(Programa.Valor("Select Count(*) From Entrega Where NumeroPedidoDelivery=@p0", Id)))
+        Assert.Contains(Frm.DataGridView1.Rows.Cast(Of DataGridViewRow), Function(R) CStr(R.Cells(10).Value) = Id And CStr(R.Cells(2).Value) = "Nao Integrada")
+
+        Importa(Pedido(Outro).Replace("""externalCode"":""O77"",", ""), Outro)
+        Assert.Equal(2, CInt(Programa.Valor("Select Count(*) From Moventra M Join Entrega E On E.IdEntrega=M.Id_Entrega Where E.NumeroPedidoDelivery=@p0 And M.Produto=1", Outro)))
+    End Sub
+
     ' The poll: the platform's events move the ledger (the program's confirm already gave a CFM).
     <Theory>
     <InlineData("CFM", "D")>

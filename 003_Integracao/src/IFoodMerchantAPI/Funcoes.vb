@@ -11,7 +11,7 @@ Namespace IFoodMerchantAPI
 
         ''' <summary>
         ''' This fills XEntrega, TMoventra and XCliente by reference and returns no value. Any
-        ''' exception ends processing silently and leaves those records as filled up to that point.
+        ''' exception is rethrown to the caller, so a half-filled delivery is not passed on.
         ''' XEntrega.OBS and XEntrega.CodFinalizadoraIFood must not be Nothing on entry, because
         ''' their Length and Trim are read.
         ''' </summary>
@@ -702,7 +702,7 @@ Namespace IFoodMerchantAPI
                                                 ' the line to its options. Because the line is
                                                 ' zeroed below, every later option of the same line
                                                 ' also passes through the ValorTotal = 0 branch.
-                                                If Item.options IsNot Nothing AndAlso Item.options.Where(Function(e) e.externalCode.Trim.Length > 0).Count > 0 AndAlso Math.Abs(Item.options.Sum(Function(e) e.price) - Item.totalPrice) <= 0.05 Or ItemPadrao.ValorTotal = 0 Then
+                                                If Item.options IsNot Nothing AndAlso Item.options.Where(Function(e) mCstr(e.externalCode).Trim.Length > 0).Count > 0 AndAlso Math.Abs(Item.options.Sum(Function(e) e.price) - Item.totalPrice) <= 0.05 Or ItemPadrao.ValorTotal = 0 Then
 
                                                     If mCdec(RetornaValorFormatado(Opt.unitPrice)) > 0 Then
                                                         SubItemPadrao.PrecoUnitario = mCdec(RetornaValorFormatado(Opt.unitPrice))
@@ -790,7 +790,7 @@ Namespace IFoodMerchantAPI
 
 
             Catch ex As Exception
-
+                Throw
             End Try
 
         End Function
