@@ -17,6 +17,15 @@ Public Class DeliveryMuchTests
         Return Plataformas.Stub("POST", Api & "/_stub/orders?company=DM-CO1", JToken.Parse(Pedido(Produto)))(0)("id").ToString
     End Function
 
+    ' A PIZZA GRANDE (total as JSON text) of the given items put in on the platform; 9331 is a
+    ' PIZZAS flavour of the catalogue.
+    Private Function PoePizza(Total As String, Itens As String) As String
+        Programa.Executa("Insert Into Produto (Codigo, Nome, PVenda, Finalidade, CodLoja, Vinculado) Select 9331, 'SABOR', 49.9, 'VENDA/PRODUÇAO', 2300, 'PIZZAS' Where Not Exists (Select 1 From Produto Where Codigo=9331)")
+        Dim Pizza = JObject.Parse(Pedido(""))
+        Pizza("products") = JArray.Parse("[{'id_erp':'','name':'PIZZA GRANDE','description':'Grande','quantity':1,'total_price':" & Total & ",'groups':[{'subgroups':[{'name':'Sabores','items':[" & Itens & "]}]}]}]")
+        Return Plataformas.Stub("POST", Api & "/_stub/orders?company=DM-CO1", Pizza)(0)("id").ToString
+    End Function
+
     Private Function Abre(Optional Automatica As String = "S") As Form1
         Plataformas.Stub("POST", "https://auth.deliverymuch.com.br/_stub/credentials", JToken.Parse("{'clientId':'DMID','clientSecret':'DMSEC','username':'loja@dm','password':'dm1','companies':['DM-CO1']}"))
         ApiPlataforma.Configura("DeliveryMuchClientID", "DMID", "DeliveryMuchClientSecret", "DMSEC", "DeliveryMuchUserName", "loja@dm", "DeliveryMuchPassword", "dm1",
@@ -67,13 +76,9 @@ Public Class DeliveryMuchTests
     ' catalogue description, on the flavour's line (ObsLancada of that Moventra row).
     <Fact>
     Public Sub ObservationListedBeforeTheFlavourIsKeptOnItsLine()
-        Programa.Executa("Insert Into Produto (Codigo, Nome, PVenda, Finalidade, CodLoja, Vinculado) Select 9331, 'SABOR', 49.9, 'VENDA/PRODUÇAO', 2300, 'PIZZAS' Where Not Exists (Select 1 From Produto Where Codigo=9331)")
         Programa.Executa("Insert Into ObsLancada (CodObs, Descricao, idmoventra) Select 77000001, 'BORDA CATUPIRY', 0 Where Not Exists (Select 1 From ObsLancada Where CodObs=77000001)")
-        Dim Pizza = JObject.Parse(Pedido(""))
-        Pizza("products") = JArray.Parse("[{'id_erp':'','name':'PIZZA GRANDE','description':'Grande','quantity':1,'total_price':49.9,'groups':[{'subgroups':[{'name':'Sabores','items':[" &
-            "{'id_erp':'O77000001','name':'Borda Catupiry','quantity':1,'price':0},{'id_erp':'9331','name':'Calabresa','quantity':1,'price':49.9}]}]}]}]")
         Dim Frm = Abre()
-        Dim Id = Plataformas.Stub("POST", Api & "/_stub/orders?company=DM-CO1", Pizza)(0)("id").ToString
+        Dim Id = PoePizza("49.9", "{'id_erp':'O77000001','name':'Borda Catupiry','quantity':1,'price':0},{'id_erp':'9331','name':'Calabresa','quantity':1,'price':49.9}")
         Frm.ProcuraPedidosPendentesDeliveryMuch("")
 
         Assert.Equal("BORDA CATUPIRY", CStr(Programa.Valor("Select O.Descricao From ObsLancada O Join Moventra M On M.IdMoventra=O.idmoventra Join Entrega E On E.IdEntrega=M.Id_Entrega " &
@@ -84,14 +89,10 @@ Public Class DeliveryMuchTests
     ' A pizza of three "1/3" flavours (and a crust) makes a whole: the first third is 0.334.
     <Fact>
     Public Sub ThreeThirdsMakeAWholePizza()
-        Programa.Executa("Insert Into Produto (Codigo, Nome, PVenda, Finalidade, CodLoja, Vinculado) Select 9331, 'SABOR', 49.9, 'VENDA/PRODUÇAO', 2300, 'PIZZAS' Where Not Exists (Select 1 From Produto Where Codigo=9331)")
         Programa.Executa("Insert Into Produto (Codigo, Nome, PVenda, Finalidade, CodLoja) Select 9332, 'BORDA', 5, 'VENDA/PRODUÇAO', 2300 Where Not Exists (Select 1 From Produto Where Codigo=9332)")
-        Dim Pizza = JObject.Parse(Pedido(""))
-        Pizza("products") = JArray.Parse("[{'id_erp':'','name':'PIZZA GRANDE','description':'Grande','quantity':1,'total_price':54.9,'groups':[{'subgroups':[{'name':'Sabores','items':[" &
-            "{'id_erp':'9331','name':'1/3 Calabresa','quantity':1,'price':16.6},{'id_erp':'9331','name':'1/3 Mussarela','quantity':1,'price':16.6}," &
-            "{'id_erp':'9331','name':'1/3 Atum','quantity':1,'price':16.7},{'id_erp':'9332','name':'Borda','quantity':1,'price':5}]}]}]}]")
         Dim Frm = Abre()
-        Dim Id = Plataformas.Stub("POST", Api & "/_stub/orders?company=DM-CO1", Pizza)(0)("id").ToString
+        Dim Id = PoePizza("54.9", "{'id_erp':'9331','name':'1/3 Calabresa','quantity':1,'price':16.6},{'id_erp':'9331','name':'1/3 Mussarela','quantity':1,'price':16.6}," &
+                         "{'id_erp':'9331','name':'1/3 Atum','quantity':1,'price':16.7},{'id_erp':'9332','name':'Borda','quantity':1,'price':5}")
         Frm.ProcuraPedidosPendentesDeliveryMuch("")
 
         Assert.Equal(1D, Math.Round(CDec(Programa.Valor("Select Sum(M.Quant) From Moventra M Join Entrega E On E.IdEntrega=M.Id_Entrega Where E.NumeroPedidoDelivery=@p0 And E.Delivery='M' And M.Produto=9331", "DM" & Id)), 3))
